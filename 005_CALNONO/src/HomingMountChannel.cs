@@ -1,0 +1,21 @@
+using System;
+
+namespace CALNONO
+{
+    /// <summary>
+    /// The last rate change starts 10 seconds in the past, so the first rate change is not held
+    /// back.
+    /// </summary>
+    class HomingMountChannel
+    {
+        internal int ID;
+        internal bool ThetaMaskStateLastTime = false;
+        internal DateTime ThetaRateDatTimeLastRateChange = DateTime.Now.AddSeconds(-10);
+        internal int State = 0;
+
+        internal HomingMountChannel(int id)
+        {
+            ID = id;
+        }
+    }
+}
