@@ -542,4 +542,15 @@ Public Class StringLib
         TrimEnds = SS
     End Function
 
+    ''' <summary>
+    ''' Parses a FITS DATE-OBS or DATE value, with or without its single quotes:
+    ''' yyyy-mm-dd, yyyy-mm-ddThh:mm:ss[.sss] or the old dd/mm/yy. Returns False when S is no date.
+    ''' </summary>
+    Public Shared Function StrToDateTime(ByVal S As String, ByRef UT As Date) As Boolean
+        Dim SS As String = TrimEnds(Trim(S), "'").Trim()
+        Dim Formats() As String = {"yyyy-MM-dd", "yyyy-MM-ddTHH:mm:ss", "yyyy-MM-ddTHH:mm:ss.FFFFFFF", "dd/MM/yy"}
+        Return Date.TryParseExact(SS, Formats, Globalization.CultureInfo.InvariantCulture, _
+                                  Globalization.DateTimeStyles.AdjustToUniversal Or Globalization.DateTimeStyles.AssumeUniversal, UT)
+    End Function
+
 End Class

@@ -1,10 +1,5 @@
 using System.Collections.Concurrent;
-using TalviRen.Extensions;
-using TalviRen.Numerics;
-using PW = TalviRen.Extensions;
 using System.Windows.Forms;
-using Common = AltaNix.Common;
-using TalviRen.TelescopeAndFocuser.ASCOMTelescope;
 
 
 namespace CALNONO

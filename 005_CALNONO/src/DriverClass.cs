@@ -1,5 +1,4 @@
 using System;
-using AltaNix.DataExchangeForms;
 using TalviRen;
 
 

@@ -1,13 +1,7 @@
 using System;
 using System.Windows.Forms;
 
-using CALNONO.Misc;
 
-using TalviRen.Enumerators;
-using TalviRen.Classes;
-using TalviRen.Controllers.Classes.Deltat;
-using TalviRen.Controllers.Classes.Deltat.Settings;
-using CALNONO.Configuration;
 
 namespace CALNONO
 {

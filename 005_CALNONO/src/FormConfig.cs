@@ -1,10 +1,7 @@
-using AltaNix;
 using System;
 using System.IO.Ports;
 using System.Windows.Forms;
 using TalviRen;
-using CALNONO.PwCustomClasses;
-using TalviRen.Chart;
 
 namespace CALNONO
 {

@@ -1,6 +1,5 @@
 using System;
 using TalviRen;
-using AltaNix;
 
 namespace CALNONO
 {

@@ -2,15 +2,6 @@ using System;
 using System.Drawing;
 using System.Windows.Forms;
 using TalviRen;
-using TalviRen.Extensions.Data;
-using TalviRen.ExtensionMethods;
-using TalviRen.Controls;
-using AltaNix;
-using TalviRen.Platform;
-using CALNONO.Config;
-using CALNONO.Controls;
-using CALNONO.DeviceStatusSpace;
-using CALNONO.RequestSpace;
 using CALNONO.Forms;
 
 namespace CALNONO

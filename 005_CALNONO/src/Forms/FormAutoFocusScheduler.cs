@@ -4,11 +4,6 @@ using System.Drawing;
 using System.Threading;
 using System.Windows.Forms;
 using TalviRen;
-using Common = AltaNix.Common;
-using TalviRen.Extensions;
-using TalviRen.ExtensionMethods;
-using AltaNix;
-using TalviRen.TelescopeAndFocuser.ASCOMTelescope;
 
 
 namespace CALNONO.Forms
