@@ -13,6 +13,7 @@ for dll in $(ls tests/*/bin/Debug/net48/*.Tests.dll 2>/dev/null); do
     rc=$?
     echo "$out"
     line=$(echo "$out" | grep -E "Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+, Skipped: [0-9]+" | tail -1)
+    if [ -z "$line" ] && echo "$out" | grep -qE "Total: 0$" && [ $rc -eq 0 ]; then continue; fi
     if [ -z "$line" ]; then failed=$((failed+1)); status=1; continue; fi
     t=$(echo "$line" | sed -E 's/.*Total: ([0-9]+).*/\1/'); e=$(echo "$line" | sed -E 's/.*Errors: ([0-9]+).*/\1/')
     f=$(echo "$line" | sed -E 's/.*Failed: ([0-9]+).*/\1/'); s=$(echo "$line" | sed -E 's/.*Skipped: ([0-9]+).*/\1/')
