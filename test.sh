@@ -6,6 +6,7 @@ set -o pipefail
 cd "$(dirname "$0")"
 export MONO_IOMAP=all
 dotnet build build.proj -nologo -v:q || { echo "build failed"; echo "0 passed, 1 failed"; exit 1; }
+export LD_PRELOAD="$PWD/bin/libttyshim.so"  # the modem lines of serial ports for the stand-ins (stubs/ttyshim)
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
 passed=0; failed=0; status=0
 for dll in $(ls tests/*/bin/Debug/net48/*.Tests.dll 2>/dev/null); do
