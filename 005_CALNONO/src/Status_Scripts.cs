@@ -35,7 +35,7 @@ namespace CALNONO
 
             internal static class AutoFocus
             {
-                internal static int State = Defines.AutoFocusState.Idle;
+                internal static int State = (int)enumAutoFocusState.NotActive;
                 internal static string LatestResultString = "";
                 internal static double LatestResult_PositionMicron = 0;
                 internal static DateTime LastestResult_DateTime;
@@ -55,7 +55,7 @@ namespace CALNONO
                     {
                         // Counts a pending start request as running, so a second start is not
                         // issued before State leaves Idle.
-                        return Request.Scripts.AutoFocusStart_Flag || State != Defines.AutoFocusState.Idle;
+                        return Request.Scripts.AutoFocusStart_Flag || State != (int)enumAutoFocusState.NotActive;
                     }
                 }
 
@@ -180,7 +180,7 @@ namespace CALNONO
 
             internal static class Hartmann
             {
-                internal static int State = Defines.HartmannState.Idle;
+                internal static int State = (int)enumHartmannState.NotActive;
                 internal static int ImageCountCompleteCurrentPosition = 0;
                 internal static int ImageCountRequestedCurrentPosition = 0;
                 internal static string LatestResultString = "";
@@ -188,7 +188,7 @@ namespace CALNONO
 
             internal static class AutoMountModel
             {
-                internal static int State = Defines.AutoMountModelState.Idle;
+                internal static int State = (int)enumAutoMountModelState.NotActive;
                 internal static int CalPointsComplete = 0;
                 internal static bool Calpoint_GotoRequested;
                 internal static bool Calpoint_GotoComplete;

@@ -22,7 +22,7 @@ namespace CALNONO
             // The "Sim" prefix is added before any state suffix, so a simulated parked mount reads
             // "Sim Mount Parked".
             if (Config.SitechDriver.IsSimulator) x = "Sim " + x;
-            if (IsConnectedDriver(DriverType.Sitech)) c = Color.Green;
+            if (IsConnectedDriver((int)enumAddress.Sitech)) c = Color.Green;
             // Auto mount model turns the mount red even when idle; a later "Goto" state keeps red,
             // while "Parked" or "Tracking" leave it red too.
             if (Status.Scripts.AutoMountModel.State != 0)
@@ -54,7 +54,7 @@ namespace CALNONO
                 c = Color.Blue;
                 x += " Connecting";
             }
-            else if (IsConnectedDriver(DriverType.EFA))
+            else if (IsConnectedDriver((int)enumAddress.EFA))
             {
                 c = Color.Green;
                 // Order sets priority: autofocus hides homing, and homing hides a plain move.
@@ -84,7 +84,7 @@ namespace CALNONO
             c = Color.Gray;
             // The rotator shares the EFA driver with the focuser, so it is gray whenever EFA is
             // disconnected.
-            if (IsConnectedDriver(DriverType.EFA))
+            if (IsConnectedDriver((int)enumAddress.EFA))
             {
                 c = Color.Green;
                 // Index 1 of HomingState belongs to the rotator.
@@ -127,7 +127,7 @@ namespace CALNONO
             x = "Fans";
             c = Color.Gray;
             // Fans are also driven through the EFA connection.
-            if (IsConnectedDriver(DriverType.EFA))
+            if (IsConnectedDriver((int)enumAddress.EFA))
             {
                 c = Color.Green;
                 if (Fans.IsOn)
@@ -141,7 +141,7 @@ namespace CALNONO
             Fans.StringStatus = x;
 
             // Two Heaters.
-            if (IsConnectedDriver(DriverType.HeaterDeltaT))
+            if (IsConnectedDriver((int)enumAddress.DeltaTHeaterDriver))
             {
                 // Both heater channels share one driver connection; when it is down the labels
                 // fall back to fixed names below.
@@ -233,11 +233,11 @@ namespace CALNONO
         {
             switch (ID)
             {
-                case DriverType.EFA:
+                case (int)enumAddress.EFA:
                     return EFADriver.IsConnected;
-                case DriverType.HeaterDeltaT:
+                case (int)enumAddress.DeltaTHeaterDriver:
                     return DeltaTHeaterDriver.IsConnected;
-                case DriverType.Sitech:
+                case (int)enumAddress.Sitech:
                     return SitechDriver.IsConnected;
                 default:
                     break;

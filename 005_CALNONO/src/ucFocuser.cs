@@ -36,23 +36,23 @@ namespace CALNONO
         {
             ucConnect1.ServiceGui();
 
-            if (CALNONO.DeviceStatusSpace.Status.IsConnectedDevice(DeviceID))
+            if (Status.IsConnectedDevice(DeviceID))
             {
                 // Check before assigning so Enabled is written only when the connection state
                 // changes.
                 if (!panelControl.Enabled) panelControl.Enabled = true;
 
-                labelPositionMicron.Text = DeviceStatusSpace.Status.Focuser.PositionMicron.ToString("0");
+                labelPositionMicron.Text = Status.Focuser.PositionMicron.ToString("0");
 
                 // only refresh the goto box when the focuser reports a new target
-                if (previousTargetMicron != DeviceStatusSpace.Status.Focuser.TargetMicron)
+                if (previousTargetMicron != Status.Focuser.TargetMicron)
                 {
-                    previousTargetMicron = DeviceStatusSpace.Status.Focuser.TargetMicron;
-                    textBoxGoto.Text = DeviceStatusSpace.Status.Focuser.TargetMicron.ToString("0");
+                    previousTargetMicron = Status.Focuser.TargetMicron;
+                    textBoxGoto.Text = Status.Focuser.TargetMicron.ToString("0");
                 }
 
                 // set such that only one start/stop button active at a time
-                if (DeviceStatusSpace.Status.Scripts.HomingState[0] == 0)
+                if (Status.Scripts.HomingState[0] == 0)
                 {
                     buttonHomeStart.Enabled = true;
                     buttonHomeStop.Enabled = false;
@@ -70,7 +70,7 @@ namespace CALNONO
                 }
 
                 // set such that only one start/stop button active at a time
-                if ((DeviceStatusSpace.Status.Scripts.AutoFocus.State == 1)
+                if ((Status.Scripts.AutoFocus.State == 1)
                     || ((DateTime.Now - dtAutoFocusButtonPressed).TotalSeconds < 2.0))
                 {
                     buttonAutoFocusStart.Enabled = false;
@@ -86,11 +86,11 @@ namespace CALNONO
                     buttonAutoFocusStop.ForeColor = Color.Black;
                 }
 
-                labelAutoFocusSettings.Text = DeviceStatusSpace.Status.Scripts.AutoFocus.LatestResultString;
+                labelAutoFocusSettings.Text = Status.Scripts.AutoFocus.LatestResultString;
 
                 // Highlight the settings line whenever autofocus is in any state other than 0, not
                 // only while it is running.
-                if (DeviceStatusSpace.Status.Scripts.AutoFocus.State != 0)
+                if (Status.Scripts.AutoFocus.State != 0)
                     labelAutoFocusSettings.BackColor = Color.Yellow;
                 else
                     labelAutoFocusSettings.BackColor = Color.Transparent;
@@ -102,39 +102,39 @@ namespace CALNONO
 
             // A result time in or before the year 2000, such as the default DateTime, is treated
             // as no autofocus result yet.
-            if (DeviceStatusSpace.Status.Scripts.AutoFocus.LastestResult_DateTime.Year > 2000)
+            if (Status.Scripts.AutoFocus.LastestResult_DateTime.Year > 2000)
             {
                 labelAutoFocusLastResult.Text = "Most Recent:  Pos = "
-                    + DeviceStatusSpace.Status.Scripts.AutoFocus.LatestResult_PositionMicron.ToString("0")
+                    + Status.Scripts.AutoFocus.LatestResult_PositionMicron.ToString("0")
                     + " microns   Diam = "
-                    + DeviceStatusSpace.Status.Scripts.AutoFocus.LastestResult_DiameterPx.ToString("0.0")
+                    + Status.Scripts.AutoFocus.LastestResult_DiameterPx.ToString("0.0")
                     + " px";
             }
             else labelAutoFocusLastResult.Text = "No Auto Focus results";
 
             // The scheduler status is refreshed whether or not the focuser is connected.
-            if (!DeviceStatusSpace.Status.Scripts.AutoFocus.SchedulerEnabled)
+            if (!Status.Scripts.AutoFocus.SchedulerEnabled)
             {
                 labelAutoFocusSchedulerStatus.Text = "Scheduler disabled";
                 labelAutoFocusSchedulerStatus.ResetBackColor();
             }
-            else if (DeviceStatusSpace.Status.Scripts.AutoFocus.CountdownUntilRequestAllowed.Expired)
+            else if (Status.Scripts.AutoFocus.CountdownUntilRequestAllowed.Expired)
             {
                 labelAutoFocusSchedulerStatus.Text = "Autofocus on next request";
                 labelAutoFocusSchedulerStatus.BackColor = Color.LightGreen;
             }
             else
             {
-                labelAutoFocusSchedulerStatus.Text = "Waiting " + DeviceStatusSpace.Status.Scripts.AutoFocus.CountdownUntilRequestAllowed.TimeRemaining.ToStringMmSSs();
+                labelAutoFocusSchedulerStatus.Text = "Waiting " + Status.Scripts.AutoFocus.CountdownUntilRequestAllowed.TimeRemaining.ToStringMmSSs();
                 labelAutoFocusSchedulerStatus.BackColor = Color.LightYellow;
             }
         }
 
         public void generalizedButtonPress(bool positiveDirection, bool mousePressedDown)
         {
-            if (mousePressedDown) CALNONO.DeviceStatusSpace.Status.Focuser.ManualMoveActive = true;
+            if (mousePressedDown) Status.Focuser.ManualMoveActive = true;
 
-            CALNONO.DeviceStatusSpace.Status.Focuser.ManualMoveActive = false;
+            Status.Focuser.ManualMoveActive = false;
 
             int speedIndex = comboBoxButtonSpeed.SelectedIndex;
 
@@ -153,12 +153,12 @@ namespace CALNONO
 
                         // The step is taken from the reported position, not the last target; e.g.
                         // position 1000 and increment 300 outward gives a target of 1300.
-                        double target = CALNONO.DeviceStatusSpace.Status.Focuser.PositionMicron;
+                        double target = Status.Focuser.PositionMicron;
 
                         if (positiveDirection) target += increment;
                         else target -= increment;
 
-                        RequestSpace.Request.Focuser.NewTarget_Microns(target);
+                        Request.Focuser.NewTarget_Microns(target);
                     }
                     catch
                     { }
@@ -166,11 +166,11 @@ namespace CALNONO
             }
             else    // Rate mode - center control
             {
-                double speedEncCountsPerSec = CALNONO.Config.Config.EFA.MaxSpeedEncPerSec[0];
+                double speedEncCountsPerSec = Config.EFA.MaxSpeedEncPerSec[0];
 
                 // Convert the top encoder speed to microns per second; e.g. 50000 counts/s at 10
                 // counts per micron gives 5000 µm/s, or 500 µm/s in Slow.
-                double speedMicronPerSec = speedEncCountsPerSec / CALNONO.Config.Config.Focuser.EncoderCountsPerUnit;
+                double speedMicronPerSec = speedEncCountsPerSec / Config.Focuser.EncoderCountsPerUnit;
 
                 if (!positiveDirection) speedMicronPerSec = -speedMicronPerSec;
 
@@ -179,13 +179,13 @@ namespace CALNONO
                     if (comboBoxButtonSpeed.SelectedIndex == 1)    // slow
                         speedMicronPerSec = speedMicronPerSec / 10.0;
 
-                    CALNONO.RequestSpace.Request.Focuser.RateMicronsPerSec(speedMicronPerSec);
+                    Request.Focuser.RateMicronsPerSec(speedMicronPerSec);
                 }
                 else
                 {
                     // In rate mode, releasing the button sends rate 0, so the focuser moves only
                     // while the button is held.
-                    CALNONO.RequestSpace.Request.Focuser.RateMicronsPerSec(0);
+                    Request.Focuser.RateMicronsPerSec(0);
                 }
             }
         }
@@ -238,7 +238,7 @@ namespace CALNONO
                 // Text that does not parse as a number sends no request and shows no error.
                 double target = Convert.ToDouble(textBoxGoto.Text);
 
-                CALNONO.RequestSpace.Request.Focuser.NewTarget_Microns(target);
+                Request.Focuser.NewTarget_Microns(target);
             }
             catch
             { }
@@ -246,7 +246,7 @@ namespace CALNONO
 
         private void buttonStop_Click(object sender, EventArgs e)
         {
-            CALNONO.RequestSpace.Request.Focuser.RateMicronsPerSec(0);
+            Request.Focuser.RateMicronsPerSec(0);
         }
 
         private void buttonStartHome_Click(object sender, EventArgs e)
@@ -257,7 +257,7 @@ namespace CALNONO
             switch (dr)
             {
                 case DialogResult.Yes:
-                    RequestSpace.Request.Scripts.Homing(0, true);
+                    Request.Scripts.Homing(0, true);
                     break;
                 case DialogResult.No:
                     break;
@@ -266,12 +266,12 @@ namespace CALNONO
 
         private void buttonHomeStop_Click(object sender, EventArgs e)
         {
-            RequestSpace.Request.Scripts.Homing(0, false);
+            Request.Scripts.Homing(0, false);
         }
 
         private void buttonAutoFocusStart_Click(object sender, EventArgs e)
         {
-            RequestSpace.Request.Scripts.AutoFocus(true, false, "");
+            Request.Scripts.AutoFocus(true, false, "");
             // Record the press time so ServiceGui holds the buttons in the running state during
             // the 2 s hold-off.
             dtAutoFocusButtonPressed = DateTime.Now;
@@ -279,12 +279,12 @@ namespace CALNONO
 
         private void buttonAutoFocusStop_Click(object sender, EventArgs e)
         {
-            RequestSpace.Request.Scripts.AutoFocus(false, false, "");
+            Request.Scripts.AutoFocus(false, false, "");
         }
 
         private void buttonAutoFocusConfig_Click(object sender, EventArgs e)
         {
-            CALNONO.Config.Config.ShowConfigDialog(203);
+            Config.ShowConfigDialog(203);
         }
 
         private void ButtonAutoFocusSchedule_Click(object sender, EventArgs e)
