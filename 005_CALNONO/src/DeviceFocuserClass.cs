@@ -91,7 +91,7 @@ namespace CALNONO
             {
                 // Mirrors the reversed branch of ConvertEncoderToUnit with the offset removed
                 // first.
-                temp = (Config.EFA.MinPositionEncoder[0] - (Unit-Config.Focuser.Offset)) * Config.Focuser.EncoderCountsPerUnit;
+                temp = Config.EFA.MinPositionEncoder[0] - (Unit - Config.Focuser.Offset) * Config.Focuser.EncoderCountsPerUnit;
             }
             else
             {

@@ -132,9 +132,7 @@ namespace CALNONO
 
         public void generalizedButtonPress(bool positiveDirection, bool mousePressedDown)
         {
-            if (mousePressedDown) Status.Focuser.ManualMoveActive = true;
-
-            Status.Focuser.ManualMoveActive = false;
+            Status.Focuser.ManualMoveActive = mousePressedDown;
 
             int speedIndex = comboBoxButtonSpeed.SelectedIndex;
 
