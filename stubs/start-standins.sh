@@ -11,7 +11,8 @@ cd "$(dirname "$0")/.."
 pids=()
 trap 'kill "${pids[@]}" 2>/dev/null; wait' EXIT INT TERM
 start() {  # link, stand-in exe, its arguments
-    socat PTY,link="$1",raw,echo=0 "EXEC:mono $PWD/$2 ${*:3}" &
+    local cmd="mono $PWD/$2 ${*:3}"
+    socat PTY,link="$1",raw,echo=0 "EXEC:${cmd% }" &
     pids+=($!)
     echo "$1: $2 ${*:3}"
 }
