@@ -25,7 +25,7 @@ namespace CALNONO
                 // Fan thresholds are in degrees Celsius. The dead zone of 0.5 widens the switching
                 // band, so a fan set at 25.0 is not toggled by readings that wander around that
                 // one value.
-                this.fanState = (int)EnumFanState.LowTemperatureLowCool;
+                this.fanState = (int)enumFansState.Off;
                 this.fanPrimaryTemperatureAboveCelcius = 25.0;
                 this.fanPrimaryMinusAmbientTemperatureAboveCelcius = 1.0;
                 this.fanDeadZoneCelcius = 0.5;
@@ -40,46 +40,46 @@ namespace CALNONO
                 // by anything picked on this form. An ID that matches neither case leaves the EFA
                 // and focuser fields unchanged, while the fan and auto-connect defaults above
                 // still apply.
-                switch ( CALNONO.Configuration.Config.Focuser.HardwareID)
+                switch ( Config.Focuser.HardwareID)
                 {
-                    case (int)(EnumAvailableFocuserHardware.HedrickIDC):
+                    case (int)(enumDeviceHardware.FocuserHedrick):
 
                         // Index 0 holds the focuser axis. The Hedrick case sets only this axis, so
                         // the rotator values at index 1 stay as they were.
-                        this.efaMaxRate[0] = Configuration.Config.EfaHedrickFocuser_Default.MaxSpeedEncPerSec[0];
-                        this.efaRangeMaxEncoder[0] = Configuration.Config.EfaHedrickFocuser_Default.MaxPositionEncoder[0];
-                        this.efaRangeMinEncoder[0] = Configuration.Config.EfaHedrickFocuser_Default.MinPositionEncoder[0];
-                        this.efaBacklashEncoder[0] = Configuration.Config.EfaHedrickFocuser_Default.BacklashEncoder[0];
-                        this.efaSlowGotoRangeEncoder[0] = Configuration.Config.EfaHedrickFocuser_Default.SlowGotoRangeEncoder[0];
-                        this.efaHomeEnc[0] = Configuration.Config.EfaHedrickFocuser_Default.HomeEncoder[0];
-                        this.focuserReverse = Configuration.Config.FocuserHedrickFocuser_Default.ReversePositiveDirection;
-                        this.focuserOffset = Configuration.Config.FocuserHedrickFocuser_Default.Offset;
-                        this.focuserConversion = Configuration.Config.FocuserHedrickFocuser_Default.EncoderCountsPerUnit;
+                        this.efaMaxRate[0] = Config.EfaHedrickFocuser_Default.MaxSpeedEncPerSec[0];
+                        this.efaRangeMaxEncoder[0] = Config.EfaHedrickFocuser_Default.MaxPositionEncoder[0];
+                        this.efaRangeMinEncoder[0] = Config.EfaHedrickFocuser_Default.MinPositionEncoder[0];
+                        this.efaBacklashEncoder[0] = Config.EfaHedrickFocuser_Default.BacklashEncoder[0];
+                        this.efaSlowGotoRangeEncoder[0] = Config.EfaHedrickFocuser_Default.SlowGotoRangeEncoder[0];
+                        this.efaHomeEnc[0] = Config.EfaHedrickFocuser_Default.HomeEncoder[0];
+                        this.focuserReverse = Config.FocuserHedrickFocuser_Default.ReversePositiveDirection;
+                        this.focuserOffset = Config.FocuserHedrickFocuser_Default.Offset;
+                        this.focuserConversion = Config.FocuserHedrickFocuser_Default.EncoderCountsPerUnit;
                         break;
 
-                    case (int)(EnumAvailableFocuserHardware.IRF90):
+                    case (int)(enumDeviceHardware.FocuserIRF90):
 
-                        this.efaMaxRate[0] = Configuration.Config.EfaIRF90_Default.MaxSpeedEncPerSec[0];
-                        this.efaRangeMaxEncoder[0] = Configuration.Config.EfaIRF90_Default.MaxPositionEncoder[0];
-                        this.efaRangeMinEncoder[0] = Configuration.Config.EfaIRF90_Default.MinPositionEncoder[0];
-                        this.efaBacklashEncoder[0] = Configuration.Config.EfaIRF90_Default.BacklashEncoder[0];
-                        this.efaSlowGotoRangeEncoder[0] = Configuration.Config.EfaIRF90_Default.SlowGotoRangeEncoder[0];
-                        this.efaHomeEnc[0] = Configuration.Config.EfaIRF90_Default.HomeEncoder[0];
-                        this.focuserReverse = Configuration.Config.FocuserIRF90_Default.ReversePositiveDirection;
-                        this.focuserOffset = Configuration.Config.FocuserIRF90_Default.Offset;
-                        this.focuserConversion = Configuration.Config.FocuserIRF90_Default.EncoderCountsPerUnit;
+                        this.efaMaxRate[0] = Config.EfaIRF90_Default.MaxSpeedEncPerSec[0];
+                        this.efaRangeMaxEncoder[0] = Config.EfaIRF90_Default.MaxPositionEncoder[0];
+                        this.efaRangeMinEncoder[0] = Config.EfaIRF90_Default.MinPositionEncoder[0];
+                        this.efaBacklashEncoder[0] = Config.EfaIRF90_Default.BacklashEncoder[0];
+                        this.efaSlowGotoRangeEncoder[0] = Config.EfaIRF90_Default.SlowGotoRangeEncoder[0];
+                        this.efaHomeEnc[0] = Config.EfaIRF90_Default.HomeEncoder[0];
+                        this.focuserReverse = Config.FocuserIRF90_Default.ReversePositiveDirection;
+                        this.focuserOffset = Config.FocuserIRF90_Default.Offset;
+                        this.focuserConversion = Config.FocuserIRF90_Default.EncoderCountsPerUnit;
 
                         // Index 1 holds the rotator axis, which only the IRF90 case sets, together
                         // with its reverse, offset and conversion.
-                        this.efaMaxRate[1] = Configuration.Config.EfaIRF90_Default.MaxSpeedEncPerSec[1];
-                        this.efaRangeMaxEncoder[1] = Configuration.Config.EfaIRF90_Default.MaxPositionEncoder[1];
-                        this.efaRangeMinEncoder[1] = Configuration.Config.EfaIRF90_Default.MinPositionEncoder[1];
-                        this.efaBacklashEncoder[1] = Configuration.Config.EfaIRF90_Default.BacklashEncoder[1];
-                        this.efaSlowGotoRangeEncoder[1] = Configuration.Config.EfaIRF90_Default.SlowGotoRangeEncoder[1];
-                        this.efaHomeEnc[1] = Configuration.Config.EfaIRF90_Default.HomeEncoder[1];
-                        this.rotatorReverse = Configuration.Config.Rotator_IRF90_Default.ReversePositiveDirection;
-                        this.rotatorOffset = Configuration.Config.Rotator_IRF90_Default.Offset;
-                        this.rotatorConversion = Configuration.Config.Rotator_IRF90_Default.EncoderCountsPerUnit;
+                        this.efaMaxRate[1] = Config.EfaIRF90_Default.MaxSpeedEncPerSec[1];
+                        this.efaRangeMaxEncoder[1] = Config.EfaIRF90_Default.MaxPositionEncoder[1];
+                        this.efaRangeMinEncoder[1] = Config.EfaIRF90_Default.MinPositionEncoder[1];
+                        this.efaBacklashEncoder[1] = Config.EfaIRF90_Default.BacklashEncoder[1];
+                        this.efaSlowGotoRangeEncoder[1] = Config.EfaIRF90_Default.SlowGotoRangeEncoder[1];
+                        this.efaHomeEnc[1] = Config.EfaIRF90_Default.HomeEncoder[1];
+                        this.rotatorReverse = Config.Rotator_IRF90_Default.ReversePositiveDirection;
+                        this.rotatorOffset = Config.Rotator_IRF90_Default.Offset;
+                        this.rotatorConversion = Config.Rotator_IRF90_Default.EncoderCountsPerUnit;
                         break;
                 }
             }
@@ -90,7 +90,7 @@ namespace CALNONO
             System.Windows.Forms.OpenFileDialog open_dialog = new OpenFileDialog();
             // The dialog opens in the plate-solve documents folder. The chosen path is kept only
             // when the user confirms with OK.
-            open_dialog.InitialDirectory = TalviRen.Station.FileUtilities.DocumentsPlateSolve;
+            open_dialog.InitialDirectory = FileUtilities.DocumentsPlateSolve;
             if ( open_dialog.ShowDialog() == DialogResult.OK)
             {
                 this.platesolveString = open_dialog.FileName;

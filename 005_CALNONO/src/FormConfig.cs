@@ -27,11 +27,11 @@ namespace CALNONO
                 // Switching from the simulator to real hardware disconnects the telescope first.
                 // The driver is still marked as a simulator during that disconnect, so the
                 // simulated device is the one torn down.
-                Request.DisconnectDevice((int)DeviceIndex.Telescope);
+                Request.DisconnectDevice((int)enumAddress.Mount);
                 DateTime dtWaitToDisconnect = DateTime.Now;
                 // Waits at most 2 seconds. If the device still reports connected after that, the
                 // save carries on and IsSimulator is switched anyway.
-                while (Status.IsConnectedDevice((int)DeviceIndex.Telescope) && (DateTime.Now - dtWaitToDisconnect).TotalSeconds < 2 )
+                while (Status.IsConnectedDevice((int)enumAddress.Mount) && (DateTime.Now - dtWaitToDisconnect).TotalSeconds < 2 )
                 {
                     // Pumps the message queue so the disconnect can progress and the UI stays
                     // responsive. Other handlers on this form can run during the wait.
@@ -117,10 +117,10 @@ namespace CALNONO
 
             // Primary heater radio buttons: any button not listed here, including none checked,
             // maps to OFF.
-            if (radioButtonHeaterPrimControl.Checked) Config.Heater.State[0] = Config.HeaterControlState.DELTA_T_CONTROL; 
-            else if (radioButtonHeaterPrimOn.Checked) Config.Heater.State[0] = Config.HeaterControlState.ON;
-            else if (radioButtonHeaterOnWhenPrimaryBackplateLessThan.Checked) Config.Heater.State[0] = Config.HeaterControlState.ON_WHEN_PRIMARY_BACKPLATE_TEMPERATURE_LESS_THAN;
-            else Config.Heater.State[0] = Config.HeaterControlState.OFF;
+            if (radioButtonHeaterPrimControl.Checked) Config.Heater.State[0] = (int)EnumHeater_ConfigStates.CONTROL; 
+            else if (radioButtonHeaterPrimOn.Checked) Config.Heater.State[0] = (int)EnumHeater_ConfigStates.ALWAYS_ON;
+            else if (radioButtonHeaterOnWhenPrimaryBackplateLessThan.Checked) Config.Heater.State[0] = (int)EnumHeater_ConfigStates.ON_WHEN;
+            else Config.Heater.State[0] = (int)EnumHeater_ConfigStates.OFF;
             Config.Heater.PowerPercent_WhenOn[0] = Convert.ToDouble(textBoxHeaterManualPowerPercentPrim.Text);
             Config.Heater.ControlDeltaT_Celcius[0] = Convert.ToDouble(textBoxHeaterPrimBackplateMinusAmbient.Text);
 	        Config.Heater.PowerPercent_WhenAmbientLessThan[0] = Convert.ToDouble(textBoxHeaterPrimBackplateAmbientLessThanPowerPercent.Text);
@@ -132,10 +132,10 @@ namespace CALNONO
 
             // The secondary heater's third option is based on ambient temperature, while the
             // primary's is based on backplate temperature.
-            if (radioButtonHeaterSecControl.Checked) Config.Heater.State[1] = Config.HeaterControlState.DELTA_T_CONTROL; 
-            else if (radioButtonHeaterSecOn.Checked) Config.Heater.State[1] = Config.HeaterControlState.ON;
-            else if (radioButtonHeaterSecOnWhenAmbientLessThan.Checked) Config.Heater.State[1] = Config.HeaterControlState.ON_WHEN_AMBIENT_TEMPERATURE_LESS_THAN;
-            else Config.Heater.State[1] = Config.HeaterControlState.OFF;
+            if (radioButtonHeaterSecControl.Checked) Config.Heater.State[1] = (int)EnumHeater_ConfigStates.CONTROL; 
+            else if (radioButtonHeaterSecOn.Checked) Config.Heater.State[1] = (int)EnumHeater_ConfigStates.ALWAYS_ON;
+            else if (radioButtonHeaterSecOnWhenAmbientLessThan.Checked) Config.Heater.State[1] = (int)EnumHeater_ConfigStates.ON_WHEN;
+            else Config.Heater.State[1] = (int)EnumHeater_ConfigStates.OFF;
             Config.Heater.PowerPercent_WhenOn[1] = Convert.ToDouble(textBoxHeaterManualPowerPercentSec.Text);
             Config.Heater.ControlDeltaT_Celcius[1] = Convert.ToDouble(textBoxHeaterSecMinusAmbient.Text);
 	        Config.Heater.PowerPercent_WhenAmbientLessThan[1] = Convert.ToDouble(textBoxHeaterSecAmbientLessThanPowerPercent.Text);
@@ -273,6 +273,7 @@ namespace CALNONO
                 // disabled for the new focuser hardware.
                 Config.Gui.dtEnableDisableTabs = DateTime.Now;
             }
+            DialogResult = DialogResult.OK;
         }
 
 
@@ -395,11 +396,11 @@ namespace CALNONO
 
             switch (fanState)
             {
-                case Config.FanState.ON: s += "Fans Always ON"; break;
-                case Config.FanState.OFF: s += "Fans Always OFF"; break;
+                case (int)enumFansState.On: s += "Fans Always ON"; break;
+                case (int)enumFansState.Off: s += "Fans Always OFF"; break;
                 // Shows the threshold with one decimal, for example 12.345 is shown as "12.3 C".
-                case Config.FanState.ON_WHEN_PRIMARY_TEMPERATURE_ABOVE: s += "Fans ON when\r\n\r\nPRIMARY   >   " + fanPrimaryTemperatureAboveCelcius.ToString("0.0") + " C"; break;
-                case Config.FanState.ON_WHEN_PRIMARY_MINUS_AMBIENT_TEMPERATURE_ABOVE: s += "Fans ON when\r\n\r\n(PRIMARY - AMBIENT)   >   " + fanPrimaryMinusAmbientTemperatureAboveCelcius.ToString("0.0") + " C"; break;
+                case (int)enumFansState.PrimaryAbove: s += "Fans ON when\r\n\r\nPRIMARY   >   " + fanPrimaryTemperatureAboveCelcius.ToString("0.0") + " C"; break;
+                case (int)enumFansState.PrimaryMinusAmbient: s += "Fans ON when\r\n\r\n(PRIMARY - AMBIENT)   >   " + fanPrimaryMinusAmbientTemperatureAboveCelcius.ToString("0.0") + " C"; break;
             }
 
             labelFansConfig.Text = s;
