@@ -136,17 +136,21 @@ namespace CALNONO
                         ConfigFile.WriteLine("EFA,BacklashEncoder_1," + Config.EFA.BacklashEncoder[1].ToStringInvariant());
                         ConfigFile.WriteLine("EFA,SlowGotoRangeEncoder_0," + Config.EFA.SlowGotoRangeEncoder[0].ToStringInvariant());
                         ConfigFile.WriteLine("EFA,SlowGotoRangeEncoder_1," + Config.EFA.SlowGotoRangeEncoder[1].ToStringInvariant());
+                        ConfigFile.WriteLine("EFA,HomeEncoder_0," + Config.EFA.HomeEncoder[0].ToStringInvariant());
+                        ConfigFile.WriteLine("EFA,HomeEncoder_1," + Config.EFA.HomeEncoder[1].ToStringInvariant());
 
                         // The focuser, autofocus, fan and rotator settings are written inside the
                         // EFA block, so they are saved only while the EFA controller is enabled.
                         ConfigFile.WriteLine("Focuser,HardwareID," + Config.Focuser.HardwareID.ToString());
                         ConfigFile.WriteLine("Focuser,ReversePositiveDirection," + Config.Focuser.ReversePositiveDirection.ToString());
                         ConfigFile.WriteLine("Focuser,EncoderCountsPerUnit," + Config.Focuser.EncoderCountsPerUnit.ToStringInvariant());
+                        ConfigFile.WriteLine("Focuser,Offset," + Config.Focuser.Offset.ToStringInvariant());
 
                         ConfigFile.WriteLine("Scripts_AutoFocus,Bin," + Config.Scripts.AutoFocus.Bin.ToString());
                         ConfigFile.WriteLine("Scripts_AutoFocus,Exposure_Second," + Config.Scripts.AutoFocus.Exposure_Second.ToStringInvariant("0.00"));
                         ConfigFile.WriteLine("Scripts_AutoFocus,SaveAllFiles," + Config.Scripts.AutoFocus.SaveAllFiles.ToString());
                         ConfigFile.WriteLine("Scripts_AutoFocus,Steps," + Config.Scripts.AutoFocus.Steps.ToString());
+                        ConfigFile.WriteLine("Scripts_AutoFocus,RepeatCount," + Config.Scripts.AutoFocus.RepeatCount.ToString());
                         ConfigFile.WriteLine("Scripts_AutoFocus,StepSize_Micron," + Config.Scripts.AutoFocus.StepSize_Micron.ToStringInvariant());
                         ConfigFile.WriteLine("Scripts_AutoFocus,SubframeCentral_QuarterPixels," + Config.Scripts.AutoFocus.SubframeCentral_QuarterPixels.ToString());
                         ConfigFile.WriteLine("Scripts_AutoFocus,FolderString," + Config.Scripts.AutoFocus.FolderString);
@@ -224,10 +228,10 @@ namespace CALNONO
                     ConfigFile.WriteLine("Location,DST_Source," + Config.Location.DST_Source.ToString());
                     ConfigFile.WriteLine("Location,TimeZone," + Config.Location.Timezone.ToStringInvariant());
 
-                    ConfigFile.WriteLine("Scripts_PlateSolve,Bin," + Config.Scripts.PlateSolve.Bin.ToString());
-                    ConfigFile.WriteLine("Scripts_PlateSolve,ExposureTime," + Config.Scripts.PlateSolve.ExposureTime.ToStringInvariant("0.0"));
-                    ConfigFile.WriteLine("Scripts,PlateSolve,PlateScaleX," + Config.Scripts.PlateSolve.PlateScaleX.ToStringInvariant());
-                    ConfigFile.WriteLine("Scripts,PlateSolve,PlateScaleY," + Config.Scripts.PlateSolve.PlateScaleY.ToStringInvariant());
+                    ConfigFile.WriteLine("PlateSolve,Bin," + Config.Scripts.PlateSolve.Bin.ToString());
+                    ConfigFile.WriteLine("PlateSolve,ExposureTime," + Config.Scripts.PlateSolve.ExposureTime.ToStringInvariant("0.0"));
+                    ConfigFile.WriteLine("PlateSolve,PlateScaleX," + Config.Scripts.PlateSolve.PlateScaleX.ToStringInvariant());
+                    ConfigFile.WriteLine("PlateSolve,PlateScaleY," + Config.Scripts.PlateSolve.PlateScaleY.ToStringInvariant());
 
                     ConfigFile.WriteLine("Server,Port," + Config.Server.Port.ToString());
                     ConfigFile.WriteLine("Server,State," + Config.Server.State.ToString());
@@ -282,9 +286,6 @@ namespace CALNONO
                 // of its own, as a folder path may contain them. Blank lines and lines with fewer
                 // than two commas are skipped without any message.
                 string[] parts = line.Split(new char[] { ',' }, 3);
-                // Lines such as "Scripts,PlateSolve,PlateScaleX,30" split into first "Scripts",
-                // second "PlateSolve" and value "PlateScaleX,30". They then go to HandleConfigLine
-                // in that form.
                 if (parts.Length == 3)
                 {
                     string first = parts[0].Trim();
@@ -317,13 +318,13 @@ namespace CALNONO
             {
                 switch (secondString)
                 {
-                    case "Longitude": Config.Location.LongitudeDegree = thirdString.ParseDoubleStrict(); break;                    
-                    case "Latitude": Config.Location.LatitudeDegree = thirdString.ParseDoubleStrict(); break;
+                    case "LongitudeDegree": Config.Location.LongitudeDegree = thirdString.ParseDoubleStrict(); break;                    
+                    case "LatitudeDegree": Config.Location.LatitudeDegree = thirdString.ParseDoubleStrict(); break;
                     case "ElevationMeters": Config.Location.ElevationMeters = thirdString.ParseDoubleStrict(); break;
                     // Convert.ToInt16 rejects values outside -32768..32767 and values with a
                     // decimal point. Either case throws and ends the read.
                     case "DST_Source": Config.Location.DST_Source = Convert.ToInt16(thirdString) ; break;
-                    case "Timezone": Config.Location.Timezone = thirdString.ParseDoubleStrict(); break;
+                    case "TimeZone": Config.Location.Timezone = thirdString.ParseDoubleStrict(); break;
                 }
             }
             else if (firstString == "PlateSolve")
@@ -378,6 +379,8 @@ namespace CALNONO
                     case "BacklashEncoder_1": Config.EFA.BacklashEncoder[1] = thirdString.ParseDoubleStrict(); break;
                     case "SlowGotoRangeEncoder_0": Config.EFA.SlowGotoRangeEncoder[0] = thirdString.ParseDoubleStrict(); break;
                     case "SlowGotoRangeEncoder_1": Config.EFA.SlowGotoRangeEncoder[1] = thirdString.ParseDoubleStrict(); break;
+                    case "HomeEncoder_0": Config.EFA.HomeEncoder[0] = thirdString.ParseDoubleStrict(); break;
+                    case "HomeEncoder_1": Config.EFA.HomeEncoder[1] = thirdString.ParseDoubleStrict(); break;
                 }
             }
             else if (firstString == "Focuser")
@@ -387,6 +390,7 @@ namespace CALNONO
                     case "HardwareID": Config.Focuser.HardwareID = Convert.ToInt16(thirdString); break;
                     case "ReversePositiveDirection": Config.Focuser.ReversePositiveDirection = Convert.ToBoolean(thirdString); break;
                     case "EncoderCountsPerUnit": Config.Focuser.EncoderCountsPerUnit = thirdString.ParseDoubleStrict(); break;
+                    case "Offset": Config.Focuser.Offset = thirdString.ParseDoubleStrict(); break;
                 }
             }
             else if (firstString == "Scripts_AutoFocus")
@@ -397,7 +401,8 @@ namespace CALNONO
                     case "Exposure_Second": Config.Scripts.AutoFocus.Exposure_Second = thirdString.ParseDoubleStrict(); break;
                     case "SaveAllFiles": Config.Scripts.AutoFocus.SaveAllFiles = Convert.ToBoolean(thirdString); break;
                     case "Steps": Config.Scripts.AutoFocus.Steps = Convert.ToInt16(thirdString); break;
-                    case "StepSize_Micron": Config.Scripts.AutoFocus.StepSize_Micron = Convert.ToInt16(thirdString); break;
+                    case "RepeatCount": Config.Scripts.AutoFocus.RepeatCount = Convert.ToInt16(thirdString); break;
+                    case "StepSize_Micron": Config.Scripts.AutoFocus.StepSize_Micron = thirdString.ParseDoubleStrict(); break;
                     case "SubframeCentral_QuarterPixels": Config.Scripts.AutoFocus.SubframeCentral_QuarterPixels = Convert.ToBoolean(thirdString); break;
                     case "FolderString": Config.Scripts.AutoFocus.FolderString = thirdString; break;
                     case "ChangeFilterBeforeImage": Config.Scripts.AutoFocus.ChangeFilterBeforeImage = Convert.ToBoolean(thirdString); break;
@@ -528,7 +533,7 @@ namespace CALNONO
                     case "DerotateUsePwi4Direct": Config.TelescopeSystem.DerotateUsePwi4Direct = Convert.ToBoolean(thirdString); break;
                     case "MaintainPositionAngleWhileSlewing": Config.TelescopeSystem.MaintainPositionAngleWhileSlewing = Convert.ToBoolean(thirdString); break;
                     case "OffsetPaBy180ForNorthernTargets": Config.TelescopeSystem.OffsetPaBy180ForNorthernTargets = Convert.ToBoolean(thirdString); break;
-                    case "ResetTargetPaWhileSlewing": Config.TelescopeSystem.ResetTargetPaWhileSlewing = Convert.ToBoolean(thirdString); break;
+                    case "ResetTargetPaUponSlewing": Config.TelescopeSystem.ResetTargetPaWhileSlewing = Convert.ToBoolean(thirdString); break;
                     case "TargetPaForSlewDegs": Config.TelescopeSystem.TargetPaForSlewDegs = Convert.ToDouble(thirdString); break;
                     case "DerotationCustomAscomDriver": Config.TelescopeSystem.DerotationCustomAscomDriver = thirdString; break;
                     case "DerotationOnByDefault": Config.TelescopeSystem.DerotationOnByDefault = Convert.ToBoolean(thirdString); break;
@@ -1209,10 +1214,6 @@ namespace CALNONO
 
             internal static class AutoFocus
             {
-                /// <summary>
-                /// The value is a double, but it is read with Convert.ToInt16, so a value with a
-                /// decimal part throws while reading.
-                /// </summary>
                 static internal double StepSize_Micron = 500.0;
                 static internal int Steps = 5;
                 static internal double Exposure_Second = 10;
