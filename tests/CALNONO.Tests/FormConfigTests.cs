@@ -1,0 +1,51 @@
+// The settings dialog as the user runs it: Config.ShowConfigDialog opens FormConfig on a page,
+// the test changes a box and presses SAVE, and the value reaches Config and Config.txt. Needs a
+// display (Xvfb) and HOME at a temporary folder.
+using System.Linq;
+using System.Windows.Forms;
+using Xunit;
+
+namespace CALNONO.Tests
+{
+    [Collection("Config")]
+    public class FormConfigTests
+    {
+        static T Find<T>(Form form, string name) where T : Control => (T)form.Controls.Find(name, true).Single();
+
+        [Fact]
+        public void SaveStoresTheChangedValueAndKeepsTheOthers()
+        {
+            Config.TelescopeSystem.EnabledControllers.EFA = true;
+            Config.Scripts.AutoFocus.Steps = 7;
+            Config.Location.LongitudeDegree = 12.5;
+            string page = null, shown = null;
+            var timer = new Timer { Interval = 200 };
+            timer.Tick += delegate
+            {
+                var form = Application.OpenForms.OfType<FormConfig>().FirstOrDefault(f => f.Visible);
+                if (form == null) return;
+                timer.Stop();
+                try
+                {
+                    page = Find<TabControl>(form, "tabControl").SelectedTab.Text;
+                    var steps = Find<TextBox>(form, "textBoxAutoFocusSteps");
+                    shown = steps.Text;
+                    steps.Text = "9";
+                    Find<Button>(form, "buttonSave").PerformClick();
+                }
+                finally { if (form.DialogResult == DialogResult.None) form.Close(); }
+            };
+            timer.Start();
+            Config.ShowConfigDialog(203);
+            timer.Dispose();
+
+            Assert.Equal("Auto Focus", page);
+            Assert.Equal("7", shown);
+            Assert.Equal(9, Config.Scripts.AutoFocus.Steps);
+            Assert.Equal(12.5, Config.Location.LongitudeDegree);
+            Config.Scripts.AutoFocus.Steps = 5;
+            Assert.True(Config.ReadFile());
+            Assert.Equal(9, Config.Scripts.AutoFocus.Steps);
+        }
+    }
+}
