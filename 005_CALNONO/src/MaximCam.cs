@@ -315,7 +315,7 @@ namespace CALNONO
                         short startX = (short)(Request.Maxim.FlagImageStartX * Camera.CameraXSize / Camera.BinX);
                         short startY = (short)(Request.Maxim.FlagImageStartY * Camera.CameraYSize / Camera.BinY);
                         short width = (short)(Request.Maxim.FlagImageWidth * Camera.CameraXSize / Camera.BinX);
-                        short height = (short)(Request.Maxim.FlagImageWidth * Camera.CameraYSize / Camera.BinY);
+                        short height = (short)(Request.Maxim.FlagImageHeight * Camera.CameraYSize / Camera.BinY);
 
                         MaximLog("Set StartX = " + startX);
                         Camera.StartX = startX;
