@@ -45,6 +45,12 @@ namespace CALNONO
                 set { _serverTimeoutMilliseconds = value; }
             }
 
+            /// <summary>
+            /// Sent with the start and log requests: the server keeps the autofocus log lines
+            /// for the client that started the run and hands them out only by this id.
+            /// </summary>
+            private readonly string _clientId = Guid.NewGuid().ToString("N");
+
             private Queue<string> _logMessages = new Queue<string>();
             private object _syncLock = new object();
 
@@ -98,7 +104,7 @@ namespace CALNONO
 
             public void StartAutofocus()
             {
-                this.CheckValidStatusResponse(this.HttpGet("?cmd=startautofocus"));
+                this.CheckValidStatusResponse(this.HttpGet("?cmd=startautofocus&clientId=" + _clientId));
             }
             public void StopAutofocus()
             {
@@ -197,7 +203,7 @@ namespace CALNONO
             {
                 try
                 {
-                    string logMsgsXml = this.HttpGet("autofocuslog");
+                    string logMsgsXml = this.HttpGet("autofocuslog?clientId=" + _clientId);
                     // Each non-blank line becomes one queue entry. A trailing '\r' is removed so
                     // that CRLF and LF responses give the same text.
                     string[] logMsgs = logMsgsXml.Split('\n');
