@@ -589,7 +589,7 @@ Public Class ACT
             LTRiseRad = LTRad + Elevation * 2 * PI
 
             If LTRiseRad > 2 * PI Then LTRiseRad = LTRiseRad - 2 * PI
-            HourAngleSet = RARad2000 + DHourAngle
+            HourAngleSet = RARadApp + DHourAngle
             Elevation = (HourAngleSet - LSTRad) / 6.300388668550643
             If Elevation < 0 Then Elevation = Elevation + 1
             LTSetRad = LTRad + Elevation * 2 * PI
@@ -597,7 +597,7 @@ Public Class ACT
             If LTSetRad > 2 * PI Then LTSetRad = LTSetRad - 2 * PI
         End If
         'Compute local time of object passing through local meridian
-        HourAngleTransit = RARad2000
+        HourAngleTransit = RARadApp
         Elevation = (HourAngleTransit - LSTRad) / 6.300388668550643
         If Elevation < 0 Then Elevation = Elevation + 1
         LTTransitRad = LTRad + Elevation * 2 * PI

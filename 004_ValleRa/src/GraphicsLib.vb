@@ -697,6 +697,7 @@ Skipper:
             My -= 1
         End While
         Mmin = My + 1
+        If Not SearchDone Then Mmin -= 1
         SearchDone = False
         My = j + 1
         While SearchDone = False And My <= JU
@@ -713,9 +714,10 @@ Skipper:
             My += 1
         End While
         Mmax = My - 1
+        If Not SearchDone Then Mmax += 1
 
-        ' Only rows Mmin+1 to Mmax-1 are tried in the neighbour column; for a run over rows 10..20
-        ' that is rows 11..19.
+        ' Mmin and Mmax are the rows just outside the run, so rows Mmin+1 to Mmax-1 in the
+        ' neighbour column cover the whole run.
         If i > IL Then
             For my = Mmin + 1 To Mmax - 1
                 If Region(i - 1, My) <> 0 Then GoTo Cont1

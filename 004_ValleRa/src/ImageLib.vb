@@ -351,6 +351,7 @@ Public Class ImageLib
                     k -= 1
                 End While
                 yk1 = k + 1
+                If Keep Then yk1 -= 1
                 'Step up j until edge of Region is found
                 k = j + 1
                 Keep = True
@@ -364,11 +365,11 @@ Public Class ImageLib
                     k += 1
                 End While
                 yk2 = k - 1
+                If Keep Then yk2 += 1
                 'go to next row if it is within the Width
                 If i > 0 Then
-                    ' yk1 and yk2 are the lowest and highest marked rows of the run. Neighbour
-                    ' columns are probed only from yk1 + 1 to yk2 - 1, so a run of one or two
-                    ' pixels probes nothing.
+                    ' yk1 and yk2 are the rows just outside the run, so the neighbour columns are
+                    ' probed from yk1 + 1 to yk2 - 1, along the whole run.
                     For k = yk1 + 1 To yk2 - 1
 
                         If A(i - 1, CInt(k)) > Threshold Then
@@ -983,8 +984,8 @@ Public Class ImageLib
     ''' <summary>
     ''' A card with "=" is split at its first "="; a card without one uses fixed columns, with the
     ''' keyword in 1 to 8 and the value from 10. Everything from the first "/" in the value on is
-    ''' dropped. Quote marks around string values are kept, so OBJECT = 'M42' gives ParmStr 'M42'
-    ''' with the quotes.
+    ''' dropped, except inside a quoted string value, which is returned without its quotes, so
+    ''' OBJECT = 'M42' gives ParmStr M42.
     ''' </summary>
     Private Shared Function GetKeyWord(ByRef S As String, ByRef ParmStr As String) As String
         ' Enter with string, takes first 8 characters and returns key word
@@ -1003,6 +1004,7 @@ Public Class ImageLib
             ParmStr = Trim(StringLib.Extract(S, 10, 80))
         End If
 
+        If Left(ParmStr, 1) = "'" Then ParmStr = Trim(Split(ParmStr, "'")(1)) : Return KeyWord
         I = InStr(ParmStr, "/")
         If I > 0 Then
             ParmStr = Trim(StringLib.Extract(ParmStr, 1, I - 1)) 'Trim 03FEB2016
@@ -1843,7 +1845,7 @@ Public Class ImageLib
                 V(7) = Im0.Data(I - 1, J + 1)
                 V(8) = Im0.Data(I + 1, J + 1)
 
-                MathLib.Sort(V, 8)
+                MathLib.Sort(V, 9)
 
                 ' V(4) is taken as the middle of the nine values after sorting. The border stays
                 ' 0, as in Median5.
@@ -2297,9 +2299,8 @@ Public Class ImageLib
         End If
 
         'length of the string is twice the width and height of the image plus the amount of garbage bytes needed
-        'and a 0 to terminate the array
 
-        ReDim BArray(2 * Im.N1 * Im.N2 + NV)
+        ReDim BArray(2 * Im.N1 * Im.N2 + NV - 1)
 
         K = 0
         ' Pixels go out with ix varying fastest. This is the NAXIS1-first order that ReadFITS

@@ -136,7 +136,7 @@ Public Class MathLib
         '--------------------------------------------------------------------------
         R = CInt(Val Mod 256)
         G = Math.Round((Val - R) / 256 Mod 256)
-        B = Math.Round(Val / 65536)
+        B = (Val \ 65536) Mod 256
     End Sub
 
     Public Shared Function MakeColor(ByVal Col As Integer) As System.Drawing.Color
@@ -241,7 +241,7 @@ Public Class MathLib
 
 #Region " Coordinate systems "
 
-    Public Shared Sub RotAboutY(ByVal P As Vect3, ByVal Alfa As Double)
+    Public Shared Sub RotAboutY(ByRef P As Vect3, ByVal Alfa As Double)
         '------------------------------------------------------------------------
         'Rotate P about Y axis by angle Alfa
         '------------------------------------------------------------------------
@@ -253,7 +253,7 @@ Public Class MathLib
     End Sub
 
 
-    Public Shared Sub RotAboutX(ByVal P As Vect3, ByVal Alfa As Double)
+    Public Shared Sub RotAboutX(ByRef P As Vect3, ByVal Alfa As Double)
         '------------------------------------------------------------------------
         'Rotate P about x axis by angle Alfa
         '------------------------------------------------------------------------
@@ -264,7 +264,7 @@ Public Class MathLib
         P.Z = -Y * Math.Sin(Alfa) + P.Z * Math.Cos(Alfa)
     End Sub
 
-    Public Shared Sub RotAboutZ(ByVal P As Vect3, ByVal Alfa As Double)
+    Public Shared Sub RotAboutZ(ByRef P As Vect3, ByVal Alfa As Double)
         '------------------------------------------------------------------------
         'Rotate P about z axis by angle Alfa
         '------------------------------------------------------------------------
@@ -1810,7 +1810,7 @@ Public Class MathLib
 #Region " Median Filter "
 
     ''' <summary>
-    ''' Works on a copy of A(0..N), so the caller's array keeps its order.
+    ''' Works on a copy of A(0..N−1), so the caller's array keeps its order.
     ''' </summary>
     Public Shared Function Median(ByRef A() As Double, ByVal N As Integer) As Double
         '-------------------------------------------------------------------------------
@@ -1819,7 +1819,7 @@ Public Class MathLib
         Dim I As Integer
         Dim MinN(N) As Double
 
-        For I = 0 To N
+        For I = 0 To N - 1
             MinN(I) = A(I)
         Next I
         If N < 2 Then Return MinN(0)
@@ -1837,7 +1837,7 @@ Public Class MathLib
         '----------------------------------------------------------------------
         Dim Gap As Long, I As Long, J As Long, Swp As Double
 
-        Gap = (N - 1) \ 2
+        Gap = N \ 2
         While Gap
             '   Find item below item(I) at I+gap distance
             I = Gap

@@ -734,7 +734,7 @@ Public Class UCAC4
         ' k counts every matching record, including those ReadUC4SubCat could not store, so the
         ' loop is capped at the last index of the 250001-slot buffer.
         For j = 0 To System.Math.Min(k - 1, 250000)
-            If NumCat <= Cat.Length Then
+            If NumCat < Cat.Length Then
                 Cat(NumCat) = UC4(j)
                 Mas = UC4(j).RAmAS
                 RARadT = MathLib.MasToRad(Mas)

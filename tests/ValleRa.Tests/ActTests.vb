@@ -1,0 +1,50 @@
+Public Class ActTests
+    ' Published example: theta Persei, J2000 place (proper motion applied) precessed to JD 2462088.69
+    ' gives the mean place 2h46m11.331s +49d20m54.54s; its apparent place is 2h46m14.390s +49d21m07.45s.
+    Const JD As Double = 2462088.69
+
+    <Fact>
+    Public Sub PrecessionAndApparentPlaceOfAPublishedExample()
+        Dim RA, Dec, RAApp, DecApp, RA0, Dec0 As Double
+        ACT.Precess(2451545.0, JD, Hms(2, 44, 12.975), Dms(49, 13, 39.9), RA, Dec)
+        Near(Hms(2, 46, 11.331), RA, 0.05)
+        Near(Dms(49, 20, 54.54), Dec, 0.05)
+        ACT.MeanToApparent(JD, RA, Dec, RAApp, DecApp)
+        Near(Hms(2, 46, 14.39), RAApp, 1.5)
+        Near(Dms(49, 21, 7.45), DecApp, 1.5)
+        ACT.FromJDToJ2000(JD, RAApp, DecApp, RA0, Dec0)
+        Near(Hms(2, 44, 12.975), RA0, 0.05)
+        Near(Dms(49, 13, 39.9), Dec0, 0.05)
+    End Sub
+
+    ' On the meridian (LST = apparent RA) at latitude 45 a star stands at 45 + Dec degrees due south;
+    ' refraction at 45 degrees (10 C, 1010 mB) lifts it by about one arcminute.
+    <Fact>
+    Public Sub J2000ToAltAzWithRefractionAndBack()
+        Dim RAApp, DecApp, Alt, Az, AltR, AzR, RA, Dec As Double
+        ACT.FromJ2000ToJD(JD, 1.0, 0.0, RAApp, DecApp)
+        ACT.J2000toAltAz(1.0, 0.0, RAApp, JD, Alt, Az, 45)
+        Assert.Equal(45 + MathLib.RadToDeg(DecApp), Alt, 6)
+        Assert.Equal(180.0, Az, 6)
+        ACT.J2000toAltAz(1.0, 0.0, RAApp, JD, AltR, AzR, 45, True, 10, 1010)
+        Assert.InRange((AltR - Alt) * 60, 0.95, 1.05)
+        ACT.AltAztoJ2000(AltR, AzR, RAApp, JD, RA, Dec, 45, True, 10, 1010)
+        Near(1.0, RA, 0.1)
+        Near(0.0, Dec, 0.1)
+    End Sub
+
+    ' At the rise and set times the star is on the horizon, at the transit time on the meridian.
+    <Fact>
+    Public Sub RiseSetTransitMeetTheHorizonAndMeridian()
+        Dim Circumpolar As Boolean
+        Dim Rise, SetT, Transit, Alt, Az As Double
+        ACT.RiseSetTransit(3.0, 0.3, JD, 0.5, 45, 0, Circumpolar, Rise, SetT, Transit)
+        Assert.False(Circumpolar)
+        ACT.J2000toAltAz(3.0, 0.3, 0.5 + Rise * 1.00273790935, JD, Alt, Az, 45)
+        Assert.InRange(Alt, -0.01, 0.01)
+        ACT.J2000toAltAz(3.0, 0.3, 0.5 + SetT * 1.00273790935, JD, Alt, Az, 45)
+        Assert.InRange(Alt, -0.01, 0.01)
+        ACT.J2000toAltAz(3.0, 0.3, 0.5 + Transit * 1.00273790935, JD, Alt, Az, 45)
+        Assert.InRange(Az, 179.99, 180.01)
+    End Sub
+End Class

@@ -1,0 +1,35 @@
+Public Class DrawingTests
+    ' A horizontal data line at y = 0.5 is drawn in its colour where the plot scale puts it.
+    <Fact>
+    Public Sub PlotDrawsADataLineOnAPictureBox()
+        Using Pic As New PictureBox With {.Width = 300, .Height = 200}
+            Dim P As New PlotLib(Pic)
+            P.AddGraph({0.0, 1.0}, {0.5, 0.5}, 2, Color.Red)
+            P.SetPlotArea(0, 0, 1, 1)
+            P.DrawPlot(Pic)
+            Assert.Equal(0.3, P.ScalePixelsToX(P.ScaleXtoPixels(0.3)), 9)
+            Dim Px As Color = CType(Pic.Image, Bitmap).GetPixel(CInt(P.ScaleXtoPixels(0.5)), CInt(Round(P.ScaleYtoPixels(0.5))))
+            Assert.Equal(Color.Red.ToArgb(), Px.ToArgb())
+        End Using
+    End Sub
+
+    ' Colours are packed red, green, blue from the low byte. A wall in column 5 open at row 0 does
+    ' not stop the flood fill, which reaches the right part through the gap.
+    <Fact>
+    Public Sub RasterLineColourAndFloodFill()
+        Assert.Equal(Color.White.ToArgb(), MathLib.MakeColor(&HFFFFFF).ToArgb())
+        Using Pic As New PictureBox With {.Width = 60, .Height = 40}
+            Dim G As New GraphicsLib(Pic)
+            Dim R, Gr, B As Byte
+            G.SetGraphRegion(0, 0, 59, 39)
+            G.DrawBaseLine(5, 1, 5, 39, &HFF00, True)
+            G.GetBasePixel(5, 10, R, Gr, B)
+            Assert.Equal({0, 255, 0}, {CInt(R), CInt(Gr), CInt(B)})
+            G.SetFloodFillColor(1.0, &HFF)
+            G.FloodFill(2, 10)
+            G.LoadBaseImage()
+            Assert.Equal(Color.Red.ToArgb(), G.GetPix(20, 20).ToArgb())
+            Assert.Equal(Color.Red.ToArgb(), G.GetPix(2, 10).ToArgb())
+        End Using
+    End Sub
+End Class
