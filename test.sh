@@ -1,5 +1,6 @@
 #!/bin/bash
 # Builds everything (all parts, stand-ins and tests) and runs every test assembly under Mono.
+# The tests run with HOME at a new temporary folder (the program writes under $HOME).
 # Ends with one line "N passed, N failed" that adds up all test assemblies; exits non-zero on a
 # build failure or a failed test. Needs a display for the Windows Forms tests (xvfb-run -a ./test.sh).
 set -o pipefail
@@ -10,7 +11,7 @@ export LD_PRELOAD="$PWD/bin/libttyshim.so"  # the modem lines of serial ports fo
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
 passed=0; failed=0; status=0
 for dll in $(ls tests/*/bin/Debug/net48/*.Tests.dll 2>/dev/null); do
-    out=$(cd "$(dirname "$dll")" && timeout 1200 mono "$runner" "$(basename "$dll")" -noshadow -parallel none -appdomains denied 2>&1)
+    out=$(cd "$(dirname "$dll")" && HOME="$(mktemp -d)" timeout 1200 mono "$runner" "$(basename "$dll")" -noshadow -parallel none -appdomains denied 2>&1)
     rc=$?
     echo "$out"
     line=$(echo "$out" | grep -E "Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+, Skipped: [0-9]+" | tail -1)

@@ -44,7 +44,9 @@ namespace CALNONO
             Controls.Add(menu);
             MainMenuStrip = menu;
             Text = "CALNONO";
-            ClientSize = new Size(focuser.Width + 520, Math.Max(focuser.Height, 420) + menu.Height);
+            int focuserHeight = focuser.Height;
+            foreach (Control c in focuser.Controls) focuserHeight = Math.Max(focuserHeight, c.Bottom);
+            ClientSize = new Size(focuser.Width + 520, focuserHeight + menu.Height);
 
             timerService = new Timer();
             timerService.Interval = Math.Max(1, (int)(Config.Server.ServicePeriod_Seconds * 1000));
