@@ -1,5 +1,5 @@
-using System;
-using TalviRen.Net;
+using System.IO;
+using System.Net;
 
 namespace TalviRen.SDK {
     /// <summary>
@@ -24,8 +24,19 @@ namespace TalviRen.SDK {
             return new Pwi4Status(Request(pathAndQuery));
         }
 
+        /// <summary>
+        /// The response is closed before returning: the framework allows only two open connections
+        /// to one host, so a response left open would stall the third request until it times out.
+        /// </summary>
         private string Request(string pathAndQuery) {
-            return WebUtils.HttpGetString("http://" + Host + ":" + Port + pathAndQuery, ServerTimeoutMsec);
+            var req = (HttpWebRequest)WebRequest.Create("http://" + Host + ":" + Port + pathAndQuery);
+            req.Timeout = ServerTimeoutMsec;
+            req.ReadWriteTimeout = ServerTimeoutMsec;
+            req.KeepAlive = false;
+            using (WebResponse resp = req.GetResponse())
+            using (var reader = new StreamReader(resp.GetResponseStream())) {
+                return reader.ReadToEnd();
+            }
         }
     }
 }
