@@ -1,7 +1,6 @@
 using ASCOM;
 using ASCOM.DeviceInterface;
 using ASCOM.Utilities;
-using ASCOM.Utilities.Exceptions;
 using System;
 using System.Collections;
 using System.Diagnostics;
