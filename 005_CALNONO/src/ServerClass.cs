@@ -61,7 +61,6 @@ namespace CALNONO
 
         public void startStopTheServer()
         {
-            if (Config.Server.State != 0) {
                 if (tcpListener != null) {
                     try {
                         tcpListener.Stop();
@@ -86,7 +85,6 @@ namespace CALNONO
                     }
                 else
                     IsEnabled = false;
-                }
         }
 
 
@@ -124,6 +122,7 @@ namespace CALNONO
                 stream.Write(errorText);
                 stream.Flush();
                 stream.Close();
+                socket.Close();
             }
 
             void OnReadComplete(IAsyncResult ar)
@@ -275,7 +274,7 @@ namespace CALNONO
                                             {
                                             string tempString = "increment=";
                                             string numString = s.Substring(s.IndexOf(tempString) + tempString.Length);
-                                            numString = numString.Substring(0, numString.IndexOf("&"));
+                                            numString = numString.Split('&')[0].Trim();
                                             double delta = Convert.ToDouble(numString);
                                             if (Config.TelescopeSystem.SitechAltAzDeRotateVisible)
                                             {
@@ -290,7 +289,7 @@ namespace CALNONO
                                             {
                                             string tempString = "position=";
                                             string numString = s.Substring(s.IndexOf(tempString) + tempString.Length);
-                                            numString = numString.Substring(0, numString.IndexOf("&"));
+                                            numString = numString.Split('&')[0].Trim();
                                             double delta = Convert.ToDouble(numString);
                                             Request.Rotator.NewTarget(delta);
                                             }
@@ -315,7 +314,7 @@ namespace CALNONO
                                         {
                                         string tempString = "incrementra=";
                                         string numString = s.Substring(s.IndexOf(tempString) + tempString.Length);
-                                        numString = numString.Substring(0, numString.IndexOf("&"));
+                                        numString = numString.Split('&')[0].Trim();
                                         double val = Convert.ToDouble(numString);
                                         Request.Mount.RaDecIncrementArcsecond(true, val);
                                         }
@@ -323,7 +322,7 @@ namespace CALNONO
                                         {
                                         string tempString = "incrementdec=";
                                         string numString = s.Substring(s.IndexOf(tempString) + tempString.Length);
-                                        numString = numString.Substring(0, numString.IndexOf("&")); 
+                                        numString = numString.Split('&')[0].Trim(); 
                                         double val = Convert.ToDouble(numString);
                                         Request.Mount.RaDecIncrementArcsecond(false, val); 
                                         }
@@ -331,19 +330,19 @@ namespace CALNONO
                                         {
                                         string raTempString = "ra=";
                                         string raString = s.Substring(s.IndexOf(raTempString) + raTempString.Length);
-                                        raString = raString.Substring(0, raString.IndexOf("&"));
+                                        raString = raString.Split('&')[0].Trim();
                                         double val = utilDisplayNum.ConvertHMS2Rad(raString.Replace("%20", " "));
 
                                         string decTempString = "dec=";
                                         string decString = s.Substring(s.IndexOf(decTempString) + decTempString.Length);
-                                        decString = decString.Substring(0, decString.IndexOf("&"));
+                                        decString = decString.Split('&')[0].Trim();
                                         double val2 = utilDisplayNum.ConvertDMS2Rad(decString.Replace("%20", " "));
                                         string tempString = "tsign=";
                                         short tsign = 0;
                                         if (s.Contains(tempString))
                                             {
                                             decString = s.Substring(s.IndexOf(tempString) + tempString.Length);
-                                            decString = decString.Substring(0, decString.IndexOf("&"));
+                                            decString = decString.Split('&')[0].Trim();
                                             tsign = Int16.Parse(decString);
                                             }
                                         tempString = "j2000=";
@@ -351,7 +350,7 @@ namespace CALNONO
                                         if (s.Contains(tempString))
                                             {
                                             decString = s.Substring(s.IndexOf(tempString) + tempString.Length);
-                                            decString = decString.Substring(0, decString.IndexOf("&"));
+                                            decString = decString.Split('&')[0].Trim();
                                             j2000 = Boolean.Parse(decString);
                                             }
                                         Log.WriteString("Server request Target");
@@ -361,19 +360,19 @@ namespace CALNONO
                                         {
                                         string raTempString = "ra2000=";
                                         string raString = s.Substring(s.IndexOf(raTempString) + raTempString.Length);
-                                        raString = raString.Substring(0, raString.IndexOf("&"));
+                                        raString = raString.Split('&')[0].Trim();
                                         double val = utilDisplayNum.ConvertHMS2Rad(raString.Replace("%20", " "));
 
                                         string decTempString = "dec2000=";
                                         string decString = s.Substring(s.IndexOf(decTempString) + decTempString.Length);
-                                        decString = decString.Substring(0, decString.IndexOf("&"));
+                                        decString = decString.Split('&')[0].Trim();
                                         double val2 = utilDisplayNum.ConvertDMS2Rad(decString.Replace("%20", " "));
                                         string tempString = "meridian_side="; 
                                         short tsign = 1;
                                         if (s.Contains(tempString))
                                             {
                                             decString = s.Substring(s.IndexOf(tempString) + tempString.Length);
-                                            decString = decString.Substring(0, decString.IndexOf("&"));
+                                            decString = decString.Split('&')[0].Trim();
                                             if (decString == "east") tsign = 1;
                                                 else if (decString == "west") tsign = -1;
                                                 else tsign = 0;
