@@ -83,6 +83,7 @@ namespace CALNONO
         {
             Status.SitechDriver.IsConnected = false;
             if (Config.SitechDriver.IsSimulator) Log.WriteString("Sitech, Connecting to Simulator");
+            if (serialPort != null) serialPort.Close();
         }
 
         /// <summary>
@@ -328,13 +329,13 @@ namespace CALNONO
                     if (dtGotoACS_Sent < Request.SitechDriver.Flag_LeaveACS_DateTime)
                     {
                         dtGotoACS_Sent = System.DateTime.Now;
-                        GotoACS();
+                        GotoOutOfACS();
                     }
                     else
                     {
                         if ((System.DateTime.Now - dtGotoACS_Sent).TotalSeconds > 0.5)
                         {
-                            Request.SitechDriver.Flag_EnterACS = false;
+                            Request.SitechDriver.Flag_LeaveACS = false;
                         }
                     }
                 }
