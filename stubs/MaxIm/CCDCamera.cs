@@ -7,8 +7,9 @@
 // (http://<MAXIM_STANDIN_SERVER>/?, default 127.0.0.1:55555, the default Config.Server.Port);
 // ImageReady is true once the exposure time has passed. SaveImage writes a 16-bit FITS image of
 // the exposed frame with one star at its centre, a Gaussian whose full width at half maximum in
-// unbinned pixels is 3 + 0.01 * |position - best|, best being MAXIM_STANDIN_BEST_FOCUS_MICRON
-// (default 5000 microns).
+// unbinned pixels is sqrt(3^2 + (0.01 * (position - best))^2), best being
+// MAXIM_STANDIN_BEST_FOCUS_MICRON (default 5000 microns): a 3 px seeing disc at focus, growing by
+// 1 px per 100 microns of defocus.
 using System;
 using System.Globalization;
 using System.IO;
@@ -70,7 +71,8 @@ namespace MaxIm
                 throw new InvalidOperationException("No image to save");
             string best = Environment.GetEnvironmentVariable("MAXIM_STANDIN_BEST_FOCUS_MICRON");
             double bestMicron = string.IsNullOrEmpty(best) ? 5000 : double.Parse(best, CultureInfo.InvariantCulture);
-            double fwhm = (3 + 0.01 * Math.Abs(_focuserMicron - bestMicron)) / _bin;
+            double defocus = 0.01 * (_focuserMicron - bestMicron);
+            double fwhm = Math.Sqrt(9 + defocus * defocus) / _bin;
 
             var header = new StringBuilder();
             Card(header, "SIMPLE", "T");
