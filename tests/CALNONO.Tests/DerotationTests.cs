@@ -19,7 +19,7 @@ namespace CALNONO.Tests
 
         static string FindRepoRoot()
         {
-            var dir = new DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory);
+            var dir = new DirectoryInfo(Path.GetDirectoryName(typeof(DerotationTests).Assembly.Location));
             while (!File.Exists(Path.Combine(dir.FullName, "build.proj")))
                 dir = dir.Parent;
             return dir.FullName;
@@ -88,22 +88,30 @@ namespace CALNONO.Tests
             Status.Rotator.DerotationMountLastError = null;
             Status.EFADriver.PositionEncoder[1] = Config.Rotator.ConvertUnitToEncoder(180);
             var rotator = new DeviceRotatorClass(20, 150);
+            try
+            {
+                Pass(rotator);  // connects the mount
+                var clock = Stopwatch.StartNew();
+                double fieldAngle1 = Pass(rotator);
+                Request.Rotator.SitechAltAzDeRotateActive = true;  // holds the current field angle
+                Thread.Sleep(Math.Max(0, 1000 - (int)clock.ElapsedMilliseconds));
+                double seconds = clock.Elapsed.TotalSeconds;
+                double fieldAngle2 = Pass(rotator);
 
-            Pass(rotator);  // connects the mount
-            var clock = Stopwatch.StartNew();
-            double fieldAngle1 = Pass(rotator);
-            Request.Rotator.SitechAltAzDeRotateActive = true;  // holds the current field angle
-            Thread.Sleep(Math.Max(0, 1000 - (int)clock.ElapsedMilliseconds));
-            double seconds = clock.Elapsed.TotalSeconds;
-            double fieldAngle2 = Pass(rotator);
-
-            Assert.Null(Status.Rotator.DerotationMountLastError);
-            Assert.True(Status.Rotator.IsDerotating);
-            double fieldRate = (fieldAngle2 - fieldAngle1) / seconds;
-            double errorDegs = MathUtil.Rerange(Status.Rotator.TargetFieldAngleDegree - Status.Rotator.EffectiveFieldAngleDegree, -180, 180);
-            double rotatorRate = MathUtil.Rerange(Config.Rotator.ConvertEncoderToUnit(Request.EFADriver.NewRateRequested_EncoderPerSec[1]) - Config.Rotator.ConvertEncoderToUnit(0), -180, 180);
-            Assert.True(Math.Abs(fieldRate) > 0.005, "field rotation too slow to measure: " + fieldRate);
-            Assert.Equal(-fieldRate + errorDegs, rotatorRate, 0.001);
+                Assert.Null(Status.Rotator.DerotationMountLastError);
+                Assert.True(Status.Rotator.IsDerotating);
+                double fieldRate = (fieldAngle2 - fieldAngle1) / seconds;
+                double errorDegs = MathUtil.Rerange(Status.Rotator.TargetFieldAngleDegree - Status.Rotator.EffectiveFieldAngleDegree, -180, 180);
+                double rotatorRate = MathUtil.Rerange(Config.Rotator.ConvertEncoderToUnit(Request.EFADriver.NewRateRequested_EncoderPerSec[1]) - Config.Rotator.ConvertEncoderToUnit(0), -180, 180);
+                Assert.True(Math.Abs(fieldRate) > 0.005, "field rotation too slow to measure: " + fieldRate);
+                Assert.Equal(-fieldRate + errorDegs, rotatorRate, 0.001);
+            }
+            finally
+            {
+                // Static settings: leave no derotation on for the other tests.
+                Config.TelescopeSystem.SitechAltAzDeRotateVisible = false;
+                Request.Rotator.SitechAltAzDeRotateActive = false;
+            }
         }
 
         static double Pass(DeviceRotatorClass rotator)

@@ -40,7 +40,7 @@ namespace CALNONO.Tests
         {
             get
             {
-                var dir = new DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory);
+                var dir = new DirectoryInfo(Path.GetDirectoryName(typeof(SerialStandIn).Assembly.Location));
                 while (dir != null && !File.Exists(Path.Combine(dir.FullName, "build.proj")))
                     dir = dir.Parent;
                 return dir?.FullName ?? throw new DirectoryNotFoundException("repository root");
