@@ -1,6 +1,6 @@
 // The EFA jobs (focuser, rotator, fans, temperatures, homing) through the program's TelescopeClass,
 // with DriverEFA talking over a pseudo-terminal to the EFA stand-in (stubs/EfaDevice; its
-// temperatures are primary 20, ambient 15, secondary 18 C).
+// temperatures are primary 20, ambient 15, secondary 18 C). HOME is a temporary folder (test.sh).
 using System;
 using System.IO;
 using System.Net;
@@ -16,26 +16,30 @@ namespace CALNONO.Tests
     {
         internal readonly SerialStandIn Device;
         internal readonly TelescopeClass Telescope;
-        readonly string home = Path.Combine(Path.GetTempPath(), "efa-tests-" + Guid.NewGuid().ToString("N"));
 
         public EfaFixture()
         {
-            Directory.CreateDirectory(home);
-            Environment.SetEnvironmentVariable("HOME", home);
             Device = new SerialStandIn("stubs/EfaDevice/bin/Debug/net48/EfaDevice.exe");
+            try
+            {
+                var listener = new TcpListener(IPAddress.Loopback, 0);
+                listener.Start();
+                Config.Server.Port = ((IPEndPoint)listener.LocalEndpoint).Port;
+                listener.Stop();
 
-            var listener = new TcpListener(IPAddress.Loopback, 0);
-            listener.Start();
-            Config.Server.Port = ((IPEndPoint)listener.LocalEndpoint).Port;
-            listener.Stop();
-
-            Telescope = new TelescopeClass();
-            Config.EFA.ComPortString = Device.PortName;
-            Config.TelescopeSystem.EnabledControllers.EFA = true;
-            Config.EFA.MaxSpeedEncPerSec[0] = 400000;
-            Config.EFA.MaxSpeedEncPerSec[1] = 1000000;
-            Telescope.ConnectAllAutoConnectDevices();
-            Until(() => Status.EFADriver.IsConnected, 10);
+                Telescope = new TelescopeClass();
+                Config.EFA.ComPortString = Device.PortName;
+                Config.TelescopeSystem.EnabledControllers.EFA = true;
+                Config.EFA.MaxSpeedEncPerSec[0] = 400000;
+                Config.EFA.MaxSpeedEncPerSec[1] = 1000000;
+                Telescope.ConnectAllAutoConnectDevices();
+                Until(() => Status.EFADriver.IsConnected, 10);
+            }
+            catch
+            {
+                Device.Dispose();
+                throw;
+            }
         }
 
         /// <summary>Runs the program's service loop until done, or for the time given.</summary>
@@ -66,10 +70,10 @@ namespace CALNONO.Tests
             Telescope.Driver.DisconnectDriver(150);
             Until(() => !Status.EFADriver.IsConnected, 5);
             Device.Dispose();
-            try { Directory.Delete(home, true); } catch (IOException) { }
         }
     }
 
+    [Collection("Config")]
     public class EfaTests : IClassFixture<EfaFixture>
     {
         readonly EfaFixture _f;
@@ -191,6 +195,7 @@ namespace CALNONO.Tests
         }
     }
 
+    [Collection("Config")]
     public class FocuserConversionTests
     {
         [Fact]

@@ -25,7 +25,13 @@ namespace CALNONO.Tests
             int n = 90;
             while (File.Exists("/dev/ttyUSB" + n)) n++;
             PortName = "/dev/ttyUSB" + n;
-            var psi = new ProcessStartInfo("socat", $"PTY,link={PortName},raw,echo=0 \"EXEC:mono {exe} {arguments}".TrimEnd() + "\"") { UseShellExecute = false };
+            // socat's output is caught, so that it holds open no pipe of the test run's own.
+            var psi = new ProcessStartInfo("socat", $"PTY,link={PortName},raw,echo=0 \"EXEC:mono {exe} {arguments}".TrimEnd() + "\"")
+            {
+                UseShellExecute = false,
+                RedirectStandardOutput = true,
+                RedirectStandardError = true
+            };
             _socat = Process.Start(psi);
             for (int i = 0; i < 100 && !File.Exists(PortName); i++)
                 Thread.Sleep(100);
