@@ -81,6 +81,7 @@ namespace CALNONO.Tests
         public EfaTests(EfaFixture fixture)
         {
             _f = fixture;
+            _f.Telescope.Driver.ConnectDriver(150);
             Assert.True(_f.Until(() => Status.EFADriver.IsConnected, 10), "EFA not connected");
         }
 
@@ -94,11 +95,21 @@ namespace CALNONO.Tests
         }
 
         [Fact]
-        public void ConnectsAtStartUp_DisconnectsAndConnectsOverServer()
+        public void ConnectsAtStartUp_DisconnectsWithFansOffAndConnectsOverServer()
         {
             Assert.Equal("1.0", Status.EFADriver.VersionString);
-            _f.Server("?device=focuser&cmd=disconnect");
-            Assert.True(_f.Until(() => !Status.EFADriver.IsConnected, 5));
+            try
+            {
+                Config.Fans.State = (int)enumFansState.On;
+                Assert.True(_f.Until(() => Status.Fans.IsOn, 5));
+                _f.Server("?device=focuser&cmd=disconnect");
+                Assert.True(_f.Until(() => !Status.EFADriver.IsConnected, 5));
+                Assert.False(Status.EFADriver.FansAreOn);
+            }
+            finally
+            {
+                Config.Fans.State = (int)enumFansState.Off;
+            }
             _f.Server("?device=focuser&cmd=connect");
             Assert.True(_f.Until(() => Status.EFADriver.IsConnected, 10));
         }
