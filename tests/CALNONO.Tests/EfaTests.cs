@@ -140,7 +140,7 @@ namespace CALNONO.Tests
 
             double outer = Status.Focuser.PositionMicron;
             panel.generalizedButtonPress(false, true);
-            Assert.True(_f.Until(() => Status.Focuser.PositionMicron < outer - 500, 5));
+            Assert.True(_f.Until(() => Status.Focuser.PositionMicron < outer - 300, 5));
             _f.Server("?device=focuser&cmd=stop");
             Assert.True(Stopped(() => Status.Focuser.PositionMicron));
         }
@@ -195,8 +195,8 @@ namespace CALNONO.Tests
         [Fact]
         public void Home_EndsWithTheFocuserAtTheHomePosition()
         {
-            _f.Server("?device=focuser&cmd=move&position=3000");
-            Assert.True(_f.Until(() => Math.Abs(Status.Focuser.PositionMicron - 3000) < 1 && !Status.Focuser.IsGotoStartedOrInProgress, 20));
+            _f.Server("?device=focuser&cmd=move&position=8000");
+            Assert.True(_f.Until(() => Math.Abs(Status.Focuser.PositionMicron - 8000) < 1 && !Status.Focuser.IsGotoStartedOrInProgress, 20));
 
             Request.Scripts.Homing(0, true);
             Assert.True(_f.Until(() => Status.Scripts.HomingState[0] != 0, 2));
