@@ -22,7 +22,8 @@ namespace CALNONO.Tests
             string exe = Path.Combine(RepoRoot, standInExe);
             if (!File.Exists(exe))
                 throw new FileNotFoundException("stand-in not built", exe);
-            int n = 90;
+            // A number picked at random keeps stand-ins started at the same time apart.
+            int n = new Random().Next(100, 1000);
             while (File.Exists("/dev/ttyUSB" + n)) n++;
             PortName = "/dev/ttyUSB" + n;
             // socat's output is caught, so that it holds open no pipe of the test run's own.
