@@ -1,0 +1,97 @@
+// The autofocus script through TelescopeClass's service loop, with the EFA controller stand-in
+// (stubs/EfaDevice on a pseudo-terminal), the camera stand-in (stubs/MaxIm, which asks the
+// program's server for the focuser position) and the plate-solve stand-in (bin/PlateSolve2).
+using System;
+using System.IO;
+using System.Net;
+using System.Net.Sockets;
+using System.Threading;
+using Xunit;
+
+namespace CALNONO.Tests
+{
+    [Collection("Config")]
+    public class AutoFocusTests : IDisposable
+    {
+        readonly string _home = Path.Combine(Path.GetTempPath(), "af-" + Guid.NewGuid().ToString("N"));
+        readonly string _oldHome = Environment.GetEnvironmentVariable("HOME");
+        readonly SerialStandIn _efa;
+        readonly TelescopeClass _telescope;
+
+        public AutoFocusTests()
+        {
+            Directory.CreateDirectory(_home);
+            Environment.SetEnvironmentVariable("HOME", _home);
+            var listener = new TcpListener(IPAddress.Loopback, 0);
+            listener.Start();
+            Config.Server.Port = ((IPEndPoint)listener.LocalEndpoint).Port;
+            listener.Stop();
+            _efa = new SerialStandIn("stubs/EfaDevice/bin/Debug/net48/EfaDevice.exe");
+            _telescope = new TelescopeClass();
+            Environment.SetEnvironmentVariable("MAXIM_STANDIN_SERVER", "127.0.0.1:" + Config.Server.Port);
+
+            Config.TelescopeSystem.EnabledControllers.EFA = true;
+            Config.EFA.ComPortString = _efa.PortName;
+            Config.TelescopeSystem.ThePrograms.PlatesolveString = Path.Combine(SerialStandIn.RepoRoot, "bin", "PlateSolve2", "PlateSolve2.exe");
+            Config.Scripts.AutoFocus.FolderString = Path.Combine(_home, "Focus");
+            Config.Scripts.AutoFocus.Steps = 5;
+            Config.Scripts.AutoFocus.StepSize_Micron = 500;
+            Config.Scripts.AutoFocus.Exposure_Second = 0.2;
+            Config.Scripts.AutoFocus.RepeatCount = 1;
+            Request.ConnectDevice(Status.Focuser.ID);
+            Serve(30, () => Status.IsConnectedDevice(Status.Focuser.ID) && Status.Focuser.LastPositionUpdate > DateTime.Now.AddSeconds(-1));
+        }
+
+        void Serve(double seconds, Func<bool> until)
+        {
+            var end = DateTime.Now.AddSeconds(seconds);
+            while (!until() && DateTime.Now < end)
+            {
+                _telescope.Service();
+                Thread.Sleep(20);
+            }
+            Assert.True(until(), "timed out");
+        }
+
+        double RunAutoFocus(double bestFocusFromStartMicron)
+        {
+            double start = Status.Focuser.PositionMicron;
+            Environment.SetEnvironmentVariable("MAXIM_STANDIN_BEST_FOCUS_MICRON", (start + bestFocusFromStartMicron).ToString(System.Globalization.CultureInfo.InvariantCulture));
+            Request.Scripts.AutoFocus(true, false, "tests");
+            Serve(120, () => !Status.Scripts.AutoFocus.IsStartingOrRunning);
+            return start;
+        }
+
+        [Fact]
+        public void AutoFocusMovesTheFocuserToTheBestFocusOfTheImages()
+        {
+            double start = RunAutoFocus(300);
+
+            Assert.True(Status.Scripts.AutoFocus.LatestResult_Success, Status.Scripts.AutoFocus.LatestResultString);
+            Assert.InRange(Status.Focuser.PositionMicron, start + 300 - 50, start + 300 + 50);
+            Assert.InRange(Status.Scripts.AutoFocus.LatestResult_PositionMicron, start + 300 - 50, start + 300 + 50);
+            Assert.Contains(Status.Scripts.AutoFocus.GetLogMessages("tests"), line => line.StartsWith("Best focus"));
+        }
+
+        [Fact]
+        public void AutoFocusWithoutThePlateSolveProgramFailsAndReturnsToTheStart()
+        {
+            Config.TelescopeSystem.ThePrograms.PlatesolveString = Path.Combine(_home, "missing.exe");
+
+            double start = RunAutoFocus(300);
+            Serve(30, () => !Status.Focuser.IsGotoStartedOrInProgress && Math.Abs(Status.Focuser.PositionMicron - start) < 5);
+
+            Assert.False(Status.Scripts.AutoFocus.LatestResult_Success);
+            Assert.StartsWith("AutoFocus failed: Plate-solve program not found", Status.Scripts.AutoFocus.LatestResultString);
+        }
+
+        public void Dispose()
+        {
+            Request.DisconnectDevice(Status.Focuser.ID);
+            Serve(10, () => !Status.EFADriver.IsConnected);
+            _efa.Dispose();
+            Environment.SetEnvironmentVariable("HOME", _oldHome);
+            try { Directory.Delete(_home, true); } catch (IOException) { }
+        }
+    }
+}
