@@ -65,13 +65,28 @@ namespace CALNONO
                 return;
             }
 
-            double secondsInStep = (DateTime.Now - afStepStarted).TotalSeconds;
+            try
+            {
+                ServiceAutoFocusStep((DateTime.Now - afStepStarted).TotalSeconds);
+            }
+            catch (Exception e)
+            {
+                AutoFocusFail(e.Message, true);
+            }
+        }
+
+        private void ServiceAutoFocusStep(double secondsInStep)
+        {
             switch (afStep)
             {
                 case AutoFocusStep.WaitForValidPosition:
                     if (!Status.IsConnectedDevice(Status.Focuser.ID))
                     {
                         AutoFocusFail("Focuser not connected", false);
+                    }
+                    else if (Config.Scripts.AutoFocus.Steps < 3)
+                    {
+                        AutoFocusFail("Too few steps to fit: " + Config.Scripts.AutoFocus.Steps, false);
                     }
                     else if (Status.Focuser.LastPositionUpdate > afStepStarted)
                     {
@@ -207,6 +222,7 @@ namespace CALNONO
                         break;
                     }
                     File.Delete(AutoFocusResultFile(afImageIndex));
+                    Status.Scripts.AutoFocus.LatestResultString = string.Format("AutoFocus measuring image {0} of {1}", afImageIndex + 1, afPositions.Length);
                     var startInfo = new ProcessStartInfo(program, "\"" + afImageFiles[afImageIndex] + "\"");
                     startInfo.UseShellExecute = false;
                     afPlateSolve = Process.Start(startInfo);
@@ -223,6 +239,7 @@ namespace CALNONO
                             AutoFocusLog("Plate-solve program closed after " + Config.Scripts.AutoFocus.AutoClosePlateSolveAfterSeconds + " s");
                         }
                         afPlateSolve.Dispose();
+                        afPlateSolve = null;
                         AutoFocusReadDiameter(afImageIndex);
                         if (!Config.Scripts.AutoFocus.SaveAllFiles)
                         {
@@ -368,7 +385,7 @@ namespace CALNONO
 
         private void AutoFocusFail(string reason, bool returnToStart)
         {
-            if (afStep == AutoFocusStep.WaitForPlateSolve && !afPlateSolve.HasExited)
+            if (afStep == AutoFocusStep.WaitForPlateSolve && afPlateSolve != null && !afPlateSolve.HasExited)
                 afPlateSolve.Kill();
             afStep = AutoFocusStep.AutoFocusFailed;
             if (returnToStart && afFocuserMoved)
