@@ -1,0 +1,102 @@
+using System;
+using System.IO;
+using System.Threading;
+using CALNONO.UserControls;
+using Xunit;
+
+namespace CALNONO.Tests
+{
+    public class SitechTests
+    {
+        const string StandIn = "stubs/SitechDevice/bin/Debug/net48/SitechDevice.exe";
+
+        // Services the driver as the main loop does until done() or the time has passed.
+        static void Run(DriverClass driver, Func<bool> done, double seconds = 3)
+        {
+            for (DateTime end = DateTime.Now.AddSeconds(seconds); !done() && DateTime.Now < end; Thread.Sleep(50))
+            {
+                driver.ServiceRead();
+                driver.ServiceWrite();
+            }
+        }
+
+        [Fact]
+        public void SimulatorConnectsMovesAtTheRateAndDisconnects()
+        {
+            Config.SitechDriver.IsSimulator = true;
+            var driver = new DriverClass();
+            driver.ConnectDriver(128);
+            Status.Service_UpdateStatusStringAndColor();
+            Assert.Equal("Sim Mount", Status.GetStatusString(1));
+            Request.SitechDriver.Phi.RateCountsPerSec(10000);
+            double start = Status.SitechDriver.Phi.EncCountsMotor;
+            Run(driver, () => Status.SitechDriver.Phi.EncCountsMotor > start + 1000);
+            Request.SitechDriver.Phi.RateCountsPerSec(0);
+            Assert.True(Status.SitechDriver.Phi.EncCountsMotor > start + 1000);
+            driver.DisconnectDriver(128);
+            Assert.False(driver.IsConnected(128));
+        }
+
+        [Fact]
+        public void StandInCountsAndHomeBitsReachStatusAndReconnectWorks()
+        {
+            using (var device = new SerialStandIn(StandIn))
+            {
+                Config.SitechDriver.IsSimulator = false;
+                Config.SitechDriver.ComPortString = device.PortName;
+                var driver = new DriverClass();
+                int openFiles = Directory.GetFileSystemEntries("/proc/self/fd").Length;
+                driver.ConnectDriver(128);
+                Assert.True(driver.IsConnected(128));
+                Request.SitechDriver.Phi.EncoderAxisSet(1000);
+                Request.SitechDriver.Theta.EncoderAxisSet(-1000);
+                Run(driver, () => Status.SitechDriver.Phi.EncCountsAxis == 1000 && Status.SitechDriver.Theta.EncCountsAxis == -1000);
+                Assert.Equal(-1000, Status.SitechDriver.Theta.EncCountsAxis);
+                Assert.True(Status.SitechDriver.Phi.HomeMask);
+                Assert.False(Status.SitechDriver.Theta.HomeMask);
+
+                driver.DisconnectDriver(128);
+                Assert.False(driver.IsConnected(128));
+                Assert.Equal(openFiles, Directory.GetFileSystemEntries("/proc/self/fd").Length);
+                driver.ConnectDriver(128);
+                Assert.True(driver.IsConnected(128));
+                driver.DisconnectDriver(128);
+            }
+        }
+
+        [Fact]
+        public void LeaveAcsStopsTheStatusFrames()
+        {
+            using (var device = new SerialStandIn(StandIn))
+            {
+                Config.SitechDriver.IsSimulator = false;
+                Config.SitechDriver.ComPortString = device.PortName;
+                var driver = new DriverClass();
+                driver.ConnectDriver(128);
+                DateTime connected = DateTime.Now;
+                Run(driver, () => Status.SitechDriver.DateTimeLastRead > connected);
+                Request.SitechDriver.LeaveACS();
+                Run(driver, () => false, 0.5);
+                DateTime lastRead = Status.SitechDriver.DateTimeLastRead;
+                Run(driver, () => false, 0.5);
+                driver.DisconnectDriver(128);
+                Assert.Equal(lastRead, Status.SitechDriver.DateTimeLastRead);
+            }
+        }
+
+        [Fact]
+        public void HomeSensorIsInterruptedWithinTheArcOnly()
+        {
+            var sensor = new ucHomeSensorVisualizer { InterrupterStartAngleDegs = 350, InterrupterLengthDegs = 30 };
+            sensor.AxisPositionDegs = 10;
+            Assert.True(sensor.IsInterrupted);
+            sensor.AxisPositionDegs = 30;
+            Assert.False(sensor.IsInterrupted);
+            sensor.InterrupterLengthDegs = -30;
+            sensor.AxisPositionDegs = 330;
+            Assert.True(sensor.IsInterrupted);
+            sensor.AxisPositionDegs = 355;
+            Assert.False(sensor.IsInterrupted);
+        }
+    }
+}
