@@ -82,7 +82,7 @@ namespace CALNONO
         internal void Disconnect()
         {
             Status.SitechDriver.IsConnected = false;
-            if (Config.SitechDriver.IsSimulator) Log.WriteString("Sitech, Connecting to Simulator");
+            if (Config.SitechDriver.IsSimulator) Log.WriteString("Sitech, Simulator Disconnected");
             if (serialPort != null) serialPort.Close();
         }
 

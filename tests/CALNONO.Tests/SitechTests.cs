@@ -1,11 +1,14 @@
 using System;
 using System.IO;
+using System.Linq;
 using System.Threading;
+using System.Windows.Forms;
 using CALNONO.UserControls;
 using Xunit;
 
 namespace CALNONO.Tests
 {
+    [Collection("Config")]
     public class SitechTests
     {
         const string StandIn = "stubs/SitechDevice/bin/Debug/net48/SitechDevice.exe";
@@ -82,6 +85,35 @@ namespace CALNONO.Tests
                 driver.DisconnectDriver(128);
                 Assert.Equal(lastRead, Status.SitechDriver.DateTimeLastRead);
             }
+        }
+
+        [Fact]
+        public void SettingsSwitchFromSimulatorToHardwareDisconnectsFirst()
+        {
+            var telescope = new TelescopeClass();
+            Config.SitechDriver.IsSimulator = true;
+            telescope.Driver.ConnectDriver(128);
+            bool? connectedAtSave = null;
+            var service = new System.Windows.Forms.Timer { Interval = 100 };
+            service.Tick += delegate { telescope.Service(); };
+            var user = new System.Windows.Forms.Timer { Interval = 300 };
+            user.Tick += delegate
+            {
+                var form = Application.OpenForms.OfType<FormConfig>().FirstOrDefault(f => f.Visible);
+                if (form == null) return;
+                user.Stop();
+                ((CheckBox)form.Controls.Find("checkBoxControllerSitechSimulator", true)[0]).Checked = false;
+                ((Button)form.Controls.Find("buttonSave", true)[0]).PerformClick();
+                connectedAtSave = Status.SitechDriver.IsConnected;
+                if (form.DialogResult == DialogResult.None) form.Close();
+            };
+            service.Start();
+            user.Start();
+            Config.ShowConfigDialog(1);
+            service.Dispose();
+            user.Dispose();
+            Assert.False(connectedAtSave);
+            Assert.False(Config.SitechDriver.IsSimulator);
         }
 
         [Fact]
