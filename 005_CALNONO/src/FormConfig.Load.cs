@@ -20,7 +20,6 @@ namespace CALNONO
         /// </summary>
         public FormConfig(string page)
         {
-            formInitializing = true;
             InitializeComponent();
             if (page == "Mount") page = tabPageSitech.Text;
             if (page == "Server") page = tabPageTelescope.Text;
