@@ -19,6 +19,7 @@ namespace CALNONO.Tests
             Config.Scripts.AutoFocus.Steps = 7;
             Config.Location.LongitudeDegree = 12.5;
             string page = null, shown = null;
+            System.Exception error = null;
             var timer = new Timer { Interval = 200 };
             timer.Tick += delegate
             {
@@ -33,11 +34,14 @@ namespace CALNONO.Tests
                     steps.Text = "9";
                     Find<Button>(form, "buttonSave").PerformClick();
                 }
+                // An exception here would end in the message loop's error dialog, so it is kept.
+                catch (System.Exception e) { error = e; }
                 finally { if (form.DialogResult == DialogResult.None) form.Close(); }
             };
             timer.Start();
             Config.ShowConfigDialog(203);
             timer.Dispose();
+            Assert.Null(error);
 
             Assert.Equal("Auto Focus", page);
             Assert.Equal("7", shown);
