@@ -14,8 +14,6 @@ namespace CALNONO
         public string selectedComPortString;
 
         ComboBox comboBoxPort = new ComboBox();
-        Button buttonSave = new Button();
-        Button buttonCancel = new Button();
 
         public FormConfigComPort(string currentPort)
         {
@@ -35,26 +33,11 @@ namespace CALNONO
             Controls.Add(comboBoxPort);
             selectedComPortString = currentPort;
 
-            buttonSave.Text = "SAVE";
-            buttonCancel.Text = "CANCEL";
-            buttonSave.Location = new Point(12, ClientSize.Height - 35);
-            buttonCancel.Location = new Point(104, ClientSize.Height - 35);
-            foreach (Button b in new[] { buttonSave, buttonCancel })
-            {
-                b.Size = new Size(86, 23);
-                b.BackColor = SystemColors.Control;
-                b.ForeColor = Color.Black;
-                b.Font = new Font("Microsoft Sans Serif", 8.25F, FontStyle.Bold);
-                Controls.Add(b);
-            }
-            buttonCancel.DialogResult = DialogResult.Cancel;
-            buttonSave.Click += delegate
+            ConfigDialogButtons.AddSaveCancel(this, delegate
             {
                 selectedComPortString = comboBoxPort.Text.Trim();
                 DialogResult = DialogResult.OK;
-            };
-            AcceptButton = buttonSave;
-            CancelButton = buttonCancel;
+            });
         }
     }
 }

@@ -17,8 +17,6 @@ namespace CALNONO
         RadioButton[] radioButtonStates = new RadioButton[4];
         TextBox textBoxPrimaryTemp, textBoxPrimaryMinusAmbient, textBoxDeadZone;
         CheckBox checkBoxOffWhenDisconnecting = new CheckBox();
-        Button buttonSave = new Button();
-        Button buttonCancel = new Button();
 
         public FormConfigFans(int state, double primaryAbove, double primaryMinusAmbientAbove, double deadZone, bool offWhenDisconnecting)
         {
@@ -49,22 +47,7 @@ namespace CALNONO
             checkBoxOffWhenDisconnecting.Size = new Size(300, 20);
             Controls.Add(checkBoxOffWhenDisconnecting);
 
-            buttonSave.Text = "SAVE";
-            buttonCancel.Text = "CANCEL";
-            buttonSave.Location = new Point(12, ClientSize.Height - 35);
-            buttonCancel.Location = new Point(104, ClientSize.Height - 35);
-            foreach (Button b in new[] { buttonSave, buttonCancel })
-            {
-                b.Size = new Size(86, 23);
-                b.BackColor = SystemColors.Control;
-                b.ForeColor = Color.Black;
-                b.Font = new Font("Microsoft Sans Serif", 8.25F, FontStyle.Bold);
-                Controls.Add(b);
-            }
-            buttonCancel.DialogResult = DialogResult.Cancel;
-            buttonSave.Click += buttonSave_Click;
-            AcceptButton = buttonSave;
-            CancelButton = buttonCancel;
+            ConfigDialogButtons.AddSaveCancel(this, buttonSave_Click);
         }
 
         TextBox AddTextBox(double value, int y)

@@ -15,8 +15,6 @@ namespace CALNONO
 
         CheckBox checkBoxReverse = new CheckBox();
         TextBox[] textBoxes = new TextBox[8];
-        Button buttonSave = new Button();
-        Button buttonCancel = new Button();
 
         public FormConfigFocRot(int hardwareID, bool reverse, double rangeMax, double rangeMin, double backlashEnc, double gotoSlowRange,
             double conversion, double offset, double homeEnc, string unitString, int decimalPlaces, double maxRateEncPerSec)
@@ -60,22 +58,7 @@ namespace CALNONO
             Controls.Add(new Label { Location = new Point(19, 80 + 28 * names.Length), Size = new Size(360, 20),
                 Text = "Range: " + (rangeMin / conversion).ToString("F" + decimalPlaces) + " to " + (rangeMax / conversion).ToString("F" + decimalPlaces) + " " + unitString });
 
-            buttonSave.Text = "SAVE";
-            buttonCancel.Text = "CANCEL";
-            buttonSave.Location = new Point(12, ClientSize.Height - 35);
-            buttonCancel.Location = new Point(104, ClientSize.Height - 35);
-            foreach (Button b in new[] { buttonSave, buttonCancel })
-            {
-                b.Size = new Size(86, 23);
-                b.BackColor = SystemColors.Control;
-                b.ForeColor = Color.Black;
-                b.Font = new Font("Microsoft Sans Serif", 8.25F, FontStyle.Bold);
-                Controls.Add(b);
-            }
-            buttonCancel.DialogResult = DialogResult.Cancel;
-            buttonSave.Click += buttonSave_Click;
-            AcceptButton = buttonSave;
-            CancelButton = buttonCancel;
+            ConfigDialogButtons.AddSaveCancel(this, buttonSave_Click);
         }
 
         void buttonSave_Click(object sender, EventArgs e)
