@@ -19,7 +19,7 @@ namespace CALNONO.Tests
 
         static string FindRepoRoot()
         {
-            var dir = new DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory);
+            var dir = new DirectoryInfo(Path.GetDirectoryName(typeof(DerotationTests).Assembly.Location));
             while (!File.Exists(Path.Combine(dir.FullName, "build.proj")))
                 dir = dir.Parent;
             return dir.FullName;
@@ -28,9 +28,9 @@ namespace CALNONO.Tests
         public DerotationTests()
         {
             Environment.SetEnvironmentVariable("HOME", Path.Combine(Path.GetTempPath(), "calnono-derotation-tests"));
-            // CreateObject finds the telescope-driver stand-ins only beside the running program.
+            // CreateObject finds the telescope-driver stand-ins only beside the program's assembly.
             string driver = Path.Combine(RepoRoot, "bin", "AscomTelescopeStandIn.dll");
-            File.Copy(driver, Path.Combine(AppDomain.CurrentDomain.BaseDirectory, Path.GetFileName(driver)), true);
+            File.Copy(driver, Path.Combine(Path.GetDirectoryName(typeof(DeviceRotatorClass).Assembly.Location), Path.GetFileName(driver)), true);
         }
 
         [Fact]
