@@ -28,9 +28,9 @@ namespace CALNONO.Tests
         public DerotationTests()
         {
             Environment.SetEnvironmentVariable("HOME", Path.Combine(Path.GetTempPath(), "calnono-derotation-tests"));
-            // CreateObject finds the telescope-driver stand-ins only beside the running program.
+            // CreateObject finds the telescope-driver stand-ins only beside the program's assembly.
             string driver = Path.Combine(RepoRoot, "bin", "AscomTelescopeStandIn.dll");
-            File.Copy(driver, Path.Combine(AppDomain.CurrentDomain.BaseDirectory, Path.GetFileName(driver)), true);
+            File.Copy(driver, Path.Combine(Path.GetDirectoryName(typeof(DeviceRotatorClass).Assembly.Location), Path.GetFileName(driver)), true);
         }
 
         [Fact]
