@@ -254,8 +254,12 @@ namespace ASCOM.CALNONO
 			{
 				// The match is on the exact process name without extension, so a differently named
 				// copy is not detected and would be launched again.
-				if (process.ProcessName == "CALNONO")
-					return true;
+				try
+				{
+					if (process.ProcessName == "CALNONO")
+						return true;
+				}
+				catch (InvalidOperationException) { }	// The process ended after the list was taken (Mono reads the name then).
 			}
 			return false;
 		}

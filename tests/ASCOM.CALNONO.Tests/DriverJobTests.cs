@@ -1,0 +1,81 @@
+// The focuser driver's jobs against a running CALNONO, started as the README starts it: through a
+// copy of the Mono binary named CALNONO (the driver looks for a process of that name), here with
+// HOME at a temporary folder whose Config.txt points the EFA at its stand-in (stubs/EfaDevice on a
+// pseudo-terminal). The driver always talks to port 55555. Needs a display (Xvfb) and the build.
+using System;
+using System.Diagnostics;
+using System.IO;
+using System.Threading;
+using CALNONO.Tests;
+using Xunit;
+
+namespace ASCOM.CALNONO.Tests
+{
+    public class DriverJobTests
+    {
+        [Fact]
+        public void ConnectMoveHaltAndDisconnect()
+        {
+            string home = Path.Combine(Path.GetTempPath(), "calnono" + Guid.NewGuid().ToString("N"));
+            using (var efa = new SerialStandIn("stubs/EfaDevice/bin/Debug/net48/EfaDevice.exe"))
+            using (Process program = StartCalnono(home, efa.PortName))
+            {
+                try
+                {
+                    var focuser = new Focuser();
+                    focuser.Connected = true;
+                    Assert.True(focuser.Connected);
+                    Assert.Equal(25000, focuser.MaxStep);
+                    Assert.Equal(25000, focuser.MaxIncrement);
+
+                    int target = focuser.Position + 300;
+                    focuser.Move(target);
+                    WaitWhileMoving(focuser);
+                    Assert.Equal(target, focuser.Position);
+                    Assert.Equal(20.0, focuser.Temperature);
+
+                    focuser.Move(target + 5000);
+                    Thread.Sleep(500);
+                    focuser.Halt();
+                    WaitWhileMoving(focuser);
+                    int halted = focuser.Position;
+                    Assert.InRange(halted, target + 1, target + 4999);
+                    Thread.Sleep(1000);
+                    Assert.Equal(halted, focuser.Position);
+
+                    focuser.Connected = false;
+                    Assert.False(focuser.Connected);
+                    focuser.Dispose();
+                }
+                finally
+                {
+                    program.Kill();
+                    Directory.Delete(home, true);
+                }
+            }
+        }
+
+        static Process StartCalnono(string home, string efaPort)
+        {
+            string config = Path.Combine(home, "ZenbeTro Instruments", "CALNONO", "Config");
+            Directory.CreateDirectory(config);
+            File.WriteAllLines(Path.Combine(config, "Config.txt"), new[] {
+                "System,EnabledControllers_EFA,True", "EFA,ComPortString," + efaPort,
+                "EFA,MaxPositionEncoder_0,2500000", "Focuser,EncoderCountsPerUnit,100",
+                "Server,Port,55555", "Server,State,1" });
+            string mono = Path.Combine(home, "CALNONO");
+            File.Copy(Process.GetCurrentProcess().MainModule.FileName, mono);
+            Process.Start("chmod", "+x " + mono).WaitForExit();
+            var start = new ProcessStartInfo(mono, Path.Combine(SerialStandIn.RepoRoot, "bin", "CALNONO.exe")) { UseShellExecute = false };
+            start.EnvironmentVariables["HOME"] = home;
+            start.EnvironmentVariables["MONO_IOMAP"] = "all";
+            return Process.Start(start);
+        }
+
+        static void WaitWhileMoving(Focuser focuser)
+        {
+            for (int i = 0; i < 120 && focuser.IsMoving; i++)
+                Thread.Sleep(250);
+        }
+    }
+}
