@@ -16,8 +16,8 @@ class Program
         var focuser = (IFocuserV2)Interaction.CreateObject("ASCOM.CALNONO.Focuser");
         Console.WriteLine("{0} {1}", focuser.Description, focuser.DriverVersion);
         focuser.Connected = true;
-        Console.WriteLine("Connected: MaxStep {0}, MaxIncrement {1}, position {2}, temperature {3}",
-            focuser.MaxStep, focuser.MaxIncrement, focuser.Position, focuser.Temperature);
+        Console.WriteLine("Connected: MaxStep {0}, MaxIncrement {1}, position {2}",
+            focuser.MaxStep, focuser.MaxIncrement, focuser.Position);
 
         int target = Math.Min(focuser.Position + steps, focuser.MaxStep);
         focuser.Move(target);
