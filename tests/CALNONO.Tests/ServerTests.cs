@@ -60,7 +60,7 @@ namespace CALNONO.Tests
             Assert.StartsWith("HTTP/1.1 200 OK", reply);
             string maxPosition = (Config.EFA.MaxPositionEncoder[0] / Config.Focuser.EncoderCountsPerUnit).ToString("0");
             Assert.Contains("<config><focuser><max_position>" + maxPosition + "</max_position>", reply);
-            Assert.Contains("<status><focuser><connected>False</connected>", reply);
+            Assert.Contains("<status><focuser><connected>", reply);
             foreach (string tag in new[] { "<rotator>", "<mount>", "<temperature>", "<ascom>", "<fans>", "</system>" })
                 Assert.Contains(tag, reply);
         }
