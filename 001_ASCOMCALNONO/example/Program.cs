@@ -1,7 +1,7 @@
 // Example of an ASCOM client of the CALNONO focuser driver: creates the driver by its ID, connects
 // (the driver connects to CALNONO's server, which must be running, and the focuser), moves the
-// focuser by the given steps (default 100), reads back position and temperature, starts a move back
-// and halts it, and disconnects.
+// focuser by the given steps (default 100), reads back position and temperature, starts a move to 0 and
+// halts it, and disconnects.
 //   mono FocuserExample.exe [steps]
 using System;
 using System.Threading;
@@ -24,11 +24,11 @@ class Program
         WaitWhileMoving(focuser);
         Console.WriteLine("Moved to {0}: position {1}, temperature {2}", target, focuser.Position, focuser.Temperature);
 
-        focuser.Move(target - steps);
+        focuser.Move(0);
         Thread.Sleep(500);
         focuser.Halt();
         WaitWhileMoving(focuser);
-        Console.WriteLine("Halted on the way to {0}: position {1}", target - steps, focuser.Position);
+        Console.WriteLine("Halted on the way to 0: position {0}", focuser.Position);
 
         focuser.Connected = false;
         Console.WriteLine("Disconnected: {0}", !focuser.Connected);
