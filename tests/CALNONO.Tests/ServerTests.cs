@@ -18,6 +18,7 @@ namespace CALNONO.Tests
 
         static TelescopeClass Start()
         {
+            Config.Server.State = 0; // no listener on the usual port while TelescopeClass starts
             var telescope = new TelescopeClass();
             var free = new TcpListener(IPAddress.Loopback, 0);
             free.Start();
