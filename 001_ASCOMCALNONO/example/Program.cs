@@ -1,7 +1,7 @@
 // Example of an ASCOM client of the CALNONO focuser driver: creates the driver by its ID, connects
 // (the driver connects to CALNONO's server, which must be running, and the focuser), moves the
-// focuser by the given steps (default 100), reads back position and temperature, starts a move back
-// and halts it, and disconnects.
+// focuser by the given steps (default 100), reads back position and temperature, starts a move to 0 and
+// halts it, and disconnects.
 //   mono FocuserExample.exe [steps]
 using System;
 using System.Threading;
@@ -16,19 +16,19 @@ class Program
         var focuser = (IFocuserV2)Interaction.CreateObject("ASCOM.CALNONO.Focuser");
         Console.WriteLine("{0} {1}", focuser.Description, focuser.DriverVersion);
         focuser.Connected = true;
-        Console.WriteLine("Connected: MaxStep {0}, MaxIncrement {1}, position {2}, temperature {3}",
-            focuser.MaxStep, focuser.MaxIncrement, focuser.Position, focuser.Temperature);
+        Console.WriteLine("Connected: MaxStep {0}, MaxIncrement {1}, position {2}",
+            focuser.MaxStep, focuser.MaxIncrement, focuser.Position);
 
         int target = Math.Min(focuser.Position + steps, focuser.MaxStep);
         focuser.Move(target);
         WaitWhileMoving(focuser);
         Console.WriteLine("Moved to {0}: position {1}, temperature {2}", target, focuser.Position, focuser.Temperature);
 
-        focuser.Move(target - steps);
+        focuser.Move(0);
         Thread.Sleep(500);
         focuser.Halt();
         WaitWhileMoving(focuser);
-        Console.WriteLine("Halted on the way to {0}: position {1}", target - steps, focuser.Position);
+        Console.WriteLine("Halted on the way to 0: position {0}", focuser.Position);
 
         focuser.Connected = false;
         Console.WriteLine("Disconnected: {0}", !focuser.Connected);

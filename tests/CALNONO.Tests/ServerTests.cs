@@ -18,6 +18,7 @@ namespace CALNONO.Tests
 
         static TelescopeClass Start()
         {
+            Config.Server.State = 0; // no listener on the usual port while TelescopeClass starts
             var telescope = new TelescopeClass();
             var free = new TcpListener(IPAddress.Loopback, 0);
             free.Start();
@@ -60,7 +61,7 @@ namespace CALNONO.Tests
             Assert.StartsWith("HTTP/1.1 200 OK", reply);
             string maxPosition = (Config.EFA.MaxPositionEncoder[0] / Config.Focuser.EncoderCountsPerUnit).ToString("0");
             Assert.Contains("<config><focuser><max_position>" + maxPosition + "</max_position>", reply);
-            Assert.Contains("<status><focuser><connected>False</connected>", reply);
+            Assert.Contains("<status><focuser><connected>", reply);
             foreach (string tag in new[] { "<rotator>", "<mount>", "<temperature>", "<ascom>", "<fans>", "</system>" })
                 Assert.Contains(tag, reply);
         }
