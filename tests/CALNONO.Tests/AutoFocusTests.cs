@@ -1,6 +1,7 @@
 // The autofocus script through TelescopeClass's service loop, with the EFA controller stand-in
 // (stubs/EfaDevice on a pseudo-terminal), the camera stand-in (stubs/MaxIm, which asks the
 // program's server for the focuser position) and the plate-solve stand-in (bin/PlateSolve2).
+// HOME is a temporary folder (test.sh); the images go to a folder of each test.
 using System;
 using System.IO;
 using System.Net;
@@ -13,16 +14,13 @@ namespace CALNONO.Tests
     [Collection("Config")]
     public class AutoFocusTests : IDisposable
     {
-        readonly string _home = Path.Combine(Path.GetTempPath(), "af-" + Guid.NewGuid().ToString("N"));
-        readonly string _oldHome = Environment.GetEnvironmentVariable("HOME");
+        readonly string _images = Path.Combine(Path.GetTempPath(), "af-" + Guid.NewGuid().ToString("N"));
         readonly SerialStandIn _efa;
         readonly TelescopeClass _telescope;
 
         public AutoFocusTests()
         {
-            Directory.CreateDirectory(_home);
-            Environment.SetEnvironmentVariable("HOME", _home);
-            var listener = new TcpListener(IPAddress.Loopback, 0);
+                        var listener = new TcpListener(IPAddress.Loopback, 0);
             listener.Start();
             Config.Server.Port = ((IPEndPoint)listener.LocalEndpoint).Port;
             listener.Stop();
@@ -33,7 +31,7 @@ namespace CALNONO.Tests
             Config.TelescopeSystem.EnabledControllers.EFA = true;
             Config.EFA.ComPortString = _efa.PortName;
             Config.TelescopeSystem.ThePrograms.PlatesolveString = Path.Combine(SerialStandIn.RepoRoot, "bin", "PlateSolve2", "PlateSolve2.exe");
-            Config.Scripts.AutoFocus.FolderString = Path.Combine(_home, "Focus");
+            Config.Scripts.AutoFocus.FolderString = _images;
             Config.Scripts.AutoFocus.Steps = 5;
             Config.Scripts.AutoFocus.StepSize_Micron = 500;
             Config.Scripts.AutoFocus.Exposure_Second = 0.2;
@@ -76,7 +74,7 @@ namespace CALNONO.Tests
         [Fact]
         public void AutoFocusWithoutThePlateSolveProgramFailsAndReturnsToTheStart()
         {
-            Config.TelescopeSystem.ThePrograms.PlatesolveString = Path.Combine(_home, "missing.exe");
+            Config.TelescopeSystem.ThePrograms.PlatesolveString = Path.Combine(_images, "missing.exe");
 
             double start = RunAutoFocus(300);
             Serve(30, () => !Status.Focuser.IsGotoStartedOrInProgress && Math.Abs(Status.Focuser.PositionMicron - start) < 5);
@@ -90,8 +88,7 @@ namespace CALNONO.Tests
             Request.DisconnectDevice(Status.Focuser.ID);
             Serve(10, () => !Status.EFADriver.IsConnected);
             _efa.Dispose();
-            Environment.SetEnvironmentVariable("HOME", _oldHome);
-            try { Directory.Delete(_home, true); } catch (IOException) { }
+            try { Directory.Delete(_images, true); } catch (IOException) { }
         }
     }
 }
