@@ -5,6 +5,8 @@
 using System;
 using System.Diagnostics;
 using System.IO;
+using System.Net;
+using System.Net.Sockets;
 using System.Threading;
 using CALNONO.Tests;
 using Xunit;
@@ -16,6 +18,10 @@ namespace ASCOM.CALNONO.Tests
         [Fact]
         public void ConnectMoveHaltAndDisconnect()
         {
+            // The driver's port must be free for the program started here (another CALNONO would answer).
+            var probe = new TcpListener(IPAddress.Loopback, 55555);
+            probe.Start();
+            probe.Stop();
             string home = Path.Combine(Path.GetTempPath(), "calnono" + Guid.NewGuid().ToString("N"));
             using (var efa = new SerialStandIn("stubs/EfaDevice/bin/Debug/net48/EfaDevice.exe"))
             using (Process program = StartCalnono(home, efa.PortName))
