@@ -27,8 +27,8 @@
 //   MTR_FANS_GET_ON_OFF 40   ()                      -> (fans, 1 on)
 //   TEMP_SENSOR 38           (sensor 0..2)           -> (sensor, low, high): sixteenths of a
 //                            degree C, two's complement, low byte first
-// Each channel starts with its encoder at 1500000 and has a hard stop on the low side 1000000
-// counts below that; gotos run at 100000 counts/s. A goto that reaches the hard stop ends there.
+// Each channel's travel has a hard stop on the low side, 1000000 counts below where it starts;
+// gotos run at 100000 counts/s. A goto that reaches the hard stop ends there.
 using System;
 using System.Collections.Generic;
 using System.Diagnostics;
@@ -41,7 +41,7 @@ namespace EfaDevice
     {
         const double GotoSpeed = 100000;
         double _mech = 1000000;          // counts above the hard stop
-        long _offset = 500000;           // encoder = mech + offset, 24 bits
+        long _offset;                    // encoder = mech + offset, 24 bits
         double _rate;                    // counts/s while slewing
         readonly Queue<double> _gotos = new Queue<double>();
         internal bool StopDetect;

@@ -198,11 +198,19 @@ namespace CALNONO.Tests
             _f.Server("?device=focuser&cmd=move&position=8000");
             Assert.True(_f.Until(() => Math.Abs(Status.Focuser.PositionMicron - 8000) < 1 && !Status.Focuser.IsGotoStartedOrInProgress, 20));
 
-            Request.Scripts.Homing(0, true);
-            Assert.True(_f.Until(() => Status.Scripts.HomingState[0] != 0, 2));
-            Assert.True(_f.Until(() => Status.Scripts.HomingState[0] == 0, 30));
-            _f.Until(() => false, 0.5);
-            Assert.Equal(Config.EFA.HomeEncoder[0], Status.EFADriver.PositionEncoder[0]);
+            try
+            {
+                Config.EFA.HomeEncoder[0] = 1000;   // the stand-in's hard stop is at 0
+                Request.Scripts.Homing(0, true);
+                Assert.True(_f.Until(() => Status.Scripts.HomingState[0] != 0, 2));
+                Assert.True(_f.Until(() => Status.Scripts.HomingState[0] == 0, 30));
+                _f.Until(() => false, 0.5);
+                Assert.Equal(1000, Status.EFADriver.PositionEncoder[0]);
+            }
+            finally
+            {
+                Config.EFA.HomeEncoder[0] = 0;
+            }
         }
     }
 
