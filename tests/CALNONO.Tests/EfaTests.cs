@@ -212,6 +212,21 @@ namespace CALNONO.Tests
                 Config.EFA.HomeEncoder[0] = 0;
             }
         }
+
+        [Fact]
+        public void HomeStop_EndsHomingWhereTheFocuserIs()
+        {
+            _f.Server("?device=focuser&cmd=move&position=8000");
+            Assert.True(_f.Until(() => Math.Abs(Status.Focuser.PositionMicron - 8000) < 1 && !Status.Focuser.IsGotoStartedOrInProgress, 20));
+
+            Request.Scripts.Homing(0, true);
+            Assert.True(_f.Until(() => Status.Focuser.PositionMicron < 7000, 5));
+            Request.Scripts.Homing(0, false);
+            _f.Until(() => false, 0.1);
+            Assert.Equal(0, Status.Scripts.HomingState[0]);
+            Assert.True(Stopped(() => Status.Focuser.PositionMicron));
+            Assert.True(Status.Focuser.PositionMicron > 1000);
+        }
     }
 
     [Collection("Config")]
