@@ -112,6 +112,7 @@ namespace CALNONO
                                     {
                                         dtLastturnedHeaterOff = DateTime.Now;
                                         dtLastControlledHeater = DateTime.Now;
+                                        Request.DeltaTHeaterDriver.PowerOff(index);
                                     }
                                 }
                             }

@@ -449,8 +449,11 @@ namespace CALNONO
 
             internal static void Connect()
             {
-                Flag_Connect = true;
-                Status.DeltaTHeaterDriver.IsBusyConnecting = true;
+                if (!Status.DeltaTHeaterDriver.IsConnected && !Status.DeltaTHeaterDriver.IsBusyConnecting)
+                {
+                    Flag_Connect = true;
+                    Status.DeltaTHeaterDriver.IsBusyConnecting = true;
+                }
             }
 
             internal static void Disconnect()
