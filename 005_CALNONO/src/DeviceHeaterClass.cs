@@ -43,12 +43,14 @@ namespace CALNONO
                 String x = "";
                 // Shutdown power-off has top priority and is repeated at most every 2 s until the
                 // disconnect finishes.
-                if (Status.DeltaTHeaterDriver.IsBusyDisconnecting && Config.DeltaTHeaterDriver.PowerOffUponSoftwareExit
-                    && (DateTime.Now - dtLastturnedHeaterOffForShutdown).TotalSeconds > 2 )
+                if (Status.DeltaTHeaterDriver.IsBusyDisconnecting && Config.DeltaTHeaterDriver.PowerOffUponSoftwareExit)
                 {
-                    dtLastturnedHeaterOffForShutdown = DateTime.Now;
-                    Status.DeltaTHeaterDriver.IgnoreConfig_SetHeatersOff_ForDisconnect = true;
-                    Request.DeltaTHeaterDriver.PowerOff(index);
+                    if ((DateTime.Now - dtLastturnedHeaterOffForShutdown).TotalSeconds > 2)
+                    {
+                        dtLastturnedHeaterOffForShutdown = DateTime.Now;
+                        Status.DeltaTHeaterDriver.IgnoreConfig_SetHeatersOff_ForDisconnect = true;
+                        Request.DeltaTHeaterDriver.PowerOff(index);
+                    }
                 }
                 else if (Config.DeltaTHeaterDriver.DisableHeatersBetweenTimes
                     && IsBetweenTimes(DateTime.Now.TimeOfDay, Config.DeltaTHeaterDriver.DisableHeatersBetweenTimesBegin, Config.DeltaTHeaterDriver.DisableHeatersBetweenTimesEnd))

@@ -325,6 +325,7 @@ namespace CALNONO
                 {
                     // Write failures are swallowed, so a locked or missing file never interrupts
                     // the update loop.
+                    FileUtilities.parseDirectoryAndCreateIfNotExisting(strFileName);
                     System.IO.File.WriteAllText(strFileName, sw.ToString());
                 }
                 catch
