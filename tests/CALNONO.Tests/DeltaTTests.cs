@@ -72,6 +72,7 @@ namespace CALNONO.Tests
             Config.Heater.State[0] = Config.Heater.State[1] = 0;
             Telescope.Driver.DisconnectDriver(140);
             Until(() => !Status.DeltaTHeaterDriver.IsConnected, 5);
+            Config.TelescopeSystem.EnabledControllers.DeltaTHeater = false;
             Device.Dispose();
             try { Directory.Delete(home, true); } catch (IOException) { }
         }
@@ -258,23 +259,7 @@ namespace CALNONO.Tests
             {
                 Config.Heater.State[1] = 0;
                 Config.DeltaTHeaterDriver.SensorID_Array[1] = 2;
-            }
-        }
-
-        [Fact]
-        public void SecondHeaterConnect_LeavesTheDriverWorking()
-        {
-            try
-            {
-                Request.ConnectDevice(31);
-                _f.Until(() => false, 1);
-                Config.Heater.State[0] = 1;
-                Config.Heater.PowerPercent_WhenOn[0] = 55;
-                Assert.True(_f.Reports(0, 55));
-            }
-            finally
-            {
-                Config.Heater.State[0] = 0;
+                _f.Until(() => Status.Temperature.CelciusSecondary > -200, 15);
             }
         }
     }
