@@ -1,6 +1,7 @@
 // The Delta T heater controller jobs (heater modes, temperatures, temperature logs, connect and exit)
 // through the program's TelescopeClass, with DriverDeltaTHeater talking over a pseudo-terminal to the
 // stand-in (stubs/DeltaTDevice: ambient 10 C; heater 0 warms the backplate, heater 1 the secondary).
+// HOME is a temporary folder (test.sh).
 using System;
 using System.IO;
 using System.Linq;
@@ -16,25 +17,29 @@ namespace CALNONO.Tests
     {
         internal readonly SerialStandIn Device;
         internal readonly TelescopeClass Telescope;
-        readonly string home = Path.Combine(Path.GetTempPath(), "deltat-tests-" + Guid.NewGuid().ToString("N"));
 
         public DeltaTFixture()
         {
-            Directory.CreateDirectory(home);
-            Environment.SetEnvironmentVariable("HOME", home);
             Device = new SerialStandIn("stubs/DeltaTDevice/bin/Debug/net48/DeltaTDevice.exe");
+            try
+            {
+                var listener = new TcpListener(IPAddress.Loopback, 0);
+                listener.Start();
+                Config.Server.Port = ((IPEndPoint)listener.LocalEndpoint).Port;
+                listener.Stop();
 
-            var listener = new TcpListener(IPAddress.Loopback, 0);
-            listener.Start();
-            Config.Server.Port = ((IPEndPoint)listener.LocalEndpoint).Port;
-            listener.Stop();
-
-            Telescope = new TelescopeClass();
-            Config.DeltaTHeaterDriver.ComPortString = Device.PortName;
-            Config.TelescopeSystem.EnabledControllers.DeltaTHeater = true;
-            Telescope.ConnectAllAutoConnectDevices();
-            // Each sensor is read every 4.5 s and its first reading is dropped.
-            Until(() => Status.DeltaTHeaterDriver.CelciusArray.All(c => c > -200), 20);
+                Telescope = new TelescopeClass();
+                Config.DeltaTHeaterDriver.ComPortString = Device.PortName;
+                Config.TelescopeSystem.EnabledControllers.DeltaTHeater = true;
+                Telescope.ConnectAllAutoConnectDevices();
+                // Each sensor is read every 4.5 s and its first reading is dropped.
+                Until(() => Status.DeltaTHeaterDriver.CelciusArray.All(c => c > -200), 20);
+            }
+            catch
+            {
+                Device.Dispose();
+                throw;
+            }
         }
 
         /// <summary>Runs the program's service loop until done, or for the time given.</summary>
@@ -74,10 +79,10 @@ namespace CALNONO.Tests
             Until(() => !Status.DeltaTHeaterDriver.IsConnected, 5);
             Config.TelescopeSystem.EnabledControllers.DeltaTHeater = false;
             Device.Dispose();
-            try { Directory.Delete(home, true); } catch (IOException) { }
         }
     }
 
+    [Collection("Config")]
     public class DeltaTTests : IClassFixture<DeltaTFixture>
     {
         readonly DeltaTFixture _f;
