@@ -270,7 +270,7 @@ namespace CALNONO
             this.labelPositionMicron.ForeColor = System.Drawing.Color.Black;
             this.labelPositionMicron.Location = new System.Drawing.Point(92, 18);
             this.labelPositionMicron.Name = "labelPositionMicron";
-            this.labelPositionMicron.Size = new System.Drawing.Size(100, 18);
+            this.labelPositionMicron.Size = new System.Drawing.Size(100, 24);
             this.labelPositionMicron.TabIndex = 31;
             this.labelPositionMicron.Text = "OFF";
             this.labelPositionMicron.TextAlign = System.Drawing.ContentAlignment.MiddleRight;
