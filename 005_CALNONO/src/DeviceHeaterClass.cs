@@ -197,7 +197,7 @@ namespace CALNONO
                                 {
                                     if (Status.Temperature.CelciusAmbient < Config.Heater.WhenAmbientLessThan_Celcius[index])
                                     {
-                                        if ( ! Status.Heater.PowerIsOn[index])
+                                        if ( ! Status.Heater.PowerIsOn[index] || Status.Heater.DutyCyclePercent[index] != Config.Heater.PowerPercent_WhenAmbientLessThan[index])
                                         {
                                             dtLastTurnedHeaterOnWhenLessThanAmbient = DateTime.Now;
                                             lastHeaterState[index] = 3;

@@ -145,6 +145,8 @@ namespace CALNONO.Tests
                 Config.Heater.ControlDeltaT_Celcius[1] = -5;  // already warmer than that: off
                 Assert.True(_f.Reports(1, null));
 
+                _f.Server("?device=heater&index=0&mode=on&power=30");
+                Assert.True(_f.Reports(0, 30));
                 Config.Heater.WhenAmbientLessThan_Celcius[0] = 15;
                 Config.Heater.PowerPercent_WhenAmbientLessThan[0] = 70;
                 _f.Server("?device=heater&index=0&mode=on_when_less_than");
