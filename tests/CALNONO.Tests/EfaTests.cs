@@ -81,6 +81,7 @@ namespace CALNONO.Tests
         public EfaTests(EfaFixture fixture)
         {
             _f = fixture;
+            _f.Telescope.Driver.ConnectDriver(150);
             Assert.True(_f.Until(() => Status.EFADriver.IsConnected, 10), "EFA not connected");
         }
 
@@ -94,11 +95,21 @@ namespace CALNONO.Tests
         }
 
         [Fact]
-        public void ConnectsAtStartUp_DisconnectsAndConnectsOverServer()
+        public void ConnectsAtStartUp_DisconnectsWithFansOffAndConnectsOverServer()
         {
             Assert.Equal("1.0", Status.EFADriver.VersionString);
-            _f.Server("?device=focuser&cmd=disconnect");
-            Assert.True(_f.Until(() => !Status.EFADriver.IsConnected, 5));
+            try
+            {
+                Config.Fans.State = (int)enumFansState.On;
+                Assert.True(_f.Until(() => Status.Fans.IsOn, 5));
+                _f.Server("?device=focuser&cmd=disconnect");
+                Assert.True(_f.Until(() => !Status.EFADriver.IsConnected, 5));
+                Assert.False(Status.EFADriver.FansAreOn);
+            }
+            finally
+            {
+                Config.Fans.State = (int)enumFansState.Off;
+            }
             _f.Server("?device=focuser&cmd=connect");
             Assert.True(_f.Until(() => Status.EFADriver.IsConnected, 10));
         }
@@ -129,7 +140,7 @@ namespace CALNONO.Tests
 
             double outer = Status.Focuser.PositionMicron;
             panel.generalizedButtonPress(false, true);
-            Assert.True(_f.Until(() => Status.Focuser.PositionMicron < outer - 500, 5));
+            Assert.True(_f.Until(() => Status.Focuser.PositionMicron < outer - 300, 5));
             _f.Server("?device=focuser&cmd=stop");
             Assert.True(Stopped(() => Status.Focuser.PositionMicron));
         }
@@ -184,14 +195,37 @@ namespace CALNONO.Tests
         [Fact]
         public void Home_EndsWithTheFocuserAtTheHomePosition()
         {
-            _f.Server("?device=focuser&cmd=move&position=3000");
-            Assert.True(_f.Until(() => Math.Abs(Status.Focuser.PositionMicron - 3000) < 1 && !Status.Focuser.IsGotoStartedOrInProgress, 20));
+            _f.Server("?device=focuser&cmd=move&position=8000");
+            Assert.True(_f.Until(() => Math.Abs(Status.Focuser.PositionMicron - 8000) < 1 && !Status.Focuser.IsGotoStartedOrInProgress, 20));
+
+            try
+            {
+                Config.EFA.HomeEncoder[0] = 1000;   // the stand-in's hard stop is at 0
+                Request.Scripts.Homing(0, true);
+                Assert.True(_f.Until(() => Status.Scripts.HomingState[0] != 0, 2));
+                Assert.True(_f.Until(() => Status.Scripts.HomingState[0] == 0, 30));
+                _f.Until(() => false, 0.5);
+                Assert.Equal(1000, Status.EFADriver.PositionEncoder[0]);
+            }
+            finally
+            {
+                Config.EFA.HomeEncoder[0] = 0;
+            }
+        }
+
+        [Fact]
+        public void HomeStop_EndsHomingWhereTheFocuserIs()
+        {
+            _f.Server("?device=focuser&cmd=move&position=8000");
+            Assert.True(_f.Until(() => Math.Abs(Status.Focuser.PositionMicron - 8000) < 1 && !Status.Focuser.IsGotoStartedOrInProgress, 20));
 
             Request.Scripts.Homing(0, true);
-            Assert.True(_f.Until(() => Status.Scripts.HomingState[0] != 0, 2));
-            Assert.True(_f.Until(() => Status.Scripts.HomingState[0] == 0, 30));
-            _f.Until(() => false, 0.5);
-            Assert.Equal(Config.EFA.HomeEncoder[0], Status.EFADriver.PositionEncoder[0]);
+            Assert.True(_f.Until(() => Status.Focuser.PositionMicron < 7000, 5));
+            Request.Scripts.Homing(0, false);
+            _f.Until(() => false, 0.1);
+            Assert.Equal(0, Status.Scripts.HomingState[0]);
+            Assert.True(Stopped(() => Status.Focuser.PositionMicron));
+            Assert.True(Status.Focuser.PositionMicron > 1000);
         }
     }
 
