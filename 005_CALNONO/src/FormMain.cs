@@ -16,6 +16,7 @@ namespace CALNONO
         Timer timerService;
         Timer timerGui;
         bool shutDownDone = false;
+        bool startMinimized = false;
 
         internal FormMain()
         {
@@ -61,6 +62,12 @@ namespace CALNONO
             menu.DropDownItems.Add(text, null, (s, e) => Config.ShowConfigDialog(deviceID));
         }
 
+        protected override void OnLoad(EventArgs e)
+        {
+            startMinimized = WindowState == FormWindowState.Minimized;
+            base.OnLoad(e);
+        }
+
         protected override void OnShown(EventArgs e)
         {
             base.OnShown(e);
@@ -80,6 +87,14 @@ namespace CALNONO
 
         void timerGui_Tick(object sender, EventArgs e)
         {
+            // Mono maps the window normal even when Program asked for it minimized: once it is
+            // mapped, minimize it again.
+            if (startMinimized)
+            {
+                startMinimized = false;
+                WindowState = FormWindowState.Normal;
+                WindowState = FormWindowState.Minimized;
+            }
             focuser.ServiceGui();
             string lines = Log.ServiceString();
             if (lines != "" && Config.Log.IsDisplaying)
