@@ -4,9 +4,6 @@
 // HOME is a temporary folder (test.sh); the images go to a folder of each test.
 using System;
 using System.IO;
-using System.Net;
-using System.Net.Sockets;
-using System.Threading;
 using Xunit;
 
 namespace CALNONO.Tests
@@ -20,10 +17,7 @@ namespace CALNONO.Tests
 
         public AutoFocusTests()
         {
-                        var listener = new TcpListener(IPAddress.Loopback, 0);
-            listener.Start();
-            Config.Server.Port = ((IPEndPoint)listener.LocalEndpoint).Port;
-            listener.Stop();
+            Config.Server.Port = Harness.FreePort();
             _efa = new SerialStandIn("stubs/EfaDevice/bin/Debug/net48/EfaDevice.exe");
             _telescope = new TelescopeClass();
             Environment.SetEnvironmentVariable("MAXIM_STANDIN_SERVER", "127.0.0.1:" + Config.Server.Port);
@@ -42,13 +36,7 @@ namespace CALNONO.Tests
 
         void Serve(double seconds, Func<bool> until)
         {
-            var end = DateTime.Now.AddSeconds(seconds);
-            while (!until() && DateTime.Now < end)
-            {
-                _telescope.Service();
-                Thread.Sleep(20);
-            }
-            Assert.True(until(), "timed out");
+            Assert.True(Harness.Until(_telescope, until, seconds, 20), "timed out");
         }
 
         double RunAutoFocus(double bestFocusFromStartMicron)

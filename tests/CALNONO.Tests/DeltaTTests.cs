@@ -5,10 +5,6 @@
 using System;
 using System.IO;
 using System.Linq;
-using System.Net;
-using System.Net.Sockets;
-using System.Text;
-using System.Threading;
 using Xunit;
 
 namespace CALNONO.Tests
@@ -23,10 +19,7 @@ namespace CALNONO.Tests
             Device = new SerialStandIn("stubs/DeltaTDevice/bin/Debug/net48/DeltaTDevice.exe");
             try
             {
-                var listener = new TcpListener(IPAddress.Loopback, 0);
-                listener.Start();
-                Config.Server.Port = ((IPEndPoint)listener.LocalEndpoint).Port;
-                listener.Stop();
+                Config.Server.Port = Harness.FreePort();
 
                 Telescope = new TelescopeClass();
                 Config.DeltaTHeaterDriver.ComPortString = Device.PortName;
@@ -43,27 +36,9 @@ namespace CALNONO.Tests
         }
 
         /// <summary>Runs the program's service loop until done, or for the time given.</summary>
-        internal bool Until(Func<bool> done, double seconds)
-        {
-            DateTime end = DateTime.Now.AddSeconds(seconds);
-            while (!done() && DateTime.Now < end)
-            {
-                Telescope.Service();
-                Thread.Sleep(50);
-            }
-            return done();
-        }
+        internal bool Until(Func<bool> done, double seconds) => Harness.Until(Telescope, done, seconds);
 
-        internal string Server(string query)
-        {
-            using (var client = new TcpClient("127.0.0.1", Config.Server.Port))
-            {
-                NetworkStream stream = client.GetStream();
-                byte[] get = Encoding.ASCII.GetBytes("GET /" + query + " HTTP/1.1\r\n\r\n");
-                stream.Write(get, 0, get.Length);
-                return new StreamReader(stream).ReadToEnd();
-            }
-        }
+        internal string Server(string query) => Harness.Ask(Config.Server.Port, "GET /" + query + " HTTP/1.1\r\n\r\n");
 
         /// <summary>True once the controller has reported heater i on at the duty given (off for null).</summary>
         internal bool Reports(int i, double? duty, double seconds = 6)

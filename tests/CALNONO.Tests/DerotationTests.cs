@@ -2,7 +2,6 @@ using System;
 using System.Diagnostics;
 using System.IO;
 using System.Net;
-using System.Net.Sockets;
 using System.Threading;
 using CALNONO;
 using TalviRen;
@@ -46,10 +45,7 @@ namespace CALNONO.Tests
         [Fact]
         public void DerotatesWithMountProgram()
         {
-            var probe = new TcpListener(IPAddress.Loopback, 0);
-            probe.Start();
-            int port = ((IPEndPoint)probe.LocalEndpoint).Port;
-            probe.Stop();
+            int port = Harness.FreePort();
             var server = Process.Start(new ProcessStartInfo("mono", $"\"{Path.Combine(RepoRoot, "stubs", "Pwi4Server", "bin", "Debug", "net48", "Pwi4Server.exe")}\" --port {port}")
                 { UseShellExecute = false, RedirectStandardOutput = true });
             try

@@ -2,11 +2,6 @@
 // with DriverEFA talking over a pseudo-terminal to the EFA stand-in (stubs/EfaDevice; its
 // temperatures are primary 20, ambient 15, secondary 18 C). HOME is a temporary folder (test.sh).
 using System;
-using System.IO;
-using System.Net;
-using System.Net.Sockets;
-using System.Text;
-using System.Threading;
 using System.Windows.Forms;
 using Xunit;
 
@@ -22,10 +17,7 @@ namespace CALNONO.Tests
             Device = new SerialStandIn("stubs/EfaDevice/bin/Debug/net48/EfaDevice.exe");
             try
             {
-                var listener = new TcpListener(IPAddress.Loopback, 0);
-                listener.Start();
-                Config.Server.Port = ((IPEndPoint)listener.LocalEndpoint).Port;
-                listener.Stop();
+                Config.Server.Port = Harness.FreePort();
 
                 Telescope = new TelescopeClass();
                 Config.EFA.ComPortString = Device.PortName;
@@ -43,27 +35,9 @@ namespace CALNONO.Tests
         }
 
         /// <summary>Runs the program's service loop until done, or for the time given.</summary>
-        internal bool Until(Func<bool> done, double seconds)
-        {
-            DateTime end = DateTime.Now.AddSeconds(seconds);
-            while (!done() && DateTime.Now < end)
-            {
-                Telescope.Service();
-                Thread.Sleep(50);
-            }
-            return done();
-        }
+        internal bool Until(Func<bool> done, double seconds) => Harness.Until(Telescope, done, seconds);
 
-        internal string Server(string query)
-        {
-            using (var client = new TcpClient("127.0.0.1", Config.Server.Port))
-            {
-                NetworkStream stream = client.GetStream();
-                byte[] get = Encoding.ASCII.GetBytes("GET /" + query + " HTTP/1.1\r\n\r\n");
-                stream.Write(get, 0, get.Length);
-                return new StreamReader(stream).ReadToEnd();
-            }
-        }
+        internal string Server(string query) => Harness.Ask(Config.Server.Port, "GET /" + query + " HTTP/1.1\r\n\r\n");
 
         public void Dispose()
         {

@@ -2,10 +2,7 @@
 // reply, each command group, as an HTTP request or as the raw line the ASCOM driver sends, and the
 // error replies. The server listens on a free port, not on the usual 55555.
 using System;
-using System.IO;
-using System.Net;
 using System.Net.Sockets;
-using System.Text;
 using Xunit;
 
 namespace CALNONO.Tests
@@ -20,10 +17,7 @@ namespace CALNONO.Tests
         {
             Config.Server.State = 0; // no listener on the usual port while TelescopeClass starts
             var telescope = new TelescopeClass();
-            var free = new TcpListener(IPAddress.Loopback, 0);
-            free.Start();
-            port = ((IPEndPoint)free.LocalEndpoint).Port;
-            free.Stop();
+            port = Harness.FreePort();
             Config.Server.State = 1;
             Config.Server.Port = port;
             telescope.Server.startStopTheServer();
@@ -41,16 +35,7 @@ namespace CALNONO.Tests
         }
 
         /// <summary>Sends one request and reads the reply until the server closes the connection.</summary>
-        static string Ask(string request)
-        {
-            using (var client = new TcpClient("127.0.0.1", port))
-            {
-                client.ReceiveTimeout = 5000;
-                byte[] bytes = Encoding.ASCII.GetBytes(request);
-                client.GetStream().Write(bytes, 0, bytes.Length);
-                return new StreamReader(client.GetStream()).ReadToEnd();
-            }
-        }
+        static string Ask(string request) => Harness.Ask(port, request);
 
         static string Get(string query) => Ask("GET /" + query + " HTTP/1.1\r\nHost: localhost\r\n\r\n");
 
