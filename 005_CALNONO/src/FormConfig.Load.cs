@@ -175,5 +175,13 @@ namespace CALNONO
             TimerRefresh_Tick(this, EventArgs.Empty);
             formInitializing = false;
         }
+
+        protected override void OnShown(EventArgs e)
+        {
+            // Mono centres the dialog on its parent without keeping it on the screen: a parent
+            // smaller than the dialog would put SAVE and CANCEL above the top of the screen.
+            Top = Math.Max(Top, Screen.FromControl(this).WorkingArea.Top);
+            base.OnShown(e);
+        }
     }
 }
