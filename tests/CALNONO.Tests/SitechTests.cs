@@ -1,5 +1,5 @@
 using System;
-using System.IO;
+using System.Diagnostics;
 using System.Linq;
 using System.Threading;
 using System.Windows.Forms;
@@ -21,6 +21,16 @@ namespace CALNONO.Tests
                 driver.ServiceRead();
                 driver.ServiceWrite();
             }
+        }
+
+        // How many file descriptors of this process hold the port's pseudo-terminal open.
+        static int Handles(string port)
+        {
+            var ls = Process.Start(new ProcessStartInfo("sh", "-c \"ls -l /proc/$0/fd | grep -c -- \\\"-> $(readlink -f $1)$\\\"\" "
+                + Process.GetCurrentProcess().Id + " " + port) { UseShellExecute = false, RedirectStandardOutput = true });
+            string count = ls.StandardOutput.ReadToEnd();
+            ls.WaitForExit();
+            return int.Parse(count.Trim());
         }
 
         [Fact]
@@ -48,9 +58,9 @@ namespace CALNONO.Tests
                 Config.SitechDriver.IsSimulator = false;
                 Config.SitechDriver.ComPortString = device.PortName;
                 var driver = new DriverClass();
-                int openFiles = Directory.GetFileSystemEntries("/proc/self/fd").Length;
                 driver.ConnectDriver(128);
                 Assert.True(driver.IsConnected(128));
+                Assert.Equal(1, Handles(device.PortName));
                 Request.SitechDriver.Phi.EncoderAxisSet(1000);
                 Request.SitechDriver.Theta.EncoderAxisSet(-1000);
                 Run(driver, () => Status.SitechDriver.Phi.EncCountsAxis == 1000 && Status.SitechDriver.Theta.EncCountsAxis == -1000);
@@ -60,7 +70,7 @@ namespace CALNONO.Tests
 
                 driver.DisconnectDriver(128);
                 Assert.False(driver.IsConnected(128));
-                Assert.Equal(openFiles, Directory.GetFileSystemEntries("/proc/self/fd").Length);
+                Assert.Equal(0, Handles(device.PortName));
                 driver.ConnectDriver(128);
                 Assert.True(driver.IsConnected(128));
                 driver.DisconnectDriver(128);
