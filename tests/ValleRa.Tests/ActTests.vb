@@ -34,17 +34,20 @@ Public Class ActTests
     End Sub
 
     ' At the rise and set times the star is on the horizon, at the transit time on the meridian.
+    ' At LST 3.05, just after the transit, the rise and transit come one sidereal turn later.
     <Fact>
     Public Sub RiseSetTransitMeetTheHorizonAndMeridian()
         Dim Circumpolar As Boolean
         Dim Rise, SetT, Transit, Alt, Az As Double
-        ACT.RiseSetTransit(3.0, 0.3, JD, 0.5, 45, 0, Circumpolar, Rise, SetT, Transit)
-        Assert.False(Circumpolar)
-        ACT.J2000toAltAz(3.0, 0.3, 0.5 + Rise * 1.00273790935, JD, Alt, Az, 45)
-        Assert.InRange(Alt, -0.01, 0.01)
-        ACT.J2000toAltAz(3.0, 0.3, 0.5 + SetT * 1.00273790935, JD, Alt, Az, 45)
-        Assert.InRange(Alt, -0.01, 0.01)
-        ACT.J2000toAltAz(3.0, 0.3, 0.5 + Transit * 1.00273790935, JD, Alt, Az, 45)
-        Assert.InRange(Az, 179.99, 180.01)
+        For Each LST As Double In {0.5, 3.05}
+            ACT.RiseSetTransit(3.0, 0.3, JD, LST, 45, 0, Circumpolar, Rise, SetT, Transit)
+            Assert.False(Circumpolar)
+            ACT.J2000toAltAz(3.0, 0.3, LST + Rise * 1.00273790935, JD, Alt, Az, 45)
+            Assert.InRange(Alt, -0.01, 0.01)
+            ACT.J2000toAltAz(3.0, 0.3, LST + SetT * 1.00273790935, JD, Alt, Az, 45)
+            Assert.InRange(Alt, -0.01, 0.01)
+            ACT.J2000toAltAz(3.0, 0.3, LST + Transit * 1.00273790935, JD, Alt, Az, 45)
+            Assert.InRange(Az, 179.99, 180.01)
+        Next
     End Sub
 End Class
