@@ -124,13 +124,13 @@ Public Class TimeLib
         ' when the time wraps.
         If LST < 0 Then LST = LST + 24
         If LST >= 24 Then LST = LST - 24
-        GSTHr = CInt(Int(LST))
-        MinLS = CInt(Int((LST - GSTHr) * 60))
-        SecLS = CInt(Int((LST - GSTHr - MinLS / 60) * 3600))
-        MilliSecLS = CInt(Math.Round((LST - GSTHr - MinLS / 60 - SecLS / 3600) * 3600.0 * 1000.0))
-        ' Rounding can give 1000 or a slightly negative value, which Date would reject.
-        If MilliSecLS < 0 Then MilliSecLS = 0
-        If MilliSecLS > 999 Then MilliSecLS = 999
+        ' The fields are split from whole milliseconds, so that rounding in the fractional hour
+        ' cannot leave a field at -1 or 60, which Date rejects.
+        Dim LSTms As Long = CLng(Math.Round(LST * 3600000.0)) Mod 86400000
+        GSTHr = CInt(LSTms \ 3600000)
+        MinLS = CInt((LSTms \ 60000) Mod 60)
+        SecLS = CInt((LSTms \ 1000) Mod 60)
+        MilliSecLS = CInt(LSTms Mod 1000)
 
         GSTtoLST = New Date(GST.Year, GST.Month, GST.Day, GSTHr, MinLS, SecLS, MilliSecLS)
     End Function

@@ -13,6 +13,13 @@ Public Class TimeTests
         Dim LST As Date = TimeLib.GSTtoLST(GST, -75.0)
         Assert.InRange(TimeLib.LSTtoLSTRad(LST), Sky.Hms(3, 34, 56.6), Sky.Hms(3, 34, 57.6))
     End Sub
+
+    ' Whole-minute times whose fractional hour rounds just below the minute.
+    <Fact>
+    Public Sub LocalSiderealTimeOfWholeMinutes()
+        Assert.Equal(New Date(2026, 12, 16, 1, 23, 0), TimeLib.GSTtoLST(New Date(2026, 12, 16, 1, 23, 0), 0.0))
+        Assert.Equal(New Date(2026, 12, 16, 0, 46, 0), TimeLib.GSTtoLST(New Date(2026, 12, 16, 0, 16, 0), 7.5))
+    End Sub
 End Class
 
 Friend Module Sky
