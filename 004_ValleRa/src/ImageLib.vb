@@ -137,9 +137,9 @@ Public Class ImageLib
             Height = I.Height
 
             Rec = New Rectangle(0, 0, Width, Height)
-            ' The bitmap is locked in its own pixel format, so the byte layout per pixel depends
-            ' on the file.
-            BData = I.LockBits(Rec, System.Drawing.Imaging.ImageLockMode.ReadWrite, I.PixelFormat)
+            ' The bitmap is locked as 24-bit BGR whatever the file holds, which is the 3 bytes a
+            ' pixel that LoadImage and LoadImageToRGBArray step by.
+            BData = I.LockBits(Rec, System.Drawing.Imaging.ImageLockMode.ReadWrite, System.Drawing.Imaging.PixelFormat.Format24bppRgb)
             Stride = BData.Stride
             Scan0 = BData.Scan0
 

@@ -34,6 +34,23 @@ Public Class ImageTests
         File.Delete(F)
     End Sub
 
+    ' A 32-bit PNG with alpha comes back with each pixel's own red, green and blue.
+    <Fact>
+    Public Sub LoadA32BitPng()
+        Dim F As String = Path.GetTempFileName()
+        Using B As New Bitmap(3, 2, Imaging.PixelFormat.Format32bppArgb)
+            B.SetPixel(1, 1, Color.FromArgb(200, 70, 80, 90))
+            B.SetPixel(2, 0, Color.FromArgb(255, 10, 20, 30))
+            B.Save(F, Imaging.ImageFormat.Png)
+        End Using
+        Dim Im As ImageLib.ImageType, RGB(,) As ImageLib.RGBType = Nothing, W, H As Integer
+        Assert.True(ImageLib.LoadImage(F, Im))
+        Assert.Equal({70.0F, 80.0F, 90.0F, 10.0F, 20.0F, 30.0F}, {Im.DataMP(1, 1, 0), Im.DataMP(1, 1, 1), Im.DataMP(1, 1, 2), Im.DataMP(2, 0, 0), Im.DataMP(2, 0, 1), Im.DataMP(2, 0, 2)})
+        Assert.True(ImageLib.LoadImageToRGBArray(F, RGB, W, H))
+        Assert.Equal(New Byte() {70, 80, 90}, {RGB(1, 1).R, RGB(1, 1).G, RGB(1, 1).B})
+        File.Delete(F)
+    End Sub
+
     ' A star of four pixels on the first row and a one-pixel star are two regions, with their
     ' centroids and neighbour distance.
     <Fact>
