@@ -524,10 +524,7 @@ namespace CALNONO
             {
                 switch (secondString)
                 {
-                    // This key is recognised but its value is not applied, so the plate solve
-                    // program path keeps the value it was given at start-up.
-                    case "Programs":
-                        break;
+                    case "Programs": Config.TelescopeSystem.ThePrograms.PlatesolveString = thirdString; break;
 
                     case "SitechAltAzDeRotateEnabled": Config.TelescopeSystem.SitechAltAzDeRotateVisible = Convert.ToBoolean(thirdString); break;
                     case "DerotateUsePwi4Direct": Config.TelescopeSystem.DerotateUsePwi4Direct = Convert.ToBoolean(thirdString); break;
@@ -1117,10 +1114,6 @@ namespace CALNONO
 
             internal static class ThePrograms
             {
-                /// <summary>
-                /// This value is written to the config file but not read back from it, so it always
-                /// starts as the path next to the program.
-                /// </summary>
                 static internal string PlatesolveString = PathUtil.CombinePaths(Paths.CurrentExecutableDir, "PlateSolve2", "PlateSolve2.exe");
                 static internal string HartmanString = PathUtil.CombinePaths(FileUtilities.DocumentsZenbeTroInstruments, "Apps", "Hartmann", "Hartmann.exe");
                 static internal string CalPointsString = PathUtil.CombinePaths(FileUtilities.DocumentsZenbeTroInstruments, "Apps", "CalPoints", "CalPointsXP.exe");

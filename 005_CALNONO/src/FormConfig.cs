@@ -158,6 +158,7 @@ namespace CALNONO
             Config.Scripts.AutoFocus.FilterIndexBeforeImageStartAtOne = Convert.ToInt16(textBoxAutoFocusFilterNumber.Text);
             Config.Scripts.AutoFocus.SaveAllFiles = checkBoxAutoFocusSaveAllImages.Checked;
             Config.Scripts.AutoFocus.FolderString = labelAutoFocusFolder.Text;
+            Config.TelescopeSystem.ThePrograms.PlatesolveString = platesolveString;
             Config.Scripts.AutoFocus.AutoClosePlateSolve = checkBoxAutoClosePlateSolve.Checked;
             Config.Scripts.AutoFocus.AutoClosePlateSolveAfterSeconds = Convert.ToInt16(textBoxClosePlateSolveAfterSeconds.Text);
             Config.Scripts.AutoFocus.SimulateAutoFocus = checkBoxAutoFocusSimulate.Checked;

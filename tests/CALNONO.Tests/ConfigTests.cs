@@ -23,6 +23,7 @@ namespace CALNONO.Tests
             Config.EFA.HomeEncoder[1] = v * 2000;
             Config.Focuser.Offset = v + 6;
             Config.Server.Port = 50000 + (int)v;
+            Config.TelescopeSystem.ThePrograms.PlatesolveString = "/opt/solver " + v + "/PlateSolve2.exe";
         }
 
         static object[] Get() => new object[]
@@ -30,7 +31,8 @@ namespace CALNONO.Tests
             Config.Location.LongitudeDegree, Config.Location.LatitudeDegree, Config.Location.Timezone,
             Config.Scripts.PlateSolve.Bin, Config.Scripts.PlateSolve.ExposureTime, Config.Scripts.PlateSolve.PlateScaleX, Config.Scripts.PlateSolve.PlateScaleY,
             Config.TelescopeSystem.ResetTargetPaWhileSlewing, Config.Scripts.AutoFocus.StepSize_Micron, Config.Scripts.AutoFocus.RepeatCount,
-            Config.EFA.HomeEncoder[0], Config.EFA.HomeEncoder[1], Config.Focuser.Offset, Config.Server.Port
+            Config.EFA.HomeEncoder[0], Config.EFA.HomeEncoder[1], Config.Focuser.Offset, Config.Server.Port,
+            Config.TelescopeSystem.ThePrograms.PlatesolveString
         };
 
         [Fact]

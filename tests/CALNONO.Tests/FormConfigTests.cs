@@ -32,6 +32,8 @@ namespace CALNONO.Tests
                     var steps = Find<TextBox>(form, "textBoxAutoFocusSteps");
                     shown = steps.Text;
                     steps.Text = "9";
+                    // What the plate-solve button's file dialog stores.
+                    typeof(FormConfig).GetField("platesolveString", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).SetValue(form, "/opt/solver/PlateSolve2.exe");
                     Find<Button>(form, "buttonSave").PerformClick();
                 }
                 // An exception here would end in the message loop's error dialog, so it is kept.
@@ -47,9 +49,12 @@ namespace CALNONO.Tests
             Assert.Equal("7", shown);
             Assert.Equal(9, Config.Scripts.AutoFocus.Steps);
             Assert.Equal(12.5, Config.Location.LongitudeDegree);
+            Assert.Equal("/opt/solver/PlateSolve2.exe", Config.TelescopeSystem.ThePrograms.PlatesolveString);
             Config.Scripts.AutoFocus.Steps = 5;
+            Config.TelescopeSystem.ThePrograms.PlatesolveString = "";
             Assert.True(Config.ReadFile());
             Assert.Equal(9, Config.Scripts.AutoFocus.Steps);
+            Assert.Equal("/opt/solver/PlateSolve2.exe", Config.TelescopeSystem.ThePrograms.PlatesolveString);
         }
     }
 }
