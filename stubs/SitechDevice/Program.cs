@@ -2,7 +2,7 @@
 // without the hardware. It reads the bytes that DriverSitech (005_CALNONO/src/DriverSitech.cs)
 // sends on standard input and writes the controller's replies on standard output; socat joins it
 // to a pseudo-terminal:
-//   socat PTY,link=/dev/ttyUSB91,raw,echo=0 EXEC:"mono stubs/SitechDevice/bin/Debug/net48/SitechDevice.exe"
+//   socat PTY,link=/dev/ttyUSB92,raw,echo=0 EXEC:"mono stubs/SitechDevice/bin/Debug/net48/SitechDevice.exe"
 // It logs each command but the rate frame on standard error.
 //
 // Axis X is Theta, axis Y is Phi. Integers are 32-bit little-endian.

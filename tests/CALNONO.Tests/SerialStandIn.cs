@@ -1,7 +1,7 @@
 // Test fixture: joins a device stand-in of stubs/ (a console program speaking the device's bytes on
-// standard input and output) to a pseudo-terminal with socat, as CONVENTIONS.md describes. The link
-// is a /dev/ttyUSB<n> name, which Mono's SerialPort.GetPortNames() lists; the test process needs
-// LD_PRELOAD of bin/libttyshim.so (test.sh sets it) for SerialPort.Open on it.
+// standard input and output) to a pseudo-terminal with socat, which the driver opens as its serial
+// port. The link is a /dev/ttyUSB<n> name, which Mono's SerialPort.GetPortNames() lists; the test
+// process needs LD_PRELOAD of bin/libttyshim.so (test.sh sets it) for SerialPort.Open on it.
 using System;
 using System.Diagnostics;
 using System.IO;
