@@ -13,9 +13,6 @@ namespace CALNONO
     {
         Label labelInstruction = new Label();
         ListBox listBoxPorts = new ListBox();
-        Button buttonRefresh = new Button();
-        Button buttonOk = new Button();
-        Button buttonCancel = new Button();
         string portToSelect;
 
         public ComPortIdentificationDialog()
@@ -35,20 +32,9 @@ namespace CALNONO
             Controls.Add(labelInstruction);
             Controls.Add(listBoxPorts);
 
-            buttonRefresh.Text = "REFRESH";
-            buttonOk.Text = "OK";
-            buttonCancel.Text = "CANCEL";
-            buttonRefresh.Location = new Point(222, 50);
-            buttonOk.Location = new Point(12, ClientSize.Height - 35);
-            buttonCancel.Location = new Point(104, ClientSize.Height - 35);
-            foreach (Button b in new[] { buttonRefresh, buttonOk, buttonCancel })
-            {
-                b.Size = new Size(86, 23);
-                b.BackColor = SystemColors.Control;
-                b.ForeColor = Color.Black;
-                b.Font = new Font("Microsoft Sans Serif", 8.25F, FontStyle.Bold);
-                Controls.Add(b);
-            }
+            Button buttonRefresh = ConfigDialogButtons.Add(this, "REFRESH", new Point(222, 50));
+            Button buttonOk = ConfigDialogButtons.Add(this, "OK", new Point(12, ClientSize.Height - 35));
+            Button buttonCancel = ConfigDialogButtons.Add(this, "CANCEL", new Point(104, ClientSize.Height - 35));
             buttonRefresh.Click += delegate { RefreshPorts(); };
             buttonCancel.DialogResult = DialogResult.Cancel;
             buttonOk.Click += delegate
