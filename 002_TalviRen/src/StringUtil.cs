@@ -11,7 +11,7 @@ namespace TalviRen {
         public static string FormatDoubleStrict(double value, string format = null) {
             if (double.IsNaN(value) || double.IsInfinity(value))
                 throw new ArgumentException("Not a finite number: " + value.ToString(CultureInfo.InvariantCulture));
-            return value.ToString(format ?? "R", CultureInfo.InvariantCulture);
+            return value.ToStringInvariant(format);
         }
 
         public static double ParseDoubleStrict(this string text) {

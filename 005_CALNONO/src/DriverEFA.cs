@@ -310,10 +310,7 @@ namespace CALNONO
                     break;
 
                 byte[] frame = rcvBytes.GetRange(0, rcvBytes[1] + 3).ToArray();
-                byte chksum = 0;
-                for (int i = 1; i < frame.Length; i++)
-                    chksum = unchecked((byte)(chksum + frame[i]));
-                if (chksum != 0 || frame[1] < 3)
+                if (SumFromLength(frame, frame.Length) != 0 || frame[1] < 3)
                 {
                     rcvBytes.RemoveAt(0);
                     continue;
@@ -415,6 +412,15 @@ namespace CALNONO
             return new byte[] { (byte)(n >> 16), (byte)(n >> 8), (byte)n };
         }
 
+        /// <summary>The byte sum (mod 256) of the frame from its length byte up to, not including, end.</summary>
+        static byte SumFromLength(byte[] frame, int end)
+        {
+            byte sum = 0;
+            for (int i = 1; i < end; i++)
+                sum = unchecked((byte)(sum + frame[i]));
+            return sum;
+        }
+
         static byte Board(int channel)
         {
             return (byte)(channel == 0 ? EnumEfaAddress.FOC : EnumEfaAddress.ROT);
@@ -429,11 +435,7 @@ namespace CALNONO
             frame[3] = destination;
             frame[4] = (byte)cmd;
             data.CopyTo(frame, 5);
-
-            byte chksum = 0;
-            for (int i = 1; i < frame.Length - 1; i++)
-                chksum = unchecked((byte)(chksum + frame[i]));
-            frame[frame.Length - 1] = (byte)(0 - chksum);
+            frame[frame.Length - 1] = (byte)(0 - SumFromLength(frame, frame.Length - 1));
 
             try
             {

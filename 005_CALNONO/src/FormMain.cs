@@ -80,9 +80,10 @@ namespace CALNONO
         {
             DateTime start = DateTime.Now;
             telescope.Service();
-            Status.Server.DateTimeLastServiced = DateTime.Now;
-            Status.Interface.DateTimeLastUpdateLoopCompleted = DateTime.Now;
-            Status.Interface.secondRequiredForUpdateLoop = (DateTime.Now - start).TotalSeconds;
+            DateTime end = DateTime.Now;
+            Status.Server.DateTimeLastServiced = end;
+            Status.Interface.DateTimeLastUpdateLoopCompleted = end;
+            Status.Interface.secondRequiredForUpdateLoop = (end - start).TotalSeconds;
         }
 
         void timerGui_Tick(object sender, EventArgs e)
