@@ -582,15 +582,16 @@ Public Class ACT
             Dim Temp1 As Double = Sqrt(1 - x ^ 2)
             DHourAngle = Atan2(Temp1, x)
             HourAngleRise = RARadApp - DHourAngle
-            ' Elevation here holds a fraction of a solar day, not an altitude. A negative value is
-            ' moved forward once, by one sidereal turn: 2 * PI / 6.300388668550643 of a solar day.
-            Elevation = (HourAngleRise - LSTRad) / 6.300388668550643
+            ' Elevation here holds a fraction of a solar day, not an altitude. The angle still to
+            ' turn is brought within one turn; a negative value is then moved forward by one
+            ' sidereal turn: 2 * PI / 6.300388668550643 of a solar day.
+            Elevation = ((HourAngleRise - LSTRad) Mod (2 * PI)) / 6.300388668550643
             If Elevation < 0 Then Elevation = Elevation + 2 * PI / 6.300388668550643
             LTRiseRad = LTRad + Elevation * 2 * PI
 
             If LTRiseRad > 2 * PI Then LTRiseRad = LTRiseRad - 2 * PI
             HourAngleSet = RARadApp + DHourAngle
-            Elevation = (HourAngleSet - LSTRad) / 6.300388668550643
+            Elevation = ((HourAngleSet - LSTRad) Mod (2 * PI)) / 6.300388668550643
             If Elevation < 0 Then Elevation = Elevation + 2 * PI / 6.300388668550643
             LTSetRad = LTRad + Elevation * 2 * PI
 

@@ -33,20 +33,26 @@ Public Class ActTests
         Near(0.0, Dec, 0.1)
     End Sub
 
-    ' At the rise and set times the star is on the horizon, at the transit time on the meridian.
-    ' At LST 3.05, just after the transit, the rise and transit come one sidereal turn later.
+    ' At the rise and set times the star is on the horizon, at the transit time on the meridian, and
+    ' each is the coming one: with LTRad 0 it lies from 0 to 2 PI. At LST 3.05, just after the
+    ' transit, the rise and transit come one sidereal turn later. RA 0.5 at LST 6.0 rises more than a
+    ' turn behind; RA 6.0 at LST 0.2 sets more than a turn ahead.
     <Fact>
     Public Sub RiseSetTransitMeetTheHorizonAndMeridian()
         Dim Circumpolar As Boolean
         Dim Rise, SetT, Transit, Alt, Az As Double
-        For Each LST As Double In {0.5, 3.05}
-            ACT.RiseSetTransit(3.0, 0.3, JD, LST, 45, 0, Circumpolar, Rise, SetT, Transit)
+        For Each Star As Double() In {({3.0, 0.3, 0.5}), ({3.0, 0.3, 3.05}), ({0.5, 0.0, 6.0}), ({6.0, 0.0, 0.2})}
+            Dim RA As Double = Star(0), Dec As Double = Star(1), LST As Double = Star(2)
+            ACT.RiseSetTransit(RA, Dec, JD, LST, 45, 0, Circumpolar, Rise, SetT, Transit)
             Assert.False(Circumpolar)
-            ACT.J2000toAltAz(3.0, 0.3, LST + Rise * 1.00273790935, JD, Alt, Az, 45)
+            For Each T As Double In {Rise, SetT, Transit}
+                Assert.InRange(T, 0.0, 2 * PI)
+            Next
+            ACT.J2000toAltAz(RA, Dec, LST + Rise * 1.00273790935, JD, Alt, Az, 45)
             Assert.InRange(Alt, -0.01, 0.01)
-            ACT.J2000toAltAz(3.0, 0.3, LST + SetT * 1.00273790935, JD, Alt, Az, 45)
+            ACT.J2000toAltAz(RA, Dec, LST + SetT * 1.00273790935, JD, Alt, Az, 45)
             Assert.InRange(Alt, -0.01, 0.01)
-            ACT.J2000toAltAz(3.0, 0.3, LST + Transit * 1.00273790935, JD, Alt, Az, 45)
+            ACT.J2000toAltAz(RA, Dec, LST + Transit * 1.00273790935, JD, Alt, Az, 45)
             Assert.InRange(Az, 179.99, 180.01)
         Next
     End Sub
