@@ -118,6 +118,7 @@ Public Class GraphicsLib
         ' grph is first set here, so the Graphics drawing methods need LoadBaseImage to have run;
         ' DrawLine returns silently before then. Anything drawn through grph goes onto the bitmap,
         ' and the next LoadBaseImage overwrites it with the byte array.
+        If IsNothing(grph) = False Then grph.Dispose()
         grph = Graphics.FromImage(PB.Image)
     End Sub
 
@@ -314,11 +315,13 @@ Public Class GraphicsLib
     Public Sub DrawCircle(ByVal X As Double, ByVal Y As Double, ByVal R As Double, ByVal color As System.Drawing.Color, Optional ByVal Width As Integer = 1)
         Dim myPen As Pen = New Pen(color, Width)
         grph.DrawEllipse(myPen, CSng(X - R), CSng(Y - R), CSng(2 * R), CSng(2 * R))
+        myPen.Dispose()
     End Sub
 
     Public Sub DrawCircle(ByVal Center As Vect2, ByVal R As Double, ByVal color As System.Drawing.Color, Optional ByVal Width As Integer = 1)
         Dim myPen As Pen = New Pen(color, Width)
         grph.DrawEllipse(myPen, CSng(Center.X - R), CSng(Center.Y - R), CSng(2 * R), CSng(2 * R))
+        myPen.Dispose()
     End Sub
 
     ''' <summary>
@@ -483,6 +486,7 @@ Public Class GraphicsLib
         Or_ = CInt(Y)
         Fnt = New Font("Arial", Size, FontStyle.Regular, GraphicsUnit.Point, CType(0, Byte))
         If Italic = True Then
+            Fnt.Dispose()
             Fnt = New Font("Arial", Size, FontStyle.Italic, GraphicsUnit.Point, CType(0, Byte))
         End If
 
@@ -551,6 +555,8 @@ Skipper:
         ' Need a new brush for each color.
         MyBrush.Dispose()
         Fnt.Dispose()
+        mPen.Dispose()
+        myRotation.Dispose()
 
         Return X + CInt(Width)
 

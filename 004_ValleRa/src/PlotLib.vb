@@ -90,7 +90,7 @@ Public Class PlotLib
         ' InitGraphics runs again, for example after the PictureBox is resized.
         picW = pic.Width
         picH = pic.Height
-        If HaveBuffer Then videobuffer.Dispose()
+        If HaveBuffer Then grph.Dispose() : videobuffer.Dispose()
         ' Each call starts a fresh bitmap, so anything drawn earlier is gone. A zero width or
         ' height makes the Bitmap constructor throw.
         videobuffer = New Bitmap(picW, picH, Imaging.PixelFormat.Format32bppRgb)
@@ -671,6 +671,7 @@ Public Class PlotLib
     Public Sub Drawline(ByVal i0 As Double, ByVal j0 As Double, ByVal i1 As Double, ByVal j1 As Double, ByVal Color As Color)
         Dim pen As New Pen(Color)
         grph.DrawLine(pen, CInt(Round(i0)), CInt(Round(j0)), CInt(Round(i1)), CInt(Round(j1)))
+        pen.Dispose()
     End Sub
 
     '''<summary>
@@ -760,6 +761,8 @@ DoNotDrawText:
         brushText.Dispose()
         brushBG.Dispose()
         font.Dispose()
+        pen.Dispose()
+        o.Dispose()
         Return Success
     End Function
 
@@ -806,10 +809,12 @@ DoNotDrawText:
         If numLeg = 0 Then Exit Sub
         Dim font As New Font("Arial", LegendFontSize, FontStyle.Regular, GraphicsUnit.Point, 0)
         Dim size0 As SizeF = grph.MeasureString("Tqp", font)
+        font.Dispose()
         H0 = Max(Round(size0.Height), H0)
         For j = 0 To numLeg - 1
             Dim font2 As New Font("Arial", LegendFontSize, FontStyle.Regular, GraphicsUnit.Point, 0)
             Dim size As SizeF = grph.MeasureString(legString(j), font2)
+            font2.Dispose()
             ' SymW is 20 if any entry has a symbol or a line, and 0 otherwise. Every row's text is
             ' indented by the same amount, so the labels line up.
             If legSymbol(j) >= 0 Then SymW = Max(SymW, 2 * 10)
