@@ -970,8 +970,9 @@ DoNotDrawText:
         Dim xmax As Double = picW - RightMargin
         Dim ymin As Double = TopMargin
         Dim ymax As Double = picH - BottomMargin
-        ' The borders are tested in order. When the outside point is past both a y and an x
-        ' border, the x result set later replaces the y result.
+        ' The y borders are tested first. The x borders are tested on the point found so far, so
+        ' they replace the y result only when it still lies beyond a side border.
+        xclip = x1 : yclip = y1
         If y1 > ymax Then
             yclip = ymax
             If y1 - y0 <> 0 Then xclip = x0 + (x1 - x0) * (yclip - y0) / (y1 - y0)
@@ -980,11 +981,11 @@ DoNotDrawText:
             yclip = ymin
             If y1 - y0 <> 0 Then xclip = x0 + (x1 - x0) * (yclip - y0) / (y1 - y0)
         End If
-        If x1 > xmax Then
+        If xclip > xmax Then
             xclip = xmax
             If x1 - x0 <> 0 Then yclip = y0 + (y1 - y0) * (xclip - x0) / (x1 - x0)
         End If
-        If x1 < xmin Then
+        If xclip < xmin Then
             xclip = xmin
             If x1 - x0 <> 0 Then yclip = y0 + (y1 - y0) * (xclip - x0) / (x1 - x0)
         End If
