@@ -1134,10 +1134,9 @@ DoNotDrawText:
         Dim Version = System.Reflection.Assembly.GetCallingAssembly.FullName
         Dim x As Integer = Version.IndexOf("=") + 1
         Dim y As Integer = 0
-        ' This drops everything up to the first "=" and keeps 7 characters. A version of the form
-        ' a.b.c.d with single digits fills exactly those 7.
+        ' This drops everything up to the first "=" and keeps the version up to the next ",".
         Version = Version.Remove(y, x)
-        Version = Version.Remove(7)
+        Version = Version.Remove(Version.IndexOf(","))
         Return LibName + " " + Version
     End Function
 
