@@ -613,7 +613,7 @@ Public Class ACT
         Dim Tshift As Double = (LeapSeconds + 32.184) / (36525.0 * 86400.0)
         Dim L As Double
         Dim t As Double = (JD - 2451545.0#) / 36525.0 + Tshift
-        L = 102.93735 + 0.71953 * t + 0.00046 * t * t
+        L = 102.93735 + 1.71953 * t + 0.00046 * t * t
         L = L * PI / 180
         MathLib.DeSpin0To2Pi(L)
         Return L
