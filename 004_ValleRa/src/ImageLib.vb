@@ -1081,6 +1081,7 @@ Public Class ImageLib
                 ' This is the capacity of HeaderS; a header reaching 3000 cards is refused.
                 If HS = 3000 Then
                     MsgBox("Unable to read FITS file, FITS Header exceeds 3000 lines")
+                    BReader.Close()
                     Return False
                 End If
             Loop
@@ -1100,17 +1101,20 @@ Public Class ImageLib
 
             If Not GetFITSParms(Im, ErrorStr) Then
                 MsgBox("An error occurred reading one of the FITS parameters. Unable to open image.")
+                BReader.Close()
                 Return False
             End If
 
             If Im.Simple = False Then
                 MsgBox("Simple = false")
+                BReader.Close()
                 Return False
             End If
 
             ' Only these BITPIX values have a read loop below.
             If Im.BitsPerPix <> 8 And Im.BitsPerPix <> 16 And Im.BitsPerPix <> -32 And Im.BitsPerPix <> 32 Then
                 MsgBox("BitsPerPix = " & Im.BitsPerPix & " is not supported")
+                BReader.Close()
                 Return False
             End If
 
