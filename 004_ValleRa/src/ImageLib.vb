@@ -2199,13 +2199,13 @@ Public Class ImageLib
         Dim NV As Integer
         Dim S As String
 
-        Dim SW As New System.IO.StreamWriter(FullFileName, False)
-
         ' Only images with Simple true and NAxis 2 are written. LoadImage sets neither, so its
         ' results need both set first.
         If Im.Simple = False Then Exit Sub
 
         If Im.NAxis <> 2 Then Exit Sub
+
+        Dim SW As New System.IO.StreamWriter(FullFileName, False)
 
         'ImageData.BZero is Low Background level
 
