@@ -1875,9 +1875,10 @@ Public Class ImageLib
         IL = Im0.N1
         JL = Im0.N2
 
-        ' Structure assignment copies the Data array reference, not its contents, so Im1.Data and
-        ' Im0.Data are the same array and every replacement below also changes Im0.
+        ' Structure assignment copies only the Data array reference, so Im1 is given its own copy
+        ' of Data. Im0 is left as it was and every pixel is compared with the original values.
         Im1 = Im0
+        Im1.Data = CType(Im0.Data.Clone(), Single(,))
 
         For Ix = 1 To IL - 2
             For Iy = 1 To JL - 2
