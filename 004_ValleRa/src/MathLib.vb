@@ -1695,7 +1695,8 @@ Public Class MathLib
     ''' <summary>
     ''' Terms 0 through Num are fitted, which is Num + 1 unknowns. They are shifted to indices
     ''' 1..Num+1 for MatrixInversion. BP is reallocated, so any array the caller passed in is
-    ''' replaced. With N = 0 the RMS is 0/0, which is NaN.
+    ''' replaced. With N = 0 the RMS is 0/0, which is NaN, and a singular normal matrix also
+    ''' returns NaN.
     ''' </summary>
     Public Shared Function BiPolyFit(ByVal X() As Double, ByVal Y() As Double, ByVal Z() As Double, _
             ByVal N As Integer, ByRef BP() As Double, ByVal Num As Integer) As Double
@@ -1716,7 +1717,7 @@ Public Class MathLib
             Next k1
         Next i
 
-        Call MatrixInversion(Am, Bm, Num + 1)
+        If Not MatrixInversion(Am, Bm, Num + 1) Then Return Double.NaN
         For i = 0 To Num
             BP(i) = Bm(i + 1)
         Next i
@@ -1730,7 +1731,7 @@ Public Class MathLib
 
     ''' <summary>
     ''' Weighted fit: each point's row of the normal equations is scaled by W(i). The returned value
-    ''' is sqrt(sum W*r² / sum W).
+    ''' is sqrt(sum W*r² / sum W), or NaN when the normal matrix is singular.
     ''' </summary>
     Public Shared Function BiPolyFitW(ByVal W() As Double, ByVal X() As Double, ByVal Y() As Double, ByVal Z() As Double, _
             ByVal N As Integer, ByRef BP() As Double, ByVal Num As Integer) As Double
@@ -1751,7 +1752,7 @@ Public Class MathLib
             Next k1
         Next i
 
-        Call MatrixInversion(Am, Bm, Num + 1)
+        If Not MatrixInversion(Am, Bm, Num + 1) Then Return Double.NaN
         For i = 0 To Num
             BP(i) = Bm(i + 1)
         Next i
@@ -1789,7 +1790,7 @@ Public Class MathLib
             Next k1
         Next i
 
-        Call MatrixInversion(Am, Bm, Num + 1)
+        If Not MatrixInversion(Am, Bm, Num + 1) Then Return Double.NaN
         For i = 0 To Num
             BP(i) = Bm(i + 1)
         Next i
