@@ -222,6 +222,8 @@ Public Class TimeLib
         SOut = StdOut.ReadToEnd()
         StdIn.Close()
         StdOut.Close()
+        Proc.WaitForExit()
+        Proc.Dispose()
 
         LenS = Len(SOut)
         IPos = InStr(SOut, "NTP: ")
