@@ -307,6 +307,14 @@ namespace CALNONO
                 catch (Exception ex)
                 {
                     mountFailed = true;
+                    try
+                    {
+                        mount.Connected = false;
+                    }
+                    catch
+                    {
+                    }
+
                     mount = null;
 
                     Request.Rotator.Rate(0);  //stop the rotator, too
