@@ -38,14 +38,14 @@ namespace CALNONO
 
                     Status.Maxim.ImageReady = imageReady;
 
-                    // Once an image is ready, the camera goes back to full frame: offsets 0 and
-                    // NumX/NumY set to the sensor size.
+                    // Once an image is ready, the camera goes back to full frame: binning 1,
+                    // offsets 0 and NumX/NumY set to the sensor size.
                     if (imageReady)
                     {
-                        MaximLog("Set BinX = 0");
-                        Camera.BinX = 0;
-                        MaximLog("Set BinY = 0");
-                        Camera.BinY = 0;
+                        MaximLog("Set BinX = 1");
+                        Camera.BinX = 1;
+                        MaximLog("Set BinY = 1");
+                        Camera.BinY = 1;
                         MaximLog("Set StartX = 0");
                         Camera.StartX = 0;
                         MaximLog("Set StartY = 0");

@@ -28,10 +28,13 @@ namespace MaxIm
         private int _width, _height, _bin;
         private double _exposureSec, _focuserMicron;
 
+        private short _binX = 1, _binY = 1;
+
         public bool LinkEnabled { get; set; }
         public bool DisableAutoShutdown { get; set; }
-        public short BinX { get; set; } = 1;
-        public short BinY { get; set; } = 1;
+        /// <summary>As a camera does, refuses a binning below 1.</summary>
+        public short BinX { get { return _binX; } set { _binX = Binning(value); } }
+        public short BinY { get { return _binY; } set { _binY = Binning(value); } }
         public short StartX { get; set; }
         public short StartY { get; set; }
         public short NumX { get; set; } = 1024;
@@ -131,6 +134,13 @@ namespace MaxIm
             if (!m.Success)
                 throw new InvalidOperationException("Focuser position not reported by " + server);
             return double.Parse(m.Groups[1].Value, CultureInfo.InvariantCulture);
+        }
+
+        private static short Binning(short value)
+        {
+            if (value < 1)
+                throw new ArgumentException("Invalid binning " + value);
+            return value;
         }
 
         private void CheckLinked()
