@@ -290,7 +290,7 @@ namespace CALNONO
                         MaximLog("Requested ReadoutMode: " + Request.Maxim.FlagImageReadoutMode);
 
                         // Set image-specific readoutmode, if possible
-                        if (Request.Maxim.FlagImageReadoutMode >= 0 &&
+                        if (Request.Maxim.FlagImageReadoutMode >= 0 && Status.Maxim.ReadoutModes != null &&
                             Request.Maxim.FlagImageReadoutMode < Status.Maxim.ReadoutModes.Length)
                         {
                             try
@@ -340,15 +340,16 @@ namespace CALNONO
 
                         MaximLog("Expose(" + Request.Maxim.FlagImageExposure + ")");
 
-                        // The flag is cleared only if Expose accepts the exposure; otherwise the
-                        // request stays set and is tried again on the next pass.
+                        // The flag is cleared, and the image awaited, only if Expose accepts the
+                        // exposure; otherwise the request stays set and is tried again on the next
+                        // pass.
                         if (Camera.Expose(Request.Maxim.FlagImageExposure, 1, -1))
                         {
                             Request.Maxim.FlagImage = false;
                             Log.WriteString("Maxim, Taking " + Request.Maxim.FlagImageExposure + " second exposure");
+                            Status.Maxim.ImageReady = false;
+                            Status.Maxim.IsWaitingOnImage = true;
                         }
-                        Status.Maxim.ImageReady = false;
-                        Status.Maxim.IsWaitingOnImage = true;
 
                     }
                 }
