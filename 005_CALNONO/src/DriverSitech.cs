@@ -477,11 +477,10 @@ namespace CALNONO
                 {
                     byte[] dummy = new byte[5] { (byte)89, (byte)88, (byte)82, (byte)13, (byte)239 };
                     // The target position sits well past the current motor count in the direction
-                    // of travel: +1e6 counts forward or -1e8 back. The direction is taken from the
-                    // previous RateSetCountsPerSec, because that value is only updated on the next
-                    // line.
+                    // of travel: +1e6 counts forward or -1e8 back. The direction is that of the
+                    // requested rate, the one sent in this frame.
                     byte[] rateRL = BitConverter.GetBytes((int)(Status.SitechDriver.Theta.EncCountsMotor + 1.0E6));
-                    if (Status.SitechDriver.Theta.RateSetCountsPerSec < 0)
+                    if (Request.SitechDriver.Theta.Flag_RateSet_CountsPerSec < 0)
                         rateRL = BitConverter.GetBytes((int)(Status.SitechDriver.Theta.EncCountsMotor - 1.0E8));
                     Status.SitechDriver.Theta.RateSetCountsPerSec = Request.SitechDriver.Theta.Flag_RateSet_CountsPerSec;
                     // Speed is always sent as a magnitude. Direction comes only from the target
@@ -490,7 +489,7 @@ namespace CALNONO
                     if (Status.SitechDriver.Theta.RateSetCountsPerSec < 0)
                         SpeedTheta = BitConverter.GetBytes(Theta.CountsPerSec2MotorSpeed(-Status.SitechDriver.Theta.RateSetCountsPerSec));
                     byte[] rateAA = BitConverter.GetBytes((int)(Status.SitechDriver.Phi.EncCountsMotor + 1.0E6));
-                    if (Status.SitechDriver.Phi.RateSetCountsPerSec < 0)
+                    if (Request.SitechDriver.Phi.Flag_RateSet_CountsPerSec < 0)
                         rateAA = BitConverter.GetBytes((int)(Status.SitechDriver.Phi.EncCountsMotor - 1.0E8));
                     Status.SitechDriver.Phi.RateSetCountsPerSec = Request.SitechDriver.Phi.Flag_RateSet_CountsPerSec;
                     byte[] SpeedPhi = BitConverter.GetBytes(Phi.CountsPerSec2MotorSpeed(Status.SitechDriver.Phi.RateSetCountsPerSec));

@@ -78,6 +78,38 @@ namespace CALNONO.Tests
         }
 
         [Fact]
+        public void StandInAxisTurnsBackWithTheFirstFrameOfANegativeRate()
+        {
+            double period = Config.SitechDriver.TimePeriodWrite_Seconds;
+            using (var device = new SerialStandIn(StandIn))
+            {
+                Config.SitechDriver.IsSimulator = false;
+                Config.SitechDriver.ComPortString = device.PortName;
+                Config.SitechDriver.TimePeriodWrite_Seconds = 0.5;
+                var driver = new DriverClass();
+                driver.ConnectDriver(128);
+                Request.SitechDriver.Phi.RateCountsPerSec(100000);
+                // The rate turns negative at the first reply. Each reply shows the motion up to
+                // its frame, so the third ends the time that the first negative frame was in force.
+                var counts = new System.Collections.Generic.List<double>();
+                DateTime lastRead = Status.SitechDriver.DateTimeLastRead;
+                Run(driver, () =>
+                {
+                    if (Status.SitechDriver.DateTimeLastRead == lastRead) return false;
+                    lastRead = Status.SitechDriver.DateTimeLastRead;
+                    if (counts.Count == 0) Request.SitechDriver.Phi.RateCountsPerSec(-100000);
+                    counts.Add(Status.SitechDriver.Phi.EncCountsMotor);
+                    return counts.Count == 3;
+                }, 5);
+                Request.SitechDriver.Phi.RateCountsPerSec(0);
+                driver.DisconnectDriver(128);
+                Config.SitechDriver.TimePeriodWrite_Seconds = period;
+                Assert.Equal(3, counts.Count);
+                Assert.True(counts[2] < counts[1], string.Join(", ", counts));
+            }
+        }
+
+        [Fact]
         public void LeaveAcsStopsTheStatusFrames()
         {
             using (var device = new SerialStandIn(StandIn))
