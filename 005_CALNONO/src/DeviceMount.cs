@@ -38,12 +38,13 @@ namespace CALNONO
         {
             DateTime dt = System.DateTime.Now;
             
-            double elapsedTime_Sec = 0.05;// in seconds
+            double elapsedTime_Sec = 0.05;// in seconds, also for the first call
           
             try
             {
                 TimeSpan ts = (dt - dtLastService);
-                elapsedTime_Sec = ts.TotalSeconds;
+                if (dtLastService != DateTime.MinValue)
+                    elapsedTime_Sec = ts.TotalSeconds;
             }
             catch
             {

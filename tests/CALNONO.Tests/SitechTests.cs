@@ -110,6 +110,13 @@ namespace CALNONO.Tests
         }
 
         [Fact]
+        public void MountRateFromRestIsLimitedByTheAccelerationFromTheFirstCall()
+        {
+            var phi = new DeviceMountChannel(2);
+            Assert.True(phi.ServiceReturnApprovedRate(Config.Mount.Phi.MaxVelRad) < Config.Mount.Phi.MaxVelRad / 2);
+        }
+
+        [Fact]
         public void LeaveAcsStopsTheStatusFrames()
         {
             using (var device = new SerialStandIn(StandIn))
