@@ -130,7 +130,18 @@ namespace CALNONO
                 string device = "focuser";
 
 
-                int bytesRead = networkStream.EndRead(ar);
+                int bytesRead;
+                try
+                    {
+                    bytesRead = networkStream.EndRead(ar);
+                    }
+                catch (IOException)
+                    {
+                    // the client reset the connection
+                    networkStream.Close();
+                    socket.Close();
+                    return;
+                    }
                 if (bytesRead > 0)     // Only if data was read from the socket
                     {
                     // Convert it to a string

@@ -129,6 +129,18 @@ namespace CALNONO.Tests
         }
 
         [Fact]
+        public void AClientThatResetsTheConnectionLeavesTheServerRunning()
+        {
+            var client = new Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp);
+            client.Connect("127.0.0.1", port);
+            System.Threading.Thread.Sleep(200);
+            client.LingerState = new LingerOption(true, 0); // Close resets the connection
+            client.Close();
+            System.Threading.Thread.Sleep(500);
+            Assert.StartsWith("HTTP/1.1 200 OK", Ask("?device=focuser&cmd=getsystem"));
+        }
+
+        [Fact]
         public void StateZeroStopsTheListener()
         {
             try
