@@ -20,17 +20,19 @@ namespace CALNONO
         internal ServerClass() {
             }
         private void StartServerThread() {
-            Thread t = new Thread(new ThreadStart(ServerThread));
+            TcpListener listener = tcpListener;
+            Thread t = new Thread(() => ServerThread(listener));
             t.Name = "ServerThread";
             t.IsBackground = true;
             t.Start();
             }
 
-        private void ServerThread() {
-            while (IsEnabled)
+        // Each thread serves the listener it was started for, and ends once that one is replaced.
+        private void ServerThread(TcpListener listener) {
+            while (IsEnabled && listener == tcpListener)
                 {
                 try {
-                    Socket socketForClient = tcpListener.AcceptSocket();
+                    Socket socketForClient = listener.AcceptSocket();
                     ClientHandler handler = new ClientHandler(socketForClient);
                     handler.StartRead();
 
@@ -80,7 +82,10 @@ namespace CALNONO
                         IsEnabled = true;
                         StartServerThread();
                         }
-                    catch {
+                    catch (Exception e) {
+                        tcpListener = null;
+                        IsEnabled = false;
+                        Log.WriteString("Server, cannot listen on port " + Config.Server.Port + ": " + e.Message);
                         }
                     }
                 else
