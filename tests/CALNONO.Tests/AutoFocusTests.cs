@@ -71,6 +71,24 @@ namespace CALNONO.Tests
             Assert.StartsWith("AutoFocus failed: Plate-solve program not found", Status.Scripts.AutoFocus.LatestResultString);
         }
 
+        [Fact]
+        public void CameraImageHasTheRowsOfItsHeightFraction()
+        {
+            string file = Path.Combine(_images, "half-height.fits");
+            Directory.CreateDirectory(_images);
+            Request.Maxim.Connect();
+            Serve(30, () => Status.Maxim.IsConnected);
+            Request.Maxim.Image(0.1, 1, -1, 0, 0, 1, 0.5, -1);
+            Serve(30, () => Status.Maxim.ImageReady && !Request.Maxim.FlagImage);
+            Request.Maxim.Save(file);
+            Serve(30, () => Status.Maxim.ImageSaved);
+            Request.Maxim.Release(false);
+
+            string header = System.Text.Encoding.ASCII.GetString(File.ReadAllBytes(file), 0, 2880);
+            Assert.Contains("NAXIS1  = " + "1024".PadLeft(20), header);
+            Assert.Contains("NAXIS2  = " + "512".PadLeft(20), header);
+        }
+
         public void Dispose()
         {
             Request.DisconnectDevice(Status.Focuser.ID);
