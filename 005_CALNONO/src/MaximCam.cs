@@ -38,14 +38,14 @@ namespace CALNONO
 
                     Status.Maxim.ImageReady = imageReady;
 
-                    // Once an image is ready, the camera goes back to full frame: offsets 0 and
-                    // NumX/NumY set to the sensor size.
+                    // Once an image is ready, the camera goes back to full frame: binning 1,
+                    // offsets 0 and NumX/NumY set to the sensor size.
                     if (imageReady)
                     {
-                        MaximLog("Set BinX = 0");
-                        Camera.BinX = 0;
-                        MaximLog("Set BinY = 0");
-                        Camera.BinY = 0;
+                        MaximLog("Set BinX = 1");
+                        Camera.BinX = 1;
+                        MaximLog("Set BinY = 1");
+                        Camera.BinY = 1;
                         MaximLog("Set StartX = 0");
                         Camera.StartX = 0;
                         MaximLog("Set StartY = 0");
@@ -290,7 +290,7 @@ namespace CALNONO
                         MaximLog("Requested ReadoutMode: " + Request.Maxim.FlagImageReadoutMode);
 
                         // Set image-specific readoutmode, if possible
-                        if (Request.Maxim.FlagImageReadoutMode >= 0 &&
+                        if (Request.Maxim.FlagImageReadoutMode >= 0 && Status.Maxim.ReadoutModes != null &&
                             Request.Maxim.FlagImageReadoutMode < Status.Maxim.ReadoutModes.Length)
                         {
                             try
@@ -340,15 +340,16 @@ namespace CALNONO
 
                         MaximLog("Expose(" + Request.Maxim.FlagImageExposure + ")");
 
-                        // The flag is cleared only if Expose accepts the exposure; otherwise the
-                        // request stays set and is tried again on the next pass.
+                        // The flag is cleared, and the image awaited, only if Expose accepts the
+                        // exposure; otherwise the request stays set and is tried again on the next
+                        // pass.
                         if (Camera.Expose(Request.Maxim.FlagImageExposure, 1, -1))
                         {
                             Request.Maxim.FlagImage = false;
                             Log.WriteString("Maxim, Taking " + Request.Maxim.FlagImageExposure + " second exposure");
+                            Status.Maxim.ImageReady = false;
+                            Status.Maxim.IsWaitingOnImage = true;
                         }
-                        Status.Maxim.ImageReady = false;
-                        Status.Maxim.IsWaitingOnImage = true;
 
                     }
                 }
