@@ -886,14 +886,16 @@ DoNotDrawText:
     ''' Draws all symbols in the plot area
     ''' </summary>
     Private Sub DrawSymbols()
-        Dim i0 As Integer
-        Dim j0 As Integer
+        Dim i0 As Double
+        Dim j0 As Double
         Dim col As Color
         Dim type As Integer
         Dim sym As Integer
         For sym = 0 To numSymbol - 1
-            i0 = CInt(Round(ScaleXtoPixels(xSym(sym))))
-            j0 = CInt(Round(ScaleYtoPixels(ySym(sym))))
+            ' The pixels stay Double until IsInside has passed them, so the sentinel 1E+30 or a
+            ' symbol far off the plot is skipped instead of overflowing the Integer conversion.
+            i0 = Round(ScaleXtoPixels(xSym(sym)))
+            j0 = Round(ScaleYtoPixels(ySym(sym)))
             col = symColor(sym)
             type = symType(sym)
             If IsInside(i0, j0) Then DrawSymbol(i0, j0, col, type)
@@ -1068,10 +1070,12 @@ DoNotDrawText:
     Public Sub AutoSetPlotArea()
         Dim i As Integer
         Dim j As Integer
-        ' The limits start from the first point of dataset 0 whether or not a dataset has been
-        ' added. A single point gives Xmax = Xmin, and DrawPlot then draws nothing.
+        ' The limits start from the first point of dataset 0, or from the first symbol when no
+        ' dataset has been added. A single point gives Xmax = Xmin, and DrawPlot then draws
+        ' nothing.
         Xmin = xPoint(0, 0)
         Ymin = yPoint(0, 0)
+        If numGraph = 0 Then Xmin = xSym(0) : Ymin = ySym(0)
         Xmax = Xmin
         Ymax = Ymin
         For j = 0 To numGraph - 1

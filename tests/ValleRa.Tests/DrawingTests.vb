@@ -1,5 +1,6 @@
 Public Class DrawingTests
-    ' A horizontal data line at y = 0.5 is drawn in its colour where the plot scale puts it.
+    ' A horizontal data line at y = 0.5 is drawn in its colour where the plot scale puts it. A symbol
+    ' far off the plot is left out. After ResetGraph the limits fit the symbols alone.
     <Fact>
     Public Sub PlotDrawsADataLineOnAPictureBox()
         Using Pic As New PictureBox With {.Width = 300, .Height = 200}
@@ -10,6 +11,13 @@ Public Class DrawingTests
             Assert.Equal(0.3, P.ScalePixelsToX(P.ScaleXtoPixels(0.3)), 9)
             Dim Px As Color = CType(Pic.Image, Bitmap).GetPixel(CInt(P.ScaleXtoPixels(0.5)), CInt(Round(P.ScaleYtoPixels(0.5))))
             Assert.Equal(Color.Red.ToArgb(), Px.ToArgb())
+            P.AddSymbol(1.0E+12, 0.5, PlotLib.CROSS, Color.Blue)
+            P.DrawPlot(Pic)
+            P.ResetGraph()
+            P.AddSymbol(2, 3, PlotLib.CROSS, Color.Blue)
+            P.AddSymbol(4, 5, PlotLib.CROSS, Color.Blue)
+            P.AutoSetPlotArea()
+            Assert.Equal({55.0, 275.0, 160.0, 25.0}, {P.ScaleXtoPixels(2), P.ScaleXtoPixels(4), P.ScaleYtoPixels(3), P.ScaleYtoPixels(5)})
         End Using
     End Sub
 
