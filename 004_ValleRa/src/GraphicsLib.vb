@@ -50,8 +50,11 @@ Public Class GraphicsLib
         picW = PB.Width
         picH = PB.Height
         ' On a second call the old bitmap is released before a new one of the current picture box
-        ' size is made.
+        ' size is made. The picture box and grph let go of it first, as before the first
+        ' LoadBaseImage.
         If HaveBuffer Then
+            PB.Image = Nothing
+            If grph IsNot Nothing Then grph.Dispose() : grph = Nothing
             videobuffer.Dispose()
             ReDim ByteArray(0)
         End If

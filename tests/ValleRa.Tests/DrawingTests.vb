@@ -22,7 +22,8 @@ Public Class DrawingTests
     End Sub
 
     ' Colours are packed red, green, blue from the low byte. A wall in column 5 open at row 0 does
-    ' not stop the flood fill, which reaches the right part through the gap.
+    ' not stop the flood fill, which reaches the right part through the gap. Init again for a new
+    ' size leaves the picture box and line drawing usable.
     <Fact>
     Public Sub RasterLineColourAndFloodFill()
         Assert.Equal(Color.White.ToArgb(), MathLib.MakeColor(&HFFFFFF).ToArgb())
@@ -38,6 +39,14 @@ Public Class DrawingTests
             G.LoadBaseImage()
             Assert.Equal(Color.Red.ToArgb(), G.GetPix(20, 20).ToArgb())
             Assert.Equal(Color.Red.ToArgb(), G.GetPix(2, 10).ToArgb())
+            Pic.Width = 80
+            G.Init()
+            G.DrawLine(0, 0, 10, 10, Color.Red)
+            Using Shot As New Bitmap(80, 40)
+                Pic.DrawToBitmap(Shot, New Rectangle(0, 0, 80, 40))
+            End Using
+            G.LoadBaseImage()
+            Assert.Equal(80, Pic.Image.Width)
         End Using
     End Sub
 End Class
