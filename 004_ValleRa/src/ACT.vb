@@ -784,8 +784,15 @@ Public Class ACT
         ' shift in ecliptic longitude.
         If Abs(DecRad0 * 180 / PI) > 86 Then
             'Near the poles, apply the nutation in ecliptic longitude
-            CelestialToEclipticTrue(JD, RARad0, DecRad0, LambdaRad200, BetaRad200)
-            EclipticToCelestialMean(JD, LambdaRad200 + Direction * NLongitude(JD), BetaRad200, RARad1, DecRad1)
+            ' A mean place goes out with the mean obliquity and back with the true one; a true
+            ' place the other way round.
+            If Forward Then
+                CelestialToEclipticMean(JD, RARad0, DecRad0, LambdaRad200, BetaRad200)
+                EclipticToCelestialTrue(JD, LambdaRad200 + Direction * NLongitude(JD), BetaRad200, RARad1, DecRad1)
+            Else
+                CelestialToEclipticTrue(JD, RARad0, DecRad0, LambdaRad200, BetaRad200)
+                EclipticToCelestialMean(JD, LambdaRad200 + Direction * NLongitude(JD), BetaRad200, RARad1, DecRad1)
+            End If
 
             'Check for declinations that have gone over the top of the pole
             If DecRad1 > PI / 2 Then

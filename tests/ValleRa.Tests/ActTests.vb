@@ -1,6 +1,8 @@
 Public Class ActTests
     ' Published example: theta Persei, J2000 place (proper motion applied) precessed to JD 2462088.69
     ' gives the mean place 2h46m11.331s +49d20m54.54s; its apparent place is 2h46m14.390s +49d21m07.45s.
+    ' Within four degrees of the pole nutation goes through ecliptic longitude, and removing it
+    ' gives the mean place back.
     Const JD As Double = 2462088.69
 
     <Fact>
@@ -15,6 +17,10 @@ Public Class ActTests
         ACT.FromJDToJ2000(JD, RAApp, DecApp, RA0, Dec0)
         Near(Hms(2, 44, 12.975), RA0, 0.05)
         Near(Dms(49, 13, 39.9), Dec0, 0.05)
+        ACT.Nutate(True, JD, Hms(3, 0, 0), Dms(89, 21, 0), RAApp, DecApp)
+        ACT.Nutate(False, JD, RAApp, DecApp, RA0, Dec0)
+        Near(Hms(3, 0, 0) * Cos(Dec0), RA0 * Cos(Dec0), 0.01)
+        Near(Dms(89, 21, 0), Dec0, 0.01)
     End Sub
 
     ' On the meridian (LST = apparent RA) at latitude 45 a star stands at 45 + Dec degrees due south;
