@@ -1163,12 +1163,12 @@ Public Class ImageLib
 
                             ' Fix for bug in ST-7 Software that doesn't add proper sign
 
-                            If Im.BZero = 32768 And X >= 128 Then X -= 256
+                            If X >= 128 Then X -= 256
 
                             ' Example with BZero 32768: bytes 128, 100 give X = 128 - 256 = -128,
                             ' then 32768 + 256 * -128 + 100 = 100. Bytes 127, 255 give 65535. With
-                            ' any other BZero the high byte is taken as unsigned. BScale is not
-                            ' applied to 16 or 8 bit data.
+                            ' BZero 0 the same bytes 255, 255 give -1, as 16-bit FITS data is
+                            ' signed whatever the BZero. BScale is not applied to 16 or 8 bit data.
                             X = Im.BZero + 256 * X + B2
 
                             If Im.N3 > 1 Then

@@ -8,7 +8,8 @@ Public Class ImageTests
     End Function
 
     ' A 16-bit file is whole 2880-byte blocks and reads back; string cards are read without their
-    ' quotes, so DATE-OBS and OBJCTRA give a date, a Julian date and an RA.
+    ' quotes, so DATE-OBS and OBJCTRA give a date, a Julian date and an RA. With BZERO 0 the same
+    ' signed 16-bit values read as they are, 32768 lower.
     <Fact>
     Public Sub FitsWriteAndRead()
         Dim F As String = Path.GetTempFileName()
@@ -31,6 +32,10 @@ Public Class ImageTests
         Assert.Equal(New Date(2026, 12, 15, 1, 2, 3), Rd.UT)
         Assert.Equal(2461389.54309, Rd.JD, 5)
         Assert.Equal(PI * 12.5 / 12, Rd.RARad, 9)
+        Text.Encoding.ASCII.GetBytes("BZERO   = 0 /".PadRight(80)).CopyTo(B, 6 * 80)
+        File.WriteAllBytes(F, B)
+        Assert.True(ImageLib.ReadFITS(F, Rd))
+        Assert.Equal({-32768.0F, -29765.0F}, {Rd.Data(0, 0), Rd.Data(3, 3)})
         File.Delete(F)
     End Sub
 
