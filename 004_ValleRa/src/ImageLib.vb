@@ -1529,11 +1529,16 @@ Public Class ImageLib
 
         IX = CInt(MX * (Progress / 100))
 
+        G.Dispose()
         G = Graphics.FromImage(B)
         ' A Progress of 0 gives a rectangle of negative width, which draws nothing, so the bar is
         ' cleared.
         G.FillRectangle(bb, 0, 0, IX - 1, MY - 1)
+        G.Dispose()
+        bb.Dispose()
 
+        ' The bar drawn last time is released as this one replaces it.
+        If PB.Image IsNot Nothing Then PB.Image.Dispose()
         PB.Image = B
 
     End Sub
