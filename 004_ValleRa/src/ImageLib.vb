@@ -1982,12 +1982,14 @@ Public Class ImageLib
         If DMin < 0 Then DMin = 0
         DMax = DMin + Val
 
-        NP1 = CInt(N1 / Ifac)
-        NP2 = CInt(N2 / Jfac)
+        ' The grid rounds up, so a part block at the end has a cell of its own: 1000 columns by
+        ' 3 give 334 cells, the last holding column 999 alone.
+        NP1 = CInt(Math.Ceiling(N1 / Ifac))
+        NP2 = CInt(Math.Ceiling(N2 / Jfac))
 
         ReDim DSS(NP1, NP2)
-        ' Both arrays are one larger than the grid in each direction. This keeps Ix \ Ifac0 in the
-        ' output loops within bounds where N1 is not a multiple of Ifac.
+        ' Both arrays are one larger than the grid in each direction; Ix \ Ifac0 in the output
+        ' loops reaches NP1 - 1 at most.
         Dim DSSOut(NP1, NP2) As Double
 
         ' Init DSS to values from array skipping by Ifac x Jfac
@@ -2050,7 +2052,7 @@ Public Class ImageLib
 
             ' Find Median value for these pixels in consideration and return it
             ' and set its value to DSSOut
-            DSSOut(Ix0, Iy0) = FindHistogramMedian(HIST, CInt(DMin), CInt(DMax), Hval, NBins, Percentile)
+            DSSOut(Ix0, Iy0) = FindHistogramMedian(HIST, DMin, DMax, Hval, NBins, Percentile)
 
             ' New algorithm
             ' Add lower row and subtract upper row for each step
@@ -2089,7 +2091,7 @@ Public Class ImageLib
 
                 Next Xo
 
-                DSSOut(Ix0, Iy0) = FindHistogramMedian(HIST, CInt(DMin), CInt(DMax), Hval, NBins, Percentile)
+                DSSOut(Ix0, Iy0) = FindHistogramMedian(HIST, DMin, DMax, Hval, NBins, Percentile)
 
             Next Iy0
 
@@ -2138,7 +2140,7 @@ Public Class ImageLib
 
     End Sub
 
-    Private Shared Function FindHistogramMedian(ByVal Histogram() As Integer, ByVal N1 As Integer, ByVal N2 As Integer, ByVal N As Integer, ByVal Nbins As Integer, ByVal Percentile As Double) As Double
+    Private Shared Function FindHistogramMedian(ByVal Histogram() As Integer, ByVal N1 As Double, ByVal N2 As Double, ByVal N As Integer, ByVal Nbins As Integer, ByVal Percentile As Double) As Double
         ' N is the total number of values
         ' Nbins is number of bins in histogram
         ' Need to go from some min to some max

@@ -76,7 +76,8 @@ Public Class ImageTests
         Assert.Equal(Sqrt(3.25 ^ 2 + 0.25 ^ 2), St(2).Dist, 9)
     End Sub
 
-    ' Median of nine (one of them 0 in the corner), then dark subtraction and flat division.
+    ' Median of nine (one of them 0 in the corner), then dark subtraction and flat division. The
+    ' large median of a flat ramp from 0.8 to 1.2, 601 wide, follows the ramp to its last column.
     <Fact>
     Public Sub MedianFilterDarkAndFlat()
         Dim Im As ImageLib.ImageType = MakeImage(3, 3, 0), Out As ImageLib.ImageType
@@ -89,5 +90,11 @@ Public Class ImageTests
         ImageLib.FlatNormalize(Flat)
         Assert.True(ImageLib.FlatDivide(Light, Flat))
         Assert.Equal({80 / 1.5, 80 / 0.5}, {CDbl(Light.Data(0, 0)), CDbl(Light.Data(0, 1))}, New Tol(0.001))
+        Dim Ramp As ImageLib.ImageType = MakeImage(601, 4, 0)
+        For i = 0 To 600 : For j = 0 To 3 : Ramp.Data(i, j) = CSng(0.8 + 0.4 * i / 600) : Next : Next
+        ImageLib.MinMax(Ramp)
+        ImageLib.GetHistogramAuto(Ramp)
+        ImageLib.LargeMedianFilter(Ramp, Out, 2)
+        Assert.Equal({0.8, 1.0, 1.2}, {CDbl(Out.Data(0, 3)), CDbl(Out.Data(300, 0)), CDbl(Out.Data(600, 3))}, New Tol(0.01))
     End Sub
 End Class
