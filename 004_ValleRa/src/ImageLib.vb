@@ -1167,12 +1167,12 @@ Public Class ImageLib
 
                             ' Fix for bug in ST-7 Software that doesn't add proper sign
 
-                            If Im.BZero = 32768 And X >= 128 Then X -= 256
+                            If X >= 128 Then X -= 256
 
                             ' Example with BZero 32768: bytes 128, 100 give X = 128 - 256 = -128,
                             ' then 32768 + 256 * -128 + 100 = 100. Bytes 127, 255 give 65535. With
-                            ' any other BZero the high byte is taken as unsigned. BScale is not
-                            ' applied to 16 or 8 bit data.
+                            ' BZero 0 the same bytes 255, 255 give -1, as 16-bit FITS data is
+                            ' signed whatever the BZero. BScale is not applied to 16 or 8 bit data.
                             X = Im.BZero + 256 * X + B2
 
                             If Im.N3 > 1 Then
@@ -1533,11 +1533,16 @@ Public Class ImageLib
 
         IX = CInt(MX * (Progress / 100))
 
+        G.Dispose()
         G = Graphics.FromImage(B)
         ' A Progress of 0 gives a rectangle of negative width, which draws nothing, so the bar is
         ' cleared.
         G.FillRectangle(bb, 0, 0, IX - 1, MY - 1)
+        G.Dispose()
+        bb.Dispose()
 
+        ' The bar drawn last time is released as this one replaces it.
+        If PB.Image IsNot Nothing Then PB.Image.Dispose()
         PB.Image = B
 
     End Sub
@@ -1982,12 +1987,14 @@ Public Class ImageLib
         If DMin < 0 Then DMin = 0
         DMax = DMin + Val
 
-        NP1 = CInt(N1 / Ifac)
-        NP2 = CInt(N2 / Jfac)
+        ' The grid rounds up, so a part block at the end has a cell of its own: 1000 columns by
+        ' 3 give 334 cells, the last holding column 999 alone.
+        NP1 = CInt(Math.Ceiling(N1 / Ifac))
+        NP2 = CInt(Math.Ceiling(N2 / Jfac))
 
         ReDim DSS(NP1, NP2)
-        ' Both arrays are one larger than the grid in each direction. This keeps Ix \ Ifac0 in the
-        ' output loops within bounds where N1 is not a multiple of Ifac.
+        ' Both arrays are one larger than the grid in each direction; Ix \ Ifac0 in the output
+        ' loops reaches NP1 - 1 at most.
         Dim DSSOut(NP1, NP2) As Double
 
         ' Init DSS to values from array skipping by Ifac x Jfac
@@ -2050,7 +2057,7 @@ Public Class ImageLib
 
             ' Find Median value for these pixels in consideration and return it
             ' and set its value to DSSOut
-            DSSOut(Ix0, Iy0) = FindHistogramMedian(HIST, CInt(DMin), CInt(DMax), Hval, NBins, Percentile)
+            DSSOut(Ix0, Iy0) = FindHistogramMedian(HIST, DMin, DMax, Hval, NBins, Percentile)
 
             ' New algorithm
             ' Add lower row and subtract upper row for each step
@@ -2089,7 +2096,7 @@ Public Class ImageLib
 
                 Next Xo
 
-                DSSOut(Ix0, Iy0) = FindHistogramMedian(HIST, CInt(DMin), CInt(DMax), Hval, NBins, Percentile)
+                DSSOut(Ix0, Iy0) = FindHistogramMedian(HIST, DMin, DMax, Hval, NBins, Percentile)
 
             Next Iy0
 
@@ -2138,7 +2145,7 @@ Public Class ImageLib
 
     End Sub
 
-    Private Shared Function FindHistogramMedian(ByVal Histogram() As Integer, ByVal N1 As Integer, ByVal N2 As Integer, ByVal N As Integer, ByVal Nbins As Integer, ByVal Percentile As Double) As Double
+    Private Shared Function FindHistogramMedian(ByVal Histogram() As Integer, ByVal N1 As Double, ByVal N2 As Double, ByVal N As Integer, ByVal Nbins As Integer, ByVal Percentile As Double) As Double
         ' N is the total number of values
         ' Nbins is number of bins in histogram
         ' Need to go from some min to some max

@@ -8,7 +8,8 @@ Public Class ImageTests
     End Function
 
     ' A 16-bit file is whole 2880-byte blocks and reads back; string cards are read without their
-    ' quotes, so DATE-OBS and OBJCTRA give a date, a Julian date and an RA.
+    ' quotes, so DATE-OBS and OBJCTRA give a date, a Julian date and an RA. With BZERO 0 the same
+    ' signed 16-bit values read as they are, 32768 lower.
     <Fact>
     Public Sub FitsWriteAndRead()
         Dim F As String = Path.GetTempFileName()
@@ -31,6 +32,10 @@ Public Class ImageTests
         Assert.Equal(New Date(2026, 12, 15, 1, 2, 3), Rd.UT)
         Assert.Equal(2461389.54309, Rd.JD, 5)
         Assert.Equal(PI * 12.5 / 12, Rd.RARad, 9)
+        Text.Encoding.ASCII.GetBytes("BZERO   = 0 /".PadRight(80)).CopyTo(B, 6 * 80)
+        File.WriteAllBytes(F, B)
+        Assert.True(ImageLib.ReadFITS(F, Rd))
+        Assert.Equal({-32768.0F, -29765.0F}, {Rd.Data(0, 0), Rd.Data(3, 3)})
         File.Delete(F)
     End Sub
 
@@ -71,7 +76,8 @@ Public Class ImageTests
         Assert.Equal(Sqrt(3.25 ^ 2 + 0.25 ^ 2), St(2).Dist, 9)
     End Sub
 
-    ' Median of nine (one of them 0 in the corner), then dark subtraction and flat division.
+    ' Median of nine (one of them 0 in the corner), then dark subtraction and flat division. The
+    ' large median of a flat ramp from 0.8 to 1.2, 601 wide, follows the ramp to its last column.
     <Fact>
     Public Sub MedianFilterDarkAndFlat()
         Dim Im As ImageLib.ImageType = MakeImage(3, 3, 0), Out As ImageLib.ImageType
@@ -84,5 +90,11 @@ Public Class ImageTests
         ImageLib.FlatNormalize(Flat)
         Assert.True(ImageLib.FlatDivide(Light, Flat))
         Assert.Equal({80 / 1.5, 80 / 0.5}, {CDbl(Light.Data(0, 0)), CDbl(Light.Data(0, 1))}, New Tol(0.001))
+        Dim Ramp As ImageLib.ImageType = MakeImage(601, 4, 0)
+        For i = 0 To 600 : For j = 0 To 3 : Ramp.Data(i, j) = CSng(0.8 + 0.4 * i / 600) : Next : Next
+        ImageLib.MinMax(Ramp)
+        ImageLib.GetHistogramAuto(Ramp)
+        ImageLib.LargeMedianFilter(Ramp, Out, 2)
+        Assert.Equal({0.8, 1.0, 1.2}, {CDbl(Out.Data(0, 3)), CDbl(Out.Data(300, 0)), CDbl(Out.Data(600, 3))}, New Tol(0.01))
     End Sub
 End Class
