@@ -49,21 +49,26 @@ namespace CALNONO
             string result = "";
 
             // write the log file
-            int stopIndex = indexWritten;           // save fixed info since the string array is sometimes
-            int startIndex = indexServiced;         // written from a different thread
-
-            int index = stopIndex;
-            // Walks backwards from the newest entry down to, but not including, the last serviced
-            // one. Example: serviced 3, written 6 gives lines 6, 5, 4.
-            while (index != startIndex)
+            // The string array is sometimes written from a different thread, so the lines are
+            // taken under the writer's lock.
+            lock (_writeStringLocker)
             {
-                result += stringArray[index] + "\r\n";
-                index--;
-                if (index < 0)
-                    index = stringArrayLength - 1;
+                int stopIndex = indexWritten;
+                int startIndex = indexServiced;
+
+                int index = stopIndex;
+                // Walks backwards from the newest entry down to, but not including, the last serviced
+                // one. Example: serviced 3, written 6 gives lines 6, 5, 4.
+                while (index != startIndex)
+                {
+                    result += stringArray[index] + "\r\n";
+                    index--;
+                    if (index < 0)
+                        index = stringArrayLength - 1;
+                }
+                // Marks everything up to the snapshot as handled, so the next call starts after it.
+                indexServiced = stopIndex;
             }
-            // Marks everything up to the snapshot as handled, so the next call starts after it.
-            indexServiced = stopIndex;
 
             // write if there's anything to write, and the Log is writing to the FileName
             if (result != "" && Config.Log.IsWritingToFile)
