@@ -223,14 +223,14 @@ namespace CALNONO
                     if (i != -1)
                     {
                         newString1 = theString.Substring(0, i);
-                        RaSolved = Convert.ToDouble(newString1);
+                        RaSolved = newString1.ParseDoubleStrict();
                         theString = theString.Substring(i + 1);
                     }
                     i = theString.IndexOf(",");
                     if (i != -1)
                     {
                         newString1 = theString.Substring(0, i);
-                        DecSolved = Convert.ToDouble(newString1);
+                        DecSolved = newString1.ParseDoubleStrict();
                     }
                     // True only means the file was marked valid; RaSolved and DecSolved keep their
                     // incoming values for any field that had no trailing comma.
