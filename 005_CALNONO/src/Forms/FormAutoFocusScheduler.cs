@@ -30,6 +30,7 @@ namespace CALNONO.Forms
         public FormAutoFocusScheduler()
 		{
 			InitializeComponent();
+            this.checkBoxEnableAutoFocusSchedling.Checked = Status.Scripts.AutoFocus.SchedulerEnabled;
             RefreshGui();
             // Setting Value raises ValueChanged, which writes the same interval back to Status;
             // this runs after RefreshGui, so the first refresh does not depend on it.
