@@ -90,7 +90,7 @@ namespace CALNONO // Simple display formatting routines
 
             // The split is capped at 3 parts, so anything after the seconds delimiter stays in the
             // seconds part.
-            words = degs.Split(delimiterChars, 3);
+            words = degs.Split(delimiterChars, 3, StringSplitOptions.RemoveEmptyEntries);
 
             if (!StringIsNum(words[0]))
                 return 0;
@@ -137,7 +137,7 @@ namespace CALNONO // Simple display formatting routines
             char[] delimiterChars = { ' ', ',', ':', ';' };
             string[] words = null;
 
-            words = time.Split(delimiterChars, 3);
+            words = time.Split(delimiterChars, 3, StringSplitOptions.RemoveEmptyEntries);
 
             if (!StringIsNum(words[0]))
                 return 0;
