@@ -291,8 +291,9 @@ namespace CALNONO // Simple display formatting routines
             inDouble = Math.Abs(inDouble - d) * 60.0;
             m = Math.Floor(inDouble);
             s = (inDouble - m) * 60.0;
-            // round to nearest  0.01 arcsec
-            s = Math.Round(s, 2);
+            // round to nearest  0.01 arcsec, or to the places shown when fewer, so that a carry
+            // to 60 is caught below
+            s = Math.Round(s, Math.Min(2, requiredDecimalPlaces));
 
             if (s >= 60.0)
             {
