@@ -66,10 +66,13 @@ namespace CALNONO
 
             for (int ch = 0; ch < 6; ch++)
             {
-                // Readings below -200 mean no reading; that channel's slot keeps its old value for
-                // this pass.
+                // Readings below -200 mean no reading; that channel's slot is marked empty for this
+                // pass.
                 if (EFAset[ch] < -200)// No reading
+                {
+                    Status.Temperature.AllSensors.Temperature_Celcius_PlusOffset_Matrix[ch, Status.Temperature.AllSensors.index] = -273;
                     continue;
+                }
 
                 
 
