@@ -194,14 +194,11 @@ namespace CALNONO
             }
 
             /// <summary>
-            /// The flag is raised before the values are copied, so a reader running between the two
-            /// steps could pick up the previous calibration point.
+            /// The flag is raised after the values are copied, so a reader that sees it gets the
+            /// whole calibration point.
             /// </summary>
             internal static void AddCalPoint(double phiEnc, double thetaEnc, double ra2000Solved, double dec2000Solved, double lst, double jd, string timeString, string datestring)
             {
-                AddCalPoint_Flag = true;
-
-
                 AddCalPhiEnc = phiEnc;
                 AddCalThetaEnc = thetaEnc;
                 AddCalRa2000Solved = ra2000Solved;
@@ -210,6 +207,8 @@ namespace CALNONO
                 AddCalPlateSolveJD = jd;
                 AddCalTimeString = timeString;
                 AddCalDatestring = datestring;
+
+                AddCalPoint_Flag = true;
             }
 
 
