@@ -85,6 +85,12 @@ namespace CALNONO
                 IndexPlotArray_PrimaryMirror = -1;
                 IndexPlotArray_SecondaryMirror = -1;
                 IndexPlotArray_PrimaryBackplate = -1;
+                for (int i = 0; i < 4; i++)
+                {
+                    // The four series cleared above start again empty.
+                    plotArrayFull[i] = false;
+                    oldestPlotIndex[i] = 0;
+                }
             }
 
             /// <summary>
