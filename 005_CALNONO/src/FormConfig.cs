@@ -671,11 +671,13 @@ namespace CALNONO
             // that exists.
             FileUtilities.parseDirectoryAndCreateIfNotExisting(Config.Scripts.AutoFocus.FolderString);
 
-            FolderBrowserDialog folderBrowserDialog1 = new FolderBrowserDialog();
-            folderBrowserDialog1.SelectedPath = Config.Scripts.AutoFocus.FolderString;
-            if (folderBrowserDialog1.ShowDialog() == DialogResult.OK)
+            using (FolderBrowserDialog folderBrowserDialog1 = new FolderBrowserDialog())
             {
-                labelAutoFocusFolder.Text = folderBrowserDialog1.SelectedPath;
+                folderBrowserDialog1.SelectedPath = Config.Scripts.AutoFocus.FolderString;
+                if (folderBrowserDialog1.ShowDialog() == DialogResult.OK)
+                {
+                    labelAutoFocusFolder.Text = folderBrowserDialog1.SelectedPath;
+                }
             }
         }
 
