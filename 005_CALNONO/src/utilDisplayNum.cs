@@ -90,7 +90,7 @@ namespace CALNONO // Simple display formatting routines
 
             // The split is capped at 3 parts, so anything after the seconds delimiter stays in the
             // seconds part.
-            words = degs.Split(delimiterChars, 3);
+            words = degs.Split(delimiterChars, 3, StringSplitOptions.RemoveEmptyEntries);
 
             if (!StringIsNum(words[0]))
                 return 0;
@@ -137,7 +137,7 @@ namespace CALNONO // Simple display formatting routines
             char[] delimiterChars = { ' ', ',', ':', ';' };
             string[] words = null;
 
-            words = time.Split(delimiterChars, 3);
+            words = time.Split(delimiterChars, 3, StringSplitOptions.RemoveEmptyEntries);
 
             if (!StringIsNum(words[0]))
                 return 0;
@@ -291,8 +291,9 @@ namespace CALNONO // Simple display formatting routines
             inDouble = Math.Abs(inDouble - d) * 60.0;
             m = Math.Floor(inDouble);
             s = (inDouble - m) * 60.0;
-            // round to nearest  0.01 arcsec
-            s = Math.Round(s, 2);
+            // round to nearest  0.01 arcsec, or to the places shown when fewer, so that a carry
+            // to 60 is caught below
+            s = Math.Round(s, Math.Min(2, requiredDecimalPlaces));
 
             if (s >= 60.0)
             {
