@@ -6,19 +6,20 @@ namespace TalviRen.Net {
     internal class WebUtils {
         /// <summary>
         /// Throws WebException on connection failure, timeout or an error status; the response and
-        /// reader are not disposed here.
+        /// reader are closed before returning, so the connection to the host is free again.
         /// </summary>
         public static String HttpGetString( String url, int timeoutMsec ) {
 			HttpWebRequest req = (HttpWebRequest) WebRequest.Create(url);
 			req.Timeout = timeoutMsec;
 			req.KeepAlive = false;
-			WebResponse resp = req.GetResponse();
-			Stream stream = resp.GetResponseStream();
-			// Timeout alone covers only getting the response, so reading the body needs its own
-			// limit.
-			stream.ReadTimeout = timeoutMsec;
-			StreamReader streamReader = new StreamReader(stream);
-			return streamReader. ReadToEnd();
+			using (WebResponse resp = req.GetResponse()) {
+				Stream stream = resp.GetResponseStream();
+				// Timeout alone covers only getting the response, so reading the body needs its own
+				// limit.
+				stream.ReadTimeout = timeoutMsec;
+				using (StreamReader streamReader = new StreamReader(stream))
+					return streamReader. ReadToEnd();
+			}
 		}
     }
 }
