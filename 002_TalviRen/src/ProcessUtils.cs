@@ -18,9 +18,10 @@ namespace TalviRen {
         /// </summary>
         public static void StartProgram(string pathToExe) {
             if (File.Exists(pathToExe)) {
-                var p = new System.Diagnostics.Process();
-                p.StartInfo.FileName = pathToExe;
-                p.Start();
+                using (var p = new System.Diagnostics.Process()) {
+                    p.StartInfo.FileName = pathToExe;
+                    p.Start();
+                }
             }
             else {
                 throw new ArgumentException("Executable file not found: " + pathToExe);
