@@ -419,15 +419,14 @@ namespace ASCOM.CALNONO
 				}
 
 				string newString = Encoding.ASCII.GetString(bytesReceived, 0, bytes);
-				// Receiving stops on the first chunk containing the closing system tag. Any
-				// earlier chunks have been appended, so xmlResult holds the whole reply.
-				if (newString.Contains("</system>"))
+				xmlResult += newString;
+				// Receiving stops once the reply so far holds the closing system tag, also when
+				// the tag is split across two chunks.
+				if (xmlResult.Contains("</system>"))
 				{
 					// Got a full response.  Stop now.
 					keepReceiving = false;
 				}
-
-				xmlResult += newString;
 			} while (keepReceiving);
 
 			//
@@ -531,6 +530,9 @@ namespace ASCOM.CALNONO
 		{
 			string startTag = "<" + tagName + ">";
 			string endTag = "</" + tagName + ">";
+			// A missing outer tag gives null, which holds no inner tag either.
+			if (xmlText == null)
+				return null;
 			int start = xmlText.IndexOf(startTag);
 			if (start < 0)
 				return null;
@@ -559,9 +561,9 @@ namespace ASCOM.CALNONO
 						if (State == UpdaterThreadState.ConnectingToPwi)
 							EnqueueCommand("cmd=connect");
 						SocketSendMessage();
-						// The timer is restarted after every successful exchange. The 15-second
-						// give-up window therefore counts from the last success, not from thread
-						// start.
+						// The timer is restarted after every successful exchange and while idle. The
+						// 15-second give-up window therefore counts from the last success or from
+						// the connect request, not from thread start.
 						timeSinceConnect = Stopwatch.StartNew();	// Restart the timer.
 						// Only a completed send-and-receive moves ConnectingToPwi to Updating. A
 						// thrown exception skips this and is handled below.
@@ -589,6 +591,8 @@ namespace ASCOM.CALNONO
 						}
 					}
 				}
+				else
+					timeSinceConnect = Stopwatch.StartNew();	// Idle: a connect request gets its full window.
 
 				// Sleep a bit.
 				Thread.Sleep(REFRESH_INTERVAL_MSEC);

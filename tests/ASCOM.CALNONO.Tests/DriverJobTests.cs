@@ -61,6 +61,66 @@ namespace ASCOM.CALNONO.Tests
             }
         }
 
+        [Fact]
+        public void ConnectsToAServerStillStartingAfterIdleTime()
+        {
+            // The driver idles past its 15-second connect window, then asks for a program that is
+            // not running yet: it launches it (a script that does nothing) and the server answers a
+            // second later. The reply has no temperature, and its closing tag comes in two pieces.
+            string programFiles = Path.Combine(Path.GetTempPath(), "calnono" + Guid.NewGuid().ToString("N"));
+            string exe = Path.Combine(programFiles, "ZenbeTro Instruments", "CALNONO", "CALNONO.exe");
+            Directory.CreateDirectory(Path.GetDirectoryName(exe));
+            File.WriteAllText(exe, "#!/bin/sh\n");
+            Process.Start("chmod", "+x \"" + exe + "\"").WaitForExit();
+            string oldProgramFiles = Environment.GetEnvironmentVariable("PROGRAMFILES(X86)");
+            Environment.SetEnvironmentVariable("PROGRAMFILES(X86)", programFiles);
+            var server = new TcpListener(IPAddress.Loopback, 55555);
+            var focuser = new Focuser();
+            try
+            {
+                Thread.Sleep(16000);
+                new Thread(() => { Thread.Sleep(1000); server.Start(); AnswerInTwoPieces(server); }) { IsBackground = true }.Start();
+                focuser.Connected = true;
+                Assert.True(focuser.Connected);
+                Assert.Equal(1234, focuser.Position);
+                Assert.Equal(20000, focuser.MaxStep);
+                Assert.Equal(-101.0, focuser.Temperature);
+                focuser.Connected = false;
+            }
+            finally
+            {
+                focuser.Dispose();
+                server.Stop();
+                Environment.SetEnvironmentVariable("PROGRAMFILES(X86)", oldProgramFiles);
+                Directory.Delete(programFiles, true);
+            }
+        }
+
+        /// <summary>Answers every request with the same status until the listener stops.</summary>
+        static void AnswerInTwoPieces(TcpListener server)
+        {
+            const string reply = "<?xml version=\"1.0\" encoding=\"UTF-8\"?><system><date_config>2026-12-16</date_config>" +
+                "<time_config>03:00:00</time_config><config><focuser><max_position>20000</max_position></focuser></config>" +
+                "<status><focuser><connected>True</connected><connecting>False</connecting><position>1234</position>" +
+                "<moving>False</moving></focuser></status></sys";
+            try
+            {
+                while (true)
+                    using (TcpClient client = server.AcceptTcpClient())
+                    {
+                        client.NoDelay = true;
+                        NetworkStream stream = client.GetStream();
+                        stream.Read(new byte[2000], 0, 2000);
+                        byte[] first = System.Text.Encoding.ASCII.GetBytes(reply), second = System.Text.Encoding.ASCII.GetBytes("tem>\r\n");
+                        stream.Write(first, 0, first.Length);
+                        Thread.Sleep(100);
+                        stream.Write(second, 0, second.Length);
+                    }
+            }
+            catch (SocketException) { }   // the listener stopped
+            catch (InvalidOperationException) { }
+        }
+
         static Process StartCalnono(string home, string efaPort)
         {
             string config = Path.Combine(home, "ZenbeTro Instruments", "CALNONO", "Config");
