@@ -35,9 +35,9 @@ namespace ASCOM.CALNONO
 		/// <summary>Stopwatch we use to determine time since last move cmd sent.</summary>
 		Stopwatch _timeSinceLastMoveCommandSent = new Stopwatch();
 		/// <summary>Date string of the last config we received.  Used to detect changes.</summary>
-		private string _configDateSting = "";
+		private string _configDateSting = null;
 		/// <summary>Time string of the last config we received.  Used to detect changes.</summary>
-		private string _configTimeString = "";
+		private string _configTimeString = null;
 		/// <summary>Our state.</summary>
 		private UpdaterThreadState _state;
 		/// <summary>Whether the config has been read yet.</summary>
@@ -369,12 +369,19 @@ namespace ASCOM.CALNONO
 			if (sender == null)
 				return;
 
-			// Blocking call to Send. For non-blocking, use sender.BeginSend() and store the IAsyncResult for EndSend() at the
-			// end of this method.
-			sender.Send(sendBuffer, sendBuffer.Length, SocketFlags.None);
+			try
+			{
+				// Blocking call to Send. For non-blocking, use sender.BeginSend() and store the IAsyncResult for EndSend() at the
+				// end of this method.
+				sender.Send(sendBuffer, sendBuffer.Length, SocketFlags.None);
 
-			// Read back all responses.
-			Receive(sender);
+				// Read back all responses.
+				Receive(sender);
+			}
+			finally
+			{
+				sender.Close();
+			}
 		}
 
 		/// <summary>Receive standard all-around response from PWI and parse it.</summary>
@@ -437,7 +444,8 @@ namespace ASCOM.CALNONO
 			string configDate = ExtractTag("date_config", xmlResult);
 			string configTime = ExtractTag("time_config", xmlResult);
 			// The config block is reparsed only when its date or time string changes. The initial
-			// empty strings make the first response containing these tags always parse.
+			// nulls make the first response containing these tags always parse, and a response
+			// without them leaves the default travel limit.
 			if (configDate != _configDateSting || configTime != _configTimeString)
 			{
 				// Yes, it changed.
@@ -494,13 +502,17 @@ namespace ASCOM.CALNONO
 			// Figure out if we are moving.  This is complicated because we don't want to
 			// just trust CALNONO's status blindly.  If we just sent a Move cmd within a couple seconds
 			// then assume the focuser is moving.  Otherwise, we _do_ trust what PWI says.
-			if (_timeSinceLastMoveCommandSent.IsRunning && _timeSinceLastMoveCommandSent.ElapsedMilliseconds < (2 * 1000))
+			// Under the lock, so that a move sent meanwhile is not overwritten by this older status.
+			lock (_locker)
 			{
-				IsMoving = true;
-			}
-			else
-			{
-				IsMoving = movingFlag;
+				if (_timeSinceLastMoveCommandSent.IsRunning && _timeSinceLastMoveCommandSent.ElapsedMilliseconds < (2 * 1000))
+				{
+					IsMoving = true;
+				}
+				else
+				{
+					IsMoving = movingFlag;
+				}
 			}
 
 			string temperature = ExtractTag("temperature", status);
