@@ -35,9 +35,9 @@ namespace ASCOM.CALNONO
 		/// <summary>Stopwatch we use to determine time since last move cmd sent.</summary>
 		Stopwatch _timeSinceLastMoveCommandSent = new Stopwatch();
 		/// <summary>Date string of the last config we received.  Used to detect changes.</summary>
-		private string _configDateSting = "";
+		private string _configDateSting = null;
 		/// <summary>Time string of the last config we received.  Used to detect changes.</summary>
-		private string _configTimeString = "";
+		private string _configTimeString = null;
 		/// <summary>Our state.</summary>
 		private UpdaterThreadState _state;
 		/// <summary>Whether the config has been read yet.</summary>
@@ -369,12 +369,19 @@ namespace ASCOM.CALNONO
 			if (sender == null)
 				return;
 
-			// Blocking call to Send. For non-blocking, use sender.BeginSend() and store the IAsyncResult for EndSend() at the
-			// end of this method.
-			sender.Send(sendBuffer, sendBuffer.Length, SocketFlags.None);
+			try
+			{
+				// Blocking call to Send. For non-blocking, use sender.BeginSend() and store the IAsyncResult for EndSend() at the
+				// end of this method.
+				sender.Send(sendBuffer, sendBuffer.Length, SocketFlags.None);
 
-			// Read back all responses.
-			Receive(sender);
+				// Read back all responses.
+				Receive(sender);
+			}
+			finally
+			{
+				sender.Close();
+			}
 		}
 
 		/// <summary>Receive standard all-around response from PWI and parse it.</summary>
@@ -419,15 +426,14 @@ namespace ASCOM.CALNONO
 				}
 
 				string newString = Encoding.ASCII.GetString(bytesReceived, 0, bytes);
-				// Receiving stops on the first chunk containing the closing system tag. Any
-				// earlier chunks have been appended, so xmlResult holds the whole reply.
-				if (newString.Contains("</system>"))
+				xmlResult += newString;
+				// Receiving stops once the reply so far holds the closing system tag, also when
+				// the tag is split across two chunks.
+				if (xmlResult.Contains("</system>"))
 				{
 					// Got a full response.  Stop now.
 					keepReceiving = false;
 				}
-
-				xmlResult += newString;
 			} while (keepReceiving);
 
 			//
@@ -438,7 +444,8 @@ namespace ASCOM.CALNONO
 			string configDate = ExtractTag("date_config", xmlResult);
 			string configTime = ExtractTag("time_config", xmlResult);
 			// The config block is reparsed only when its date or time string changes. The initial
-			// empty strings make the first response containing these tags always parse.
+			// nulls make the first response containing these tags always parse, and a response
+			// without them leaves the default travel limit.
 			if (configDate != _configDateSting || configTime != _configTimeString)
 			{
 				// Yes, it changed.
@@ -495,13 +502,17 @@ namespace ASCOM.CALNONO
 			// Figure out if we are moving.  This is complicated because we don't want to
 			// just trust CALNONO's status blindly.  If we just sent a Move cmd within a couple seconds
 			// then assume the focuser is moving.  Otherwise, we _do_ trust what PWI says.
-			if (_timeSinceLastMoveCommandSent.IsRunning && _timeSinceLastMoveCommandSent.ElapsedMilliseconds < (2 * 1000))
+			// Under the lock, so that a move sent meanwhile is not overwritten by this older status.
+			lock (_locker)
 			{
-				IsMoving = true;
-			}
-			else
-			{
-				IsMoving = movingFlag;
+				if (_timeSinceLastMoveCommandSent.IsRunning && _timeSinceLastMoveCommandSent.ElapsedMilliseconds < (2 * 1000))
+				{
+					IsMoving = true;
+				}
+				else
+				{
+					IsMoving = movingFlag;
+				}
 			}
 
 			string temperature = ExtractTag("temperature", status);
@@ -531,6 +542,9 @@ namespace ASCOM.CALNONO
 		{
 			string startTag = "<" + tagName + ">";
 			string endTag = "</" + tagName + ">";
+			// A missing outer tag gives null, which holds no inner tag either.
+			if (xmlText == null)
+				return null;
 			int start = xmlText.IndexOf(startTag);
 			if (start < 0)
 				return null;
@@ -559,9 +573,9 @@ namespace ASCOM.CALNONO
 						if (State == UpdaterThreadState.ConnectingToPwi)
 							EnqueueCommand("cmd=connect");
 						SocketSendMessage();
-						// The timer is restarted after every successful exchange. The 15-second
-						// give-up window therefore counts from the last success, not from thread
-						// start.
+						// The timer is restarted after every successful exchange and while idle. The
+						// 15-second give-up window therefore counts from the last success or from
+						// the connect request, not from thread start.
 						timeSinceConnect = Stopwatch.StartNew();	// Restart the timer.
 						// Only a completed send-and-receive moves ConnectingToPwi to Updating. A
 						// thrown exception skips this and is handled below.
@@ -589,6 +603,8 @@ namespace ASCOM.CALNONO
 						}
 					}
 				}
+				else
+					timeSinceConnect = Stopwatch.StartNew();	// Idle: a connect request gets its full window.
 
 				// Sleep a bit.
 				Thread.Sleep(REFRESH_INTERVAL_MSEC);
