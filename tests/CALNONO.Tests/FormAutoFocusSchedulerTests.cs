@@ -10,8 +10,6 @@ namespace CALNONO.Tests
     [Collection("Config")]
     public class FormAutoFocusSchedulerTests
     {
-        static T Find<T>(Control parent, string name) where T : Control => (T)parent.Controls.Find(name, true).Single();
-
         [Fact]
         public void OpensShowingSchedulingAlreadyEnabled()
         {
@@ -22,10 +20,10 @@ namespace CALNONO.Tests
                 var focuser = new ucFocuser();
                 host.Controls.Add(focuser);
                 host.Show();
-                Find<Button>(focuser, "buttonAutoFocusSchedule").PerformClick();
+                Harness.Find<Button>(focuser, "buttonAutoFocusSchedule").PerformClick();
                 var scheduler = Application.OpenForms.OfType<FormAutoFocusScheduler>().Single(f => f.Visible);
-                Assert.True(Find<CheckBox>(scheduler, "checkBoxEnableAutoFocusSchedling").Checked);
-                Assert.True(Find<Panel>(scheduler, "panelMainControls").Enabled);
+                Assert.True(Harness.Find<CheckBox>(scheduler, "checkBoxEnableAutoFocusSchedling").Checked);
+                Assert.True(Harness.Find<Panel>(scheduler, "panelMainControls").Enabled);
                 Assert.True(Status.Scripts.AutoFocus.SchedulerEnabled);
                 scheduler.Dispose();
             }

@@ -10,8 +10,6 @@ namespace CALNONO.Tests
     [Collection("Config")]
     public class FormConfigTests
     {
-        static T Find<T>(Form form, string name) where T : Control => (T)form.Controls.Find(name, true).Single();
-
         [Fact]
         public void SaveStoresTheChangedValueAndKeepsTheOthers()
         {
@@ -28,13 +26,13 @@ namespace CALNONO.Tests
                 timer.Stop();
                 try
                 {
-                    page = Find<TabControl>(form, "tabControl").SelectedTab.Text;
-                    var steps = Find<TextBox>(form, "textBoxAutoFocusSteps");
+                    page = Harness.Find<TabControl>(form, "tabControl").SelectedTab.Text;
+                    var steps = Harness.Find<TextBox>(form, "textBoxAutoFocusSteps");
                     shown = steps.Text;
                     steps.Text = "9";
                     // What the plate-solve button's file dialog stores.
                     typeof(FormConfig).GetField("platesolveString", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).SetValue(form, "/opt/solver/PlateSolve2.exe");
-                    Find<Button>(form, "buttonSave").PerformClick();
+                    Harness.Find<Button>(form, "buttonSave").PerformClick();
                 }
                 // An exception here would end in the message loop's error dialog, so it is kept.
                 catch (System.Exception e) { error = e; }

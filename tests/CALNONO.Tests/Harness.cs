@@ -1,11 +1,13 @@
 // What several tests need of the running program: a free port for its server, its service loop
-// run until a condition holds, and a request to its server.
+// run until a condition holds, a request to its server, and a control of its windows by name.
 using System;
 using System.IO;
+using System.Linq;
 using System.Net;
 using System.Net.Sockets;
 using System.Text;
 using System.Threading;
+using System.Windows.Forms;
 
 namespace CALNONO.Tests
 {
@@ -20,6 +22,9 @@ namespace CALNONO.Tests
             listener.Stop();
             return port;
         }
+
+        /// <summary>The one control of that name within parent, at any depth.</summary>
+        internal static T Find<T>(Control parent, string name) where T : Control => (T)parent.Controls.Find(name, true).Single();
 
         /// <summary>Runs the program's service loop until done, or for the time given.</summary>
         internal static bool Until(TelescopeClass telescope, Func<bool> done, double seconds, int sleepMsec = 50)
