@@ -32,10 +32,8 @@ namespace TalviRen
         /// </summary>
         public void Run()
         {
-            string gmn = GlobalMutexName;
-            bool createdNew;
             bool haveMutex = false;
-            using (var mutex = new Mutex(false, GlobalMutexName, out createdNew))
+            using (var mutex = new Mutex(false, GlobalMutexName))
             {
                 try
                 {
