@@ -18,7 +18,7 @@ namespace TalviRen {
         /// </summary>
         public static void StartProgram(string pathToExe) {
             if (File.Exists(pathToExe)) {
-                using (var p = new System.Diagnostics.Process()) {
+                using (var p = new Process()) {
                     p.StartInfo.FileName = pathToExe;
                     p.Start();
                 }

@@ -40,7 +40,7 @@ namespace TalviRen
                     // A zero timeout tests ownership without blocking, so a second copy gives up
                     // at once.
                     try { haveMutex = mutex.WaitOne(0, false); }
-                    catch (AbandonedMutexException) { System.Diagnostics.Trace.WriteLine("Handled AbandonMutexException"); haveMutex = true; /* abandoned mutexes can be acquired */ }
+                    catch (AbandonedMutexException) { Trace.WriteLine("Handled AbandonMutexException"); haveMutex = true; /* abandoned mutexes can be acquired */ }
 
                     if (haveMutex)
                     {
