@@ -18,7 +18,7 @@ namespace TalviRen.Net {
 				// limit.
 				stream.ReadTimeout = timeoutMsec;
 				using (StreamReader streamReader = new StreamReader(stream))
-					return streamReader. ReadToEnd();
+					return streamReader.ReadToEnd();
 			}
 		}
     }
