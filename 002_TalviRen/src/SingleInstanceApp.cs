@@ -32,17 +32,15 @@ namespace TalviRen
         /// </summary>
         public void Run()
         {
-            string gmn = GlobalMutexName;
-            bool createdNew;
             bool haveMutex = false;
-            using (var mutex = new Mutex(false, GlobalMutexName, out createdNew))
+            using (var mutex = new Mutex(false, GlobalMutexName))
             {
                 try
                 {
                     // A zero timeout tests ownership without blocking, so a second copy gives up
                     // at once.
                     try { haveMutex = mutex.WaitOne(0, false); }
-                    catch (AbandonedMutexException) { System.Diagnostics.Trace.WriteLine("Handled AbandonMutexException"); haveMutex = true; /* abandoned mutexes can be acquired */ }
+                    catch (AbandonedMutexException) { Trace.WriteLine("Handled AbandonMutexException"); haveMutex = true; /* abandoned mutexes can be acquired */ }
 
                     if (haveMutex)
                     {
