@@ -35,7 +35,7 @@ namespace ASCOM.CALNONO
 		/// <summary>Stopwatch we use to determine time since last move cmd sent.</summary>
 		Stopwatch _timeSinceLastMoveCommandSent = new Stopwatch();
 		/// <summary>Date string of the last config we received.  Used to detect changes.</summary>
-		private string _configDateSting = null;
+		private string _configDateString = null;
 		/// <summary>Time string of the last config we received.  Used to detect changes.</summary>
 		private string _configTimeString = null;
 		/// <summary>Our state.</summary>
@@ -446,10 +446,10 @@ namespace ASCOM.CALNONO
 			// The config block is reparsed only when its date or time string changes. The initial
 			// nulls make the first response containing these tags always parse, and a response
 			// without them leaves the default travel limit.
-			if (configDate != _configDateSting || configTime != _configTimeString)
+			if (configDate != _configDateString || configTime != _configTimeString)
 			{
 				// Yes, it changed.
-				_configDateSting = configDate;
+				_configDateString = configDate;
 				_configTimeString = configTime;
 				string configSection = ExtractTag("config", xmlResult);
 				string focuserConfig = ExtractTag("focuser", configSection);
