@@ -336,8 +336,7 @@ namespace ASCOM.CALNONO
 		/// <returns>Socket object that has been successfully opened.</returns>
 		private Socket ConnectSocket()
 		{
-			IPHostEntry ipHostInfo = null;
-			ipHostInfo = Dns.GetHostEntry(Dns.GetHostName());
+			IPHostEntry ipHostInfo = Dns.GetHostEntry(Dns.GetHostName());
 			foreach (System.Net.IPAddress ipAddress in ipHostInfo.AddressList)
 			{
 				IPEndPoint remoteEP = new IPEndPoint(IPAddress.Parse("127.0.0.1"), 55555);
@@ -495,8 +494,7 @@ namespace ASCOM.CALNONO
 				// Convert.ToBoolean throws on anything other than "True"/"False"
 				// (case-insensitive). The exception reaches the thread loop and is treated as a
 				// lost connection when updating.
-				movingFlag = Convert.ToBoolean(moving
-					);
+				movingFlag = Convert.ToBoolean(moving);
 			}
 
 			// Figure out if we are moving.  This is complicated because we don't want to
@@ -552,8 +550,7 @@ namespace ASCOM.CALNONO
 			int end = xmlText.IndexOf(endTag, start);
 			if (end < 0)
 				return null;
-			string tag = xmlText.Substring(start, end - start);
-			return tag;
+			return xmlText.Substring(start, end - start);
 		}
 
 		/// <summary>The thread runs this method.</summary>
