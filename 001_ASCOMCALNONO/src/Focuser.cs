@@ -47,10 +47,10 @@ namespace ASCOM.CALNONO
             // client sees the creation fail.
             try
             {
-                bool startPwi3Minimized;
-                ReadProfile(out startPwi3Minimized);
+                bool startCalnonoMinimized;
+                ReadProfile(out startCalnonoMinimized);
                 _updater = new UpdaterThread(this, _log);
-                _updater.StartPwi3Minimized = startPwi3Minimized;
+                _updater.StartCalnonoMinimized = startCalnonoMinimized;
                 _updater.Start();
             }
             catch (Exception ex)
@@ -79,7 +79,7 @@ namespace ASCOM.CALNONO
             using (var form = new SetupDialog())
             {
                 form.LoggerLevel = _log.LoggerLevel;
-                form.StartPwi3Minimized = _updater.StartPwi3Minimized;
+                form.StartCalnonoMinimized = _updater.StartCalnonoMinimized;
                 var result = form.ShowDialog();
                 // Any result other than OK leaves the log level and the minimised setting
                 // untouched and writes nothing to the profile.
@@ -89,7 +89,7 @@ namespace ASCOM.CALNONO
                 }
 
                 _log.LoggerLevel = form.LoggerLevel;
-                _updater.StartPwi3Minimized = form.StartPwi3Minimized;
+                _updater.StartCalnonoMinimized = form.StartCalnonoMinimized;
 
                 // The profile is written only after both values have been applied, so what is
                 // saved matches what is running.
@@ -394,7 +394,7 @@ namespace ASCOM.CALNONO
             }
         }
 
-        private void ReadProfile(out bool startPwi3Minimized)
+        private void ReadProfile(out bool startCalnonoMinimized)
         {
             using (Profile profile = new Profile())
             {
@@ -412,7 +412,7 @@ namespace ASCOM.CALNONO
                     default: _log.LoggerLevel = LoggerLevel.Info; break;
                 }
                 // The comparison ignores case, and anything other than "true" counts as false.
-                startPwi3Minimized = profile.GetValue(_driverId, "StartPwi3Minimized", string.Empty, "false").ToLower() == "true";
+                startCalnonoMinimized = profile.GetValue(_driverId, "StartPwi3Minimized", string.Empty, "false").ToLower() == "true";
             }
         }
 
@@ -423,7 +423,7 @@ namespace ASCOM.CALNONO
                 profile.DeviceType = "Focuser";
                 // The level is saved by its enum name, which ReadProfile's switch parses back.
                 profile.WriteValue(_driverId, "LoggerLevel", _log.LoggerLevel.ToString());
-                profile.WriteValue(_driverId, "StartPwi3Minimized", _updater.StartPwi3Minimized ? "true" : "false");
+                profile.WriteValue(_driverId, "StartPwi3Minimized", _updater.StartCalnonoMinimized ? "true" : "false");
             }
         }
 

@@ -23,7 +23,7 @@ namespace ASCOM.CALNONO
 		/// <summary>Logger object to use.</summary>
 		private Logger _log;
 		/// <summary>True to start CALNONO minimized.  If false, start it normally.  This flag is satisfied only when we're specifically starting CALNONO.</summary>
-		private bool _startPwi3Minimized;
+		private bool _startCalnonoMinimized;
 		/// <summary>General lock object.</summary>
 		private object _locker = new object();
 		/// <summary>Strings we want to send.</summary>
@@ -77,10 +77,10 @@ namespace ASCOM.CALNONO
 		}
 
 		/// <summary>True to start CALNONO minimized.  If false, start it normally.  This flag is satisfied only when we're specifically starting CALNONO.</summary>
-		public bool StartPwi3Minimized
+		public bool StartCalnonoMinimized
 		{
-			get { return _startPwi3Minimized; }
-			set { _startPwi3Minimized = value; }
+			get { return _startCalnonoMinimized; }
+			set { _startCalnonoMinimized = value; }
 		}
 
 		/// <summary>Start the thread.</summary>
@@ -157,7 +157,7 @@ namespace ASCOM.CALNONO
 			private set { _maxPosition = value; }
 		}
 
-		/// <summary>Begin the process of connecting to PWI and look for updates.</summary>
+		/// <summary>Begin the process of connecting to CALNONO and look for updates.</summary>
 		public void ConnectAndStartUpdating()
 		{
 			// A second connect request while updating sets the state back to ConnectingToPwi and
@@ -172,14 +172,14 @@ namespace ASCOM.CALNONO
 			if (State == UpdaterThreadState.Disconnected || State == UpdaterThreadState.LostConnection)
 				State = UpdaterThreadState.ConnectingToPwi;
 
-			// Check and see if PWI is already running.  If it's not running, then we will need to start it.
-			if (IsPwiRunning())
+			// Check and see if CALNONO is already running.  If it's not running, then we will need to start it.
+			if (IsCalnonoRunning())
 			{
 				_log.Info("CALNONO Already Running");
 			}
 			else
 			{
-				string exe = Pwi3ExeFilePath;
+				string exe = CalnonoExeFilePath;
 				_log.Info("CALNONO doesn't seem to be running. Launching {0}", exe);
 				// A missing executable throws with a distinct error code. A failed launch throws
 				// with the default code. Either way the state has already been set to
@@ -190,7 +190,7 @@ namespace ASCOM.CALNONO
 					{
 						Process p = new Process();
 						p.StartInfo.FileName = exe;
-						if (StartPwi3Minimized)
+						if (StartCalnonoMinimized)
 						{
 							// This argument is only passed when this driver starts CALNONO. An
 							// already-running instance is left as it is.
@@ -212,10 +212,10 @@ namespace ASCOM.CALNONO
 			}
 		}
 
-		/// <summary>Call this when the last connection is removed to disconnect from PWI and stop updates.</summary>
+		/// <summary>Call this when the last connection is removed to disconnect from CALNONO and stop updates.</summary>
 		public void StopUpdating()
 		{
-			// NOTE - DO NOT actually kill PWI, even if we were the ones that started it!  Leave it running.
+			// NOTE - DO NOT actually kill CALNONO, even if we were the ones that started it!  Leave it running.
 			State = UpdaterThreadState.Disconnected;
 		}
 
@@ -247,7 +247,7 @@ namespace ASCOM.CALNONO
 
 		/// <summary>Scan through all processes to see if we can find a process named CALNONO.</summary>
 		/// <returns></returns>
-		private bool IsPwiRunning()
+		private bool IsCalnonoRunning()
 		{
 			Process[] processlist = Process.GetProcesses();
 			foreach (Process process in processlist)
@@ -286,7 +286,7 @@ namespace ASCOM.CALNONO
 		}
 
 		/// <summary>Path to the CALNONO EXE.</summary>
-		private static string Pwi3ExeFilePath
+		private static string CalnonoExeFilePath
 		{
 			get
 			{
@@ -383,7 +383,7 @@ namespace ASCOM.CALNONO
 			}
 		}
 
-		/// <summary>Receive standard all-around response from PWI and parse it.</summary>
+		/// <summary>Receive standard all-around response from CALNONO and parse it.</summary>
 		/// <param name="socket">Socket to receive from.</param>
 		private void Receive(Socket socket)
 		{
@@ -499,7 +499,7 @@ namespace ASCOM.CALNONO
 
 			// Figure out if we are moving.  This is complicated because we don't want to
 			// just trust CALNONO's status blindly.  If we just sent a Move cmd within a couple seconds
-			// then assume the focuser is moving.  Otherwise, we _do_ trust what PWI says.
+			// then assume the focuser is moving.  Otherwise, we _do_ trust what CALNONO says.
 			// Under the lock, so that a move sent meanwhile is not overwritten by this older status.
 			lock (_locker)
 			{

@@ -31,9 +31,9 @@ namespace ASCOM.CALNONO.Tests
             AnswerSetupDialog(form =>
             {
                 chosenLevel = form.LoggerLevel == LoggerLevel.Debug ? LoggerLevel.Warning : LoggerLevel.Debug;
-                chosenMinimized = !form.StartPwi3Minimized;
+                chosenMinimized = !form.StartCalnonoMinimized;
                 form.LoggerLevel = chosenLevel;
-                form.StartPwi3Minimized = chosenMinimized;
+                form.StartCalnonoMinimized = chosenMinimized;
                 form.DialogResult = DialogResult.OK;
             });
             first.SetupDialog();
@@ -42,7 +42,7 @@ namespace ASCOM.CALNONO.Tests
             LoggerLevel shownLevel = LoggerLevel.Trace;
             bool shownMinimized = !chosenMinimized;
             var second = new Focuser();
-            AnswerSetupDialog(form => { shownLevel = form.LoggerLevel; shownMinimized = form.StartPwi3Minimized; form.DialogResult = DialogResult.Cancel; });
+            AnswerSetupDialog(form => { shownLevel = form.LoggerLevel; shownMinimized = form.StartCalnonoMinimized; form.DialogResult = DialogResult.Cancel; });
             second.SetupDialog();
             second.Dispose();
             Assert.Equal(chosenLevel, shownLevel);
