@@ -298,7 +298,7 @@ namespace ASCOM.CALNONO
 		}
 
 		/// <summary>Enqueues the given command string for sending in the near future.</summary>
-		private void EnqueueCommand(string theString)
+		private void EnqueueCommand(string command)
 		{
 			lock (_locker)
 			{
@@ -309,7 +309,7 @@ namespace ASCOM.CALNONO
 					_sendIndexLastLoaded = 0;
 				// Each command is wrapped as a query string addressed to the focuser device, with
 				// a trailing '&'.
-				_sendStringArray[_sendIndexLastLoaded] = "?device=focuser&" + theString + "&";
+				_sendStringArray[_sendIndexLastLoaded] = "?device=focuser&" + command + "&";
 			}
 		}
 
