@@ -23,7 +23,7 @@ namespace ASCOM.CALNONO
 		/// <summary>Logger object to use.</summary>
 		private Logger _log;
 		/// <summary>True to start CALNONO minimized.  If false, start it normally.  This flag is satisfied only when we're specifically starting CALNONO.</summary>
-		private bool _startPwi3Minimized;
+		private bool _startCalnonoMinimized;
 		/// <summary>General lock object.</summary>
 		private object _locker = new object();
 		/// <summary>Strings we want to send.</summary>
@@ -35,7 +35,7 @@ namespace ASCOM.CALNONO
 		/// <summary>Stopwatch we use to determine time since last move cmd sent.</summary>
 		Stopwatch _timeSinceLastMoveCommandSent = new Stopwatch();
 		/// <summary>Date string of the last config we received.  Used to detect changes.</summary>
-		private string _configDateSting = null;
+		private string _configDateString = null;
 		/// <summary>Time string of the last config we received.  Used to detect changes.</summary>
 		private string _configTimeString = null;
 		/// <summary>Our state.</summary>
@@ -77,10 +77,10 @@ namespace ASCOM.CALNONO
 		}
 
 		/// <summary>True to start CALNONO minimized.  If false, start it normally.  This flag is satisfied only when we're specifically starting CALNONO.</summary>
-		public bool StartPwi3Minimized
+		public bool StartCalnonoMinimized
 		{
-			get { return _startPwi3Minimized; }
-			set { _startPwi3Minimized = value; }
+			get { return _startCalnonoMinimized; }
+			set { _startCalnonoMinimized = value; }
 		}
 
 		/// <summary>Start the thread.</summary>
@@ -157,7 +157,7 @@ namespace ASCOM.CALNONO
 			private set { _maxPosition = value; }
 		}
 
-		/// <summary>Begin the process of connecting to PWI and look for updates.</summary>
+		/// <summary>Begin the process of connecting to CALNONO and look for updates.</summary>
 		public void ConnectAndStartUpdating()
 		{
 			// A second connect request while updating sets the state back to ConnectingToPwi and
@@ -172,14 +172,14 @@ namespace ASCOM.CALNONO
 			if (State == UpdaterThreadState.Disconnected || State == UpdaterThreadState.LostConnection)
 				State = UpdaterThreadState.ConnectingToPwi;
 
-			// Check and see if PWI is already running.  If it's not running, then we will need to start it.
-			if (IsPwiRunning())
+			// Check and see if CALNONO is already running.  If it's not running, then we will need to start it.
+			if (IsCalnonoRunning())
 			{
 				_log.Info("CALNONO Already Running");
 			}
 			else
 			{
-				string exe = Pwi3ExeFilePath;
+				string exe = CalnonoExeFilePath;
 				_log.Info("CALNONO doesn't seem to be running. Launching {0}", exe);
 				// A missing executable throws with a distinct error code. A failed launch throws
 				// with the default code. Either way the state has already been set to
@@ -190,7 +190,7 @@ namespace ASCOM.CALNONO
 					{
 						Process p = new Process();
 						p.StartInfo.FileName = exe;
-						if (StartPwi3Minimized)
+						if (StartCalnonoMinimized)
 						{
 							// This argument is only passed when this driver starts CALNONO. An
 							// already-running instance is left as it is.
@@ -212,10 +212,10 @@ namespace ASCOM.CALNONO
 			}
 		}
 
-		/// <summary>Call this when the last connection is removed to disconnect from PWI and stop updates.</summary>
+		/// <summary>Call this when the last connection is removed to disconnect from CALNONO and stop updates.</summary>
 		public void StopUpdating()
 		{
-			// NOTE - DO NOT actually kill PWI, even if we were the ones that started it!  Leave it running.
+			// NOTE - DO NOT actually kill CALNONO, even if we were the ones that started it!  Leave it running.
 			State = UpdaterThreadState.Disconnected;
 		}
 
@@ -247,7 +247,7 @@ namespace ASCOM.CALNONO
 
 		/// <summary>Scan through all processes to see if we can find a process named CALNONO.</summary>
 		/// <returns></returns>
-		private bool IsPwiRunning()
+		private bool IsCalnonoRunning()
 		{
 			Process[] processlist = Process.GetProcesses();
 			foreach (Process process in processlist)
@@ -286,7 +286,7 @@ namespace ASCOM.CALNONO
 		}
 
 		/// <summary>Path to the CALNONO EXE.</summary>
-		private static string Pwi3ExeFilePath
+		private static string CalnonoExeFilePath
 		{
 			get
 			{
@@ -298,7 +298,7 @@ namespace ASCOM.CALNONO
 		}
 
 		/// <summary>Enqueues the given command string for sending in the near future.</summary>
-		private void EnqueueCommand(string theString)
+		private void EnqueueCommand(string command)
 		{
 			lock (_locker)
 			{
@@ -309,7 +309,7 @@ namespace ASCOM.CALNONO
 					_sendIndexLastLoaded = 0;
 				// Each command is wrapped as a query string addressed to the focuser device, with
 				// a trailing '&'.
-				_sendStringArray[_sendIndexLastLoaded] = "?device=focuser&" + theString + "&";
+				_sendStringArray[_sendIndexLastLoaded] = "?device=focuser&" + command + "&";
 			}
 		}
 
@@ -336,8 +336,7 @@ namespace ASCOM.CALNONO
 		/// <returns>Socket object that has been successfully opened.</returns>
 		private Socket ConnectSocket()
 		{
-			IPHostEntry ipHostInfo = null;
-			ipHostInfo = Dns.GetHostEntry(Dns.GetHostName());
+			IPHostEntry ipHostInfo = Dns.GetHostEntry(Dns.GetHostName());
 			foreach (System.Net.IPAddress ipAddress in ipHostInfo.AddressList)
 			{
 				IPEndPoint remoteEP = new IPEndPoint(IPAddress.Parse("127.0.0.1"), 55555);
@@ -384,7 +383,7 @@ namespace ASCOM.CALNONO
 			}
 		}
 
-		/// <summary>Receive standard all-around response from PWI and parse it.</summary>
+		/// <summary>Receive standard all-around response from CALNONO and parse it.</summary>
 		/// <param name="socket">Socket to receive from.</param>
 		private void Receive(Socket socket)
 		{
@@ -446,10 +445,10 @@ namespace ASCOM.CALNONO
 			// The config block is reparsed only when its date or time string changes. The initial
 			// nulls make the first response containing these tags always parse, and a response
 			// without them leaves the default travel limit.
-			if (configDate != _configDateSting || configTime != _configTimeString)
+			if (configDate != _configDateString || configTime != _configTimeString)
 			{
 				// Yes, it changed.
-				_configDateSting = configDate;
+				_configDateString = configDate;
 				_configTimeString = configTime;
 				string configSection = ExtractTag("config", xmlResult);
 				string focuserConfig = ExtractTag("focuser", configSection);
@@ -495,13 +494,12 @@ namespace ASCOM.CALNONO
 				// Convert.ToBoolean throws on anything other than "True"/"False"
 				// (case-insensitive). The exception reaches the thread loop and is treated as a
 				// lost connection when updating.
-				movingFlag = Convert.ToBoolean(moving
-					);
+				movingFlag = Convert.ToBoolean(moving);
 			}
 
 			// Figure out if we are moving.  This is complicated because we don't want to
 			// just trust CALNONO's status blindly.  If we just sent a Move cmd within a couple seconds
-			// then assume the focuser is moving.  Otherwise, we _do_ trust what PWI says.
+			// then assume the focuser is moving.  Otherwise, we _do_ trust what CALNONO says.
 			// Under the lock, so that a move sent meanwhile is not overwritten by this older status.
 			lock (_locker)
 			{
@@ -552,8 +550,7 @@ namespace ASCOM.CALNONO
 			int end = xmlText.IndexOf(endTag, start);
 			if (end < 0)
 				return null;
-			string tag = xmlText.Substring(start, end - start);
-			return tag;
+			return xmlText.Substring(start, end - start);
 		}
 
 		/// <summary>The thread runs this method.</summary>
