@@ -24,11 +24,11 @@ namespace CALNONO
         {
             // The first argument is the device ID checked by Status.IsConnectedDevice; heaters
             // derive their channel index as ID - 30, so they must stay 30 and 31.
-            Focuser = new DeviceFocuserClass(10, 150);
-            Rotator = new DeviceRotatorClass(20, 150);
-            Heater0 = new DeviceHeaterClass(30, 140);
-            Heater1 = new DeviceHeaterClass(31, 140);
-            Fans = new DeviceFansClass(35, 150);
+            Focuser = new DeviceFocuserClass((int)enumAddress.Focuser, (int)enumAddress.EFA);
+            Rotator = new DeviceRotatorClass((int)enumAddress.Rotator, (int)enumAddress.EFA);
+            Heater0 = new DeviceHeaterClass((int)enumAddress.Heater0, (int)enumAddress.DeltaTHeaterDriver);
+            Heater1 = new DeviceHeaterClass((int)enumAddress.Heater1, (int)enumAddress.DeltaTHeaterDriver);
+            Fans = new DeviceFansClass((int)enumAddress.Fans, (int)enumAddress.EFA);
             TemperatureNew = new DeviceTemperatureClass();
 
             Status.Temperature.Initialize();
@@ -47,7 +47,7 @@ namespace CALNONO
         }
         private void ServiceExamineRequestsAndPassRequestsToDriver()
         {
-            if (Status.IsConnectedDevice(1))
+            if (Status.IsConnectedDevice((int)enumAddress.Mount))
             {
 
             }
@@ -62,27 +62,27 @@ namespace CALNONO
         {
             TemperatureNew.ServiceGetStatusFromDriver();
 
-            if (Status.IsConnectedDevice(1))
+            if (Status.IsConnectedDevice((int)enumAddress.Mount))
             {
 
             }
-            if (Status.IsConnectedDevice(10))
+            if (Status.IsConnectedDevice((int)enumAddress.Focuser))
             {
                 Focuser.ServiceGetStatusFromDriver();
             }
-            if (Status.IsConnectedDevice(20))
+            if (Status.IsConnectedDevice((int)enumAddress.Rotator))
             {
                 Rotator.ServiceGetStatusFromDriver();
             }
-            if (Status.IsConnectedDevice(35))
+            if (Status.IsConnectedDevice((int)enumAddress.Fans))
             {
                 Fans.ServiceGetStatusFromDriver();
             }
-            if (Status.IsConnectedDevice(30))
+            if (Status.IsConnectedDevice((int)enumAddress.Heater0))
             {
                 Heater0.ServiceGetStatusFromDriver();
             }
-            if (Status.IsConnectedDevice(31))
+            if (Status.IsConnectedDevice((int)enumAddress.Heater1))
             {
                 Heater1.ServiceGetStatusFromDriver();
             }

@@ -18,7 +18,7 @@ namespace CALNONO
         internal DeviceMountChannel(int theID)
         {
             ID = theID;
-            if (theID == 2)
+            if (theID == (int)enumAddress.MountPhi)
             {
                 idString = "Phi";
                 IsPhi = true;

@@ -31,13 +31,13 @@ namespace CALNONO
 
             switch (theDriverID)
             {
-                case 150: // EFA
+                case (int)enumAddress.EFA:
                     returnValue = Status.EFADriver.IsConnected;
                     break;
-                case 128: // Sitech
+                case (int)enumAddress.Sitech:
                     returnValue = Status.SitechDriver.IsConnected;
                     break;
-                case 140: // DeltaT
+                case (int)enumAddress.DeltaTHeaterDriver:
                     returnValue = Status.DeltaTHeaterDriver.IsConnected;
                     break;
             }
@@ -51,14 +51,14 @@ namespace CALNONO
             {
                 // EFA and DeltaT connect by setting a request that the main thread services.
                 // Sitech is connected directly on the caller's thread.
-                case 150: // EFA
+                case (int)enumAddress.EFA:
                     // connect via main thread
                     Request.EFADriver.Connect();
                     break;
-                case 128: // Sitech
+                case (int)enumAddress.Sitech:
                     Sitech.Connect();
                     break;
-                case 140: // DeltaT
+                case (int)enumAddress.DeltaTHeaterDriver:
                     // connect via main thread
                     Request.DeltaTHeaterDriver.Connect();
                     break;
@@ -74,15 +74,15 @@ namespace CALNONO
         {
             switch (driverID)
             {
-                case 150: // EFA
+                case (int)enumAddress.EFA:
                     if (Status.EFADriver.IsConnected)
                         Request.EFADriver.Disconnect();
                     break;
-                case 140: // DeltaT
+                case (int)enumAddress.DeltaTHeaterDriver:
                     if (Status.DeltaTHeaterDriver.IsConnected)
                         Request.DeltaTHeaterDriver.Disconnect();
                     break;
-                case 128: // Sitech
+                case (int)enumAddress.Sitech:
                     if (Status.SitechDriver.IsConnected)
                         Sitech.Disconnect();
                     break;
@@ -103,7 +103,7 @@ namespace CALNONO
             // *********************************
             // *** Get Sitech state variables ***
             // *********************************
-            if (IsConnected(128))
+            if (IsConnected((int)enumAddress.Sitech))
             {
                 DateTime dtNow = DateTime.Now;
 
@@ -116,7 +116,7 @@ namespace CALNONO
             // ********************************
             // get the status from the driver
             // service every 0.3 seconds
-            if ((Status.DeltaTHeaterDriver.IsBusyConnecting) || (IsConnected(140)))
+            if ((Status.DeltaTHeaterDriver.IsBusyConnecting) || (IsConnected((int)enumAddress.DeltaTHeaterDriver)))
             {
                 DateTime dtNow = DateTime.Now;
 
@@ -154,7 +154,7 @@ namespace CALNONO
             // *********************************
             // *** Write Sitech commands **
             // *********************************
-            if (IsConnected(128))
+            if (IsConnected((int)enumAddress.Sitech))
             {
                 DateTime dtNow = DateTime.Now;
 
@@ -170,7 +170,7 @@ namespace CALNONO
             // ********************************
             // *** Write DeltaT commands ***
             // ********************************
-            if ((Status.DeltaTHeaterDriver.IsBusyConnecting) || (IsConnected(140)))
+            if ((Status.DeltaTHeaterDriver.IsBusyConnecting) || (IsConnected((int)enumAddress.DeltaTHeaterDriver)))
             {
                 DeltaTHeater.ServiceWriteIfNeeded();
             }

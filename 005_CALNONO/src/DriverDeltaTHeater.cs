@@ -16,7 +16,7 @@ namespace CALNONO
         DateTime dtRequestedConnect;
         DateTime dtLastServiceRead;
 
-        internal int ID = 140;
+        internal int ID = (int)enumAddress.DeltaTHeaterDriver;
         private System.Timers.Timer TimerMessages = null;
 
         double[] lastTemp_ForDebug = new double[3] { 10000, 10000, 10000 };

@@ -9,7 +9,7 @@ namespace CALNONO
     {
         internal DriverSitechChannel Phi, Theta;
         
-        internal int ID = 128;
+        internal int ID = (int)enumAddress.Sitech;
         System.IO.Ports.SerialPort serialPort;
 
         System.DateTime dtGotoACS_Sent = System.DateTime.Now.AddSeconds(-1000);
@@ -19,8 +19,8 @@ namespace CALNONO
 
         internal DriverSitech()
         {
-            Phi = new DriverSitechChannel(129);
-            Theta = new DriverSitechChannel(130);
+            Phi = new DriverSitechChannel((int)enumAddress.SitechPhi);
+            Theta = new DriverSitechChannel((int)enumAddress.SitechTheta);
         }
 
         /// <summary>
@@ -585,7 +585,7 @@ namespace CALNONO
         internal DriverSitechChannel(int theID)
         {
             // Only ID 129 marks the Phi channel; any other ID is treated as not Phi.
-            if (theID == 129)
+            if (theID == (int)enumAddress.SitechPhi)
                 IsPhi = true;
             else
                 IsPhi = false;

@@ -18,24 +18,24 @@ namespace CALNONO
         {
             switch (deviceID)
             {
-                case 1: //Telescope mount
+                case (int)enumAddress.Mount:
                     Mount.Flag_Disconnect = true;
                     break;
-                case 10: //Focuser
+                case (int)enumAddress.Focuser:
                     Focuser.Flag_Disconnect = true;
                     break;
-                case 20: //Rotator
+                case (int)enumAddress.Rotator:
                     Rotator.Flag_Disconnect = true;
                     break;
-                case 35: //Fans
+                case (int)enumAddress.Fans:
                     Fans.Flag_Disconnect = true;
                     break;
                 // IDs 30 and 31 select index 0 and 1 of the heater flag arrays, so these arrays
                 // must stay at least two long.
-                case 30: //Heater 0
+                case (int)enumAddress.Heater0:
                     Heater.Flag_Disconnect[0] = true;
                     break;
-                case 31: //Heater 1
+                case (int)enumAddress.Heater1:
                     Heater.Flag_Disconnect[1] = true;
                     break;
             }
@@ -45,22 +45,22 @@ namespace CALNONO
         {
             switch (deviceID)
             {
-                case 1: //Telescope mount
+                case (int)enumAddress.Mount:
                     Mount.Flag_Connect = true;
                     break;
-                case 10: //Focuser
+                case (int)enumAddress.Focuser:
                     Focuser.Flag_Connect = true;
                     break;
-                case 20: //Rotator
+                case (int)enumAddress.Rotator:
                     Rotator.Flag_Connect = true;
                     break;
-                case 35: //Fans
+                case (int)enumAddress.Fans:
                     Fans.Flag_Connect = true;
                     break;
-                case 30: //Heater 0
+                case (int)enumAddress.Heater0:
                     Heater.Flag_Connect[0] = true;
                     break;
-                case 31: //Heater 1
+                case (int)enumAddress.Heater1:
                     Heater.Flag_Connect[1] = true;
                     break;
             }

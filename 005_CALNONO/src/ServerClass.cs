@@ -222,8 +222,8 @@ namespace CALNONO
                             j = s.IndexOf("cmd=");
                             if (j > 0)
                                 {
-                                if (s.IndexOf("cmd=connect") > 0) Request.ConnectDevice(10);
-                                else if (s.IndexOf("cmd=disconnect") > 0) Request.DisconnectDevice(10);
+                                if (s.IndexOf("cmd=connect") > 0) Request.ConnectDevice((int)enumAddress.Focuser);
+                                else if (s.IndexOf("cmd=disconnect") > 0) Request.DisconnectDevice((int)enumAddress.Focuser);
                                 else if (s.IndexOf("cmd=move") > 0)
                                     {
                                     try
@@ -280,8 +280,8 @@ namespace CALNONO
                             j = s.IndexOf("cmd=");
                             if (j > 0)
                                 {
-                                if (s.IndexOf("cmd=connect") > 0) Request.ConnectDevice(20);
-                                else if (s.IndexOf("cmd=disconnect") > 0) Request.DisconnectDevice(20);
+                                if (s.IndexOf("cmd=connect") > 0) Request.ConnectDevice((int)enumAddress.Rotator);
+                                else if (s.IndexOf("cmd=disconnect") > 0) Request.DisconnectDevice((int)enumAddress.Rotator);
                                 else if (s.IndexOf("cmd=move") > 0)
                                     {
                                     try
@@ -320,8 +320,8 @@ namespace CALNONO
                             }
                         else if (device == "mount")
                             {
-                            if (s.IndexOf("cmd=connect") > 0) Request.ConnectDevice(1);
-                            if (s.IndexOf("cmd=disconnect") > 0) Request.DisconnectDevice(1);
+                            if (s.IndexOf("cmd=connect") > 0) Request.ConnectDevice((int)enumAddress.Mount);
+                            if (s.IndexOf("cmd=disconnect") > 0) Request.DisconnectDevice((int)enumAddress.Mount);
                             if (s.IndexOf("cmd=move") > 0)
                                 {
                                 try
@@ -576,9 +576,9 @@ namespace CALNONO
                     }
                 responseBody	+= "</rotator>";
                 responseBody	+= "<mount>";
-                if (Status.IsConnectedDevice(1))
+                if (Status.IsConnectedDevice((int)enumAddress.Mount))
                     {
-                    responseBody	= responseBody + "<connected>" + Status.IsConnectedDevice(1).ToString() + "</connected>";
+                    responseBody	= responseBody + "<connected>" + Status.IsConnectedDevice((int)enumAddress.Mount).ToString() + "</connected>";
                     responseBody	= responseBody + "<moving>" + Status.Mount.IsSlewing.ToString() + "</moving>";
                     responseBody	= responseBody + "<tracking>" + Status.Mount.TargetIsActive.ToString() + "</tracking>";
                     responseBody	= responseBody + "<ra>" + utilDisplayNum.RadToHMS(Status.Mount.Ra, 3) + "</ra>";

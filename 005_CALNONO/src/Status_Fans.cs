@@ -4,8 +4,8 @@ namespace CALNONO
     {
         internal static class Fans
         {
-            internal static int DriverID = 150;
-            internal static int ID = 35;
+            internal static int DriverID = (int)enumAddress.EFA;
+            internal static int ID = (int)enumAddress.Fans;
             internal static string StringStatus = "Fans";
             internal static System.Drawing.Color ColorStatus = System.Drawing.Color.FromArgb(128, 128, 128);
             internal static bool IsOn = false;

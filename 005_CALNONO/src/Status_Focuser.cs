@@ -7,7 +7,7 @@ namespace CALNONO
         internal static class Focuser
         {
             internal static int DriverID = 0;
-            internal static int ID = 10;
+            internal static int ID = (int)enumAddress.Focuser;
             internal static string StringStatus = "Focuser";
             internal static System.Drawing.Color ColorStatus = System.Drawing.Color.FromArgb(128, 128, 128);
             internal static double PositionMicron = 10000;

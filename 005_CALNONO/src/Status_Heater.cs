@@ -7,8 +7,8 @@ namespace CALNONO
         /// </summary>
         internal static class Heater
         {
-            internal static int DriverID = 140;
-            internal static int[] ID = new int[2] { 30, 31 };
+            internal static int DriverID = (int)enumAddress.DeltaTHeaterDriver;
+            internal static int[] ID = new int[2] { (int)enumAddress.Heater0, (int)enumAddress.Heater1 };
             internal static string[] StringStatus = new string[2] { "Prim Heat", "Sec Heat" };
             internal static System.Drawing.Color[] ColorStatus = new System.Drawing.Color[2] { System.Drawing.Color.FromArgb(128, 128, 128), System.Drawing.Color.FromArgb(128, 128, 128) };
             internal static bool[] PowerIsOn = new bool[2];

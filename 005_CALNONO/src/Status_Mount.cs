@@ -6,8 +6,8 @@ namespace CALNONO
    {
       internal static class Mount
       {
-         internal static int DriverID = 128;
-         internal static int ID = 1;
+         internal static int DriverID = (int)enumAddress.Sitech;
+         internal static int ID = (int)enumAddress.Mount;
          internal static string StringStatus = "Mount";
          internal static System.Drawing.Color ColorStatus = System.Drawing.Color.FromArgb(128, 128, 128);
 

@@ -7,7 +7,7 @@ namespace CALNONO
         internal static class Rotator
         {
             internal static int DriverID = 0;
-            internal static int ID = 20;
+            internal static int ID = (int)enumAddress.Rotator;
             internal static string StringStatus = "Rotator";
             internal static System.Drawing.Color ColorStatus = System.Drawing.Color.FromArgb(128, 128, 128);
             internal static DateTime LastPositionUpdate = DateTime.MinValue;

@@ -29,8 +29,8 @@ namespace CALNONO
                     }
                 }
                 internal static int ScriptIndex = 0;
-                internal static HomingMountChannel Theta = new HomingMountChannel(3);
-                internal static HomingMountChannel Phi = new HomingMountChannel(2);
+                internal static HomingMountChannel Theta = new HomingMountChannel((int)enumAddress.MountTheta);
+                internal static HomingMountChannel Phi = new HomingMountChannel((int)enumAddress.MountPhi);
             }
 
             internal static class AutoFocus

@@ -182,17 +182,17 @@ namespace CALNONO
         {
             switch (idDevice)
             {
-                case 10:
+                case (int)enumAddress.Focuser:
                     return Focuser.StringStatus;
-                case 20:
+                case (int)enumAddress.Rotator:
                     return Rotator.StringStatus;
-                case 30:
+                case (int)enumAddress.Heater0:
                     return Heater.StringStatus[0];
-                case 31:
+                case (int)enumAddress.Heater1:
                     return Heater.StringStatus[1];
-                case 1:
+                case (int)enumAddress.Mount:
                     return Mount.StringStatus;
-                case 35:
+                case (int)enumAddress.Fans:
                     return Fans.StringStatus;
                 default:
                     break;
@@ -208,17 +208,17 @@ namespace CALNONO
         {
             switch (idDevice)
             {
-                case 10:
+                case (int)enumAddress.Focuser:
                     return Focuser.ColorStatus;
-                case 20:
+                case (int)enumAddress.Rotator:
                     return Rotator.ColorStatus;
-                case 30:
+                case (int)enumAddress.Heater0:
                     return Heater.ColorStatus[0];
-                case 31:
+                case (int)enumAddress.Heater1:
                     return Heater.ColorStatus[1];
-                case 35:
+                case (int)enumAddress.Fans:
                     return Fans.ColorStatus;
-                case 1:
+                case (int)enumAddress.Mount:
                     return Mount.ColorStatus;
                 default:
                     break;
@@ -253,17 +253,17 @@ namespace CALNONO
         {
             switch (ID)
             {
-                case 1:
+                case (int)enumAddress.Mount:
                     return IsConnectedDriver(Config.Mount.DriverID);
-                case 10:
+                case (int)enumAddress.Focuser:
                     return IsConnectedDriver(Config.Focuser.DriverID);
-                case 20:
+                case (int)enumAddress.Rotator:
                     return IsConnectedDriver(Config.Rotator.DriverID);
-                case 35:
+                case (int)enumAddress.Fans:
                     return IsConnectedDriver(Config.Fans.DriverID);
-                case 30:
+                case (int)enumAddress.Heater0:
                     return IsConnectedDriver(Config.Heater.DriverID[0]);
-                case 31:
+                case (int)enumAddress.Heater1:
                     return IsConnectedDriver(Config.Heater.DriverID[1]);
                 default:
                     break;

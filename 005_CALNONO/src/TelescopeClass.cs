@@ -72,8 +72,8 @@ namespace CALNONO
             // as a controller.
             if (Config.SitechDriver.AutoConnectAtStartUp && Config.TelescopeSystem.EnabledControllers.Sitech) Driver.Sitech.Connect();
 
-            if (Config.EFA.AutoConnectAtStartUp && Config.TelescopeSystem.EnabledControllers.EFA) Driver.ConnectDriver(150);
-            if (Config.DeltaTHeaterDriver.AutoConnectAtStartUp && Config.TelescopeSystem.EnabledControllers.DeltaTHeater) Driver.ConnectDriver(140);
+            if (Config.EFA.AutoConnectAtStartUp && Config.TelescopeSystem.EnabledControllers.EFA) Driver.ConnectDriver((int)enumAddress.EFA);
+            if (Config.DeltaTHeaterDriver.AutoConnectAtStartUp && Config.TelescopeSystem.EnabledControllers.DeltaTHeater) Driver.ConnectDriver((int)enumAddress.DeltaTHeaterDriver);
 		}
 
 
