@@ -85,7 +85,7 @@ namespace CALNONO
                     switch (Config.Heater.State[index])
                     {
                         // Delta T control
-                        case 2:
+                        case (int)EnumHeater_ConfigStates.CONTROL:
                             // Do not run heater control loop unless temp is present,
                             if (index == 0)
                             {
@@ -142,7 +142,7 @@ namespace CALNONO
                             // s.
                             if (lastControlTemp[index] != controlTemp || (DateTime.Now - dtLastControlledHeater).TotalSeconds > 3)
                             {
-                                if (lastHeaterState[index] != 2 || lastControlTemp[index] != controlTemp)
+                                if (lastHeaterState[index] != (int)EnumHeater_ConfigStates.CONTROL || lastControlTemp[index] != controlTemp)
                                 {
                                     x = "Primary Heater Control Temperature (Backplate - Ambient) = ";
                                     if (index == 1)
@@ -155,7 +155,7 @@ namespace CALNONO
                                 lastControlTemp[index] = controlTemp;
 
                                 dtLastControlledHeater = DateTime.Now;
-                                lastHeaterState[index] = 2;
+                                lastHeaterState[index] = (int)EnumHeater_ConfigStates.CONTROL;
 
                                 double deltaT;
                                 if (index == 0)
@@ -189,7 +189,7 @@ namespace CALNONO
                             break;
 
                         // On when ambient is less than the configured temperature
-                        case 3:
+                        case (int)EnumHeater_ConfigStates.ON_WHEN:
                             // Make sure it is on
                             if ((DateTime.Now - dtLastTurnedHeaterOnWhenLessThanAmbient).TotalSeconds > 2)
                             {
@@ -200,7 +200,7 @@ namespace CALNONO
                                         if ( ! Status.Heater.PowerIsOn[index] || Status.Heater.DutyCyclePercent[index] != Config.Heater.PowerPercent_WhenAmbientLessThan[index])
                                         {
                                             dtLastTurnedHeaterOnWhenLessThanAmbient = DateTime.Now;
-                                            lastHeaterState[index] = 3;
+                                            lastHeaterState[index] = (int)EnumHeater_ConfigStates.ON_WHEN;
                                             lastDutyCycle_whenOn[index] = Config.Heater.PowerPercent_WhenAmbientLessThan[index];
 
                                             x = "Primary Heater, ON ";
@@ -218,7 +218,7 @@ namespace CALNONO
                                         if (Status.Heater.PowerIsOn[index])
                                         {
                                             dtLastTurnedHeaterOnWhenLessThanAmbient = DateTime.Now;
-                                            lastHeaterState[index] = 3;
+                                            lastHeaterState[index] = (int)EnumHeater_ConfigStates.ON_WHEN;
                                             lastDutyCycle_whenOn[index] = Config.Heater.PowerPercent_WhenAmbientLessThan[index];
 
                                             x = "Primary Heater, OFF ";
@@ -240,12 +240,12 @@ namespace CALNONO
                             break;
 
                         // Manual on
-                        case 1:
+                        case (int)EnumHeater_ConfigStates.ALWAYS_ON:
                             // PowerOn is resent every 2 s even while already on; only the log
                             // message depends on the previous state.
                             if ((DateTime.Now - dtLastTurnedHeaterOnManual).TotalSeconds > 2)
                             {
-                                lastHeaterState[index] = 1;
+                                lastHeaterState[index] = (int)EnumHeater_ConfigStates.ALWAYS_ON;
                                 lastDutyCycle_whenOn[index] = Config.Heater.PowerPercent_WhenOn[index];
 
                                 dtLastTurnedHeaterOnManual = DateTime.Now;
@@ -267,7 +267,7 @@ namespace CALNONO
                             if (Status.Heater.PowerIsOn[index] && (DateTime.Now - dtLastturnedHeaterOff).TotalSeconds > 2)
                             {
                                 dtLastturnedHeaterOff = DateTime.Now;
-                                lastHeaterState[index] = 0;
+                                lastHeaterState[index] = (int)EnumHeater_ConfigStates.OFF;
 
                                 x = "Primary Heater, OFF";
                                 if (index == 1)

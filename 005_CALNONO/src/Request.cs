@@ -792,14 +792,14 @@ namespace CALNONO
             {
                 Config.Scripts.AutoMountModel.NumberOfPointsRequested = numberOfPoints;
                 Config.Scripts.AutoMountModel.SaveAsDefault = saveasdefault;
-                Status.Scripts.AutoMountModel.State = 1;
+                Status.Scripts.AutoMountModel.State = (int)enumAutoMountModelState.CalpointsHasNotBeenOpened;
             }
 
             internal static void ModelScriptStop()
             {
                 Log.WriteString("Scripts, Auto Mount Model, Stop");
                 Request.Mount.Stop();
-                Status.Scripts.AutoMountModel.State = 0;
+                Status.Scripts.AutoMountModel.State = (int)enumAutoMountModelState.NotActive;
             }
 
         }

@@ -481,19 +481,19 @@ namespace CALNONO
                                 mode = mode.ToLower().Trim();
                                 if (mode == "on")
                                     {
-                                    Config.Heater.State[index] = 1;
+                                    Config.Heater.State[index] = (int)EnumHeater_ConfigStates.ALWAYS_ON;
                                     }
                                 else if (mode == "off")
                                     {
-                                    Config.Heater.State[index] = 0;
+                                    Config.Heater.State[index] = (int)EnumHeater_ConfigStates.OFF;
                                     }
                                 else if (mode == "on_when_less_than")
                                     {
-                                    Config.Heater.State[index] = 3;
+                                    Config.Heater.State[index] = (int)EnumHeater_ConfigStates.ON_WHEN;
                                     }
                                 else if (mode == "control")
                                     {
-                                    Config.Heater.State[index] = 2;
+                                    Config.Heater.State[index] = (int)EnumHeater_ConfigStates.CONTROL;
                                     }
                                 else
                                 {

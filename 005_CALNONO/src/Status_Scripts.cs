@@ -20,7 +20,7 @@ namespace CALNONO
                 {
                     get
                     {
-                        if (Theta.State == 1 || Phi.State == 1)
+                        if (Theta.State == (int)enumHomeMountState.Active || Phi.State == (int)enumHomeMountState.Active)
                         {
                             return true;
                         }

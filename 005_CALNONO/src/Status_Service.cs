@@ -25,7 +25,7 @@ namespace CALNONO
             if (IsConnectedDriver((int)enumAddress.Sitech)) c = Color.Green;
             // Auto mount model turns the mount red even when idle; a later "Goto" state keeps red,
             // while "Parked" or "Tracking" leave it red too.
-            if (Status.Scripts.AutoMountModel.State != 0)
+            if (Status.Scripts.AutoMountModel.State != (int)enumAutoMountModelState.NotActive)
             {
                 c = Color.Red;
                 x += " Auto Model";
@@ -59,12 +59,12 @@ namespace CALNONO
                 c = Color.Green;
                 // Order sets priority: autofocus hides homing, and homing hides a plain move.
                 // Index 0 of HomingState belongs to the focuser.
-                if (Scripts.AutoFocus.State == 1) // Executing.
+                if (Scripts.AutoFocus.State == (int)enumAutoFocusState.Active)
                 {
                     x += " AutoFocus";
                     c = Color.Red;
                 }
-                else if (Scripts.HomingState[0] != 0)
+                else if (Scripts.HomingState[0] != (int)enumEfaMotorHomingState.NotActive)
                 {
                     x += " Homing";
                     c = Color.Red;
@@ -88,7 +88,7 @@ namespace CALNONO
             {
                 c = Color.Green;
                 // Index 1 of HomingState belongs to the rotator.
-                if (Scripts.HomingState[1] != 0)
+                if (Scripts.HomingState[1] != (int)enumEfaMotorHomingState.NotActive)
                 {
                     x += " Homing";
                     c = Color.Red;
