@@ -260,7 +260,7 @@ namespace CALNONO
                             case 0:
                                 {
                                     // ask heater
-                                    byte[] sendBytes = { 0xB5, 0 };
+                                    byte[] sendBytes = { (byte)EnumCmdsDeltaT.COH_REPORT, 0 };
                                     sendMessage(sendBytes);
                                     indexStatus_HeaterLastRequested = 0;
                                 }
@@ -268,7 +268,7 @@ namespace CALNONO
                             case 1:
                                 {
                                     // ask heater
-                                    byte[] sendBytes = { 0xB5, 1 };
+                                    byte[] sendBytes = { (byte)EnumCmdsDeltaT.COH_REPORT, 1 };
                                     sendMessage(sendBytes);
                                     indexStatus_HeaterLastRequested = 1;
                                 }
@@ -291,7 +291,7 @@ namespace CALNONO
                                         loopTemps = false;
                                         indexDriverTempSensor_LastRequested = index;
                                         // ask temp
-                                        byte[] sendBytes = { 0x26, Convert.ToByte(Config.DeltaTHeaterDriver.SensorID_Array[index])};
+                                        byte[] sendBytes = { (byte)EnumCmdsDeltaT.TEMP_SENSOR, Convert.ToByte(Config.DeltaTHeaterDriver.SensorID_Array[index])};
                                         sendMessage(sendBytes);
 
                                         loopCount++;
@@ -317,7 +317,7 @@ namespace CALNONO
                     dtAskedForVersion = DateTime.Now;
 
                     byte[] sendBytes = new byte[1];
-                    sendBytes[0] = 254;
+                    sendBytes[0] = (byte)EnumEfaCmds.GET_VERSION;
                     sendMessage(sendBytes);
                 }
             }
@@ -351,8 +351,8 @@ namespace CALNONO
 
             outArray[0] = 0x3B;
             outArray[1] = Convert.ToByte(inputArray.Length + 2);
-            outArray[2] = 0x20;
-            outArray[3] = 0x32;
+            outArray[2] = (byte)EnumEfaAddress.PC;
+            outArray[3] = (byte)EnumEfaAddress.COH_ChannelA;
 
             for (int i = 0; i < inputArray.Length; i++)
             {
@@ -532,7 +532,7 @@ namespace CALNONO
 
                                     // A reply whose command byte is 254 answers the version
                                     // request; receiving it is what finishes connecting.
-                                    if (rcvArray[byteIndex2] == 254)
+                                    if (rcvArray[byteIndex2] == (byte)EnumEfaCmds.GET_VERSION)
                                     {
                                         Status.DeltaTHeaterDriver.VersionString = "1";
                                         Log.WriteString("Delta T Heater, Connected "+byteIndex2.ToString());
@@ -544,7 +544,7 @@ namespace CALNONO
                                     // 0x10. The reply names no heater, so it is credited to
                                     // whichever heater was asked last, which holds only while one
                                     // status request is outstanding at a time.
-                                    if (rcvArray[byteIndex2] == 0xB5 && rcvArray[byteCountIndex] == 0x10)
+                                    if (rcvArray[byteIndex2] == (byte)EnumCmdsDeltaT.COH_REPORT && rcvArray[byteCountIndex] == 0x10)
                                     {
                                         // check output status
                                         int onIndex = rcvArrayIndexUnprocessed + 6;
@@ -563,14 +563,14 @@ namespace CALNONO
                                         Status.DeltaTHeaterDriver.DutyCyclePercent[indexStatus_HeaterLastRequested] = rcvArray[dutyCycleIndex];
                                     }
 
-                                    if (rcvArray[byteIndex2] == 0x26)
+                                    if (rcvArray[byteIndex2] == (byte)EnumCmdsDeltaT.TEMP_SENSOR)
                                     {
                                         long temp = 0L;
                                         // Only temperature replies with 32 in the byte before the
                                         // command are decoded.
-                                        if (rcvArray[byteIndex1] == 32)
+                                        if (rcvArray[byteIndex1] == (byte)EnumEfaAddress.PC)
                                         {
-                                            if (rcvArray[byteIndex2] == 0x26)
+                                            if (rcvArray[byteIndex2] == (byte)EnumCmdsDeltaT.TEMP_SENSOR)
                                             {
                                                 string debugString = "LAST_REQUESTED, " + indexDriverTempSensor_LastRequested.ToString() + ", ";
                                                 // When the length is not 5, temp stays 0 and is
