@@ -14,7 +14,7 @@ namespace CALNONO
         internal DeviceHeaterClass Heater0;
         internal DeviceHeaterClass Heater1;
         internal DeviceFansClass Fans;
-        internal DeviceTemperatureClass TemperatureNew;
+        internal DeviceTemperatureClass Temperature;
 
         DateTime dtServiceLastServiced_Read = System.DateTime.Now;
         DateTime dtLastUpdatePlotArrays = System.DateTime.Now.AddSeconds(-1000);
@@ -29,7 +29,7 @@ namespace CALNONO
             Heater0 = new DeviceHeaterClass((int)enumAddress.Heater0, (int)enumAddress.DeltaTHeaterDriver);
             Heater1 = new DeviceHeaterClass((int)enumAddress.Heater1, (int)enumAddress.DeltaTHeaterDriver);
             Fans = new DeviceFansClass((int)enumAddress.Fans, (int)enumAddress.EFA);
-            TemperatureNew = new DeviceTemperatureClass();
+            Temperature = new DeviceTemperatureClass();
 
             Status.Temperature.Initialize();
         }
@@ -60,7 +60,7 @@ namespace CALNONO
         /// </summary>
         void ServiceGetStatusFromDriver()
         {
-            TemperatureNew.ServiceGetStatusFromDriver();
+            Temperature.ServiceGetStatusFromDriver();
 
             if (Status.IsConnectedDevice((int)enumAddress.Mount))
             {

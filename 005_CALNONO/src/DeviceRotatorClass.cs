@@ -445,12 +445,12 @@ namespace CALNONO
                     lastDerotationUpdateSent = Status.Rotator.LastFieldAngleUpdate;
                     Status.Rotator.IsDerotating = true;
 
-                    double arcsecPerSec;
+                    double degreesPerSec;
 
                     if (gotFieldAngleRateFromPwi4)
                     {
                         // we already have field angle advance rate from above
-                        arcsecPerSec = teleFieldRate.Degs;   // degrees per second
+                        degreesPerSec = teleFieldRate.Degs;
                     }
                     else
                     {
@@ -462,7 +462,7 @@ namespace CALNONO
                         // Field rotation rate = earthRate·cos(lat)·cos(az)/cos(alt), converted
                         // from rad/hour to deg/sec. As alt nears 90 degrees, cos(alt) goes to 0
                         // and the rate grows without bound.
-                        arcsecPerSec = 360.0 / (2.0 * Math.PI) / 3600.0 * earthRate * Math.Cos(geo_lat) * Math.Cos(az) / Math.Cos(alt);
+                        degreesPerSec = 360.0 / (2.0 * Math.PI) / 3600.0 * earthRate * Math.Cos(geo_lat) * Math.Cos(az) / Math.Cos(alt);
 
                     }
 
@@ -504,12 +504,12 @@ namespace CALNONO
                     {
                         // The sign flip applies only to the sky rate. The correction comes from
                         // encoder error and already has the encoder's sign.
-                        arcsecPerSec = -arcsecPerSec;
+                        degreesPerSec = -degreesPerSec;
                     }
-                    arcsecPerSec += driftCorrectionDegree;
+                    degreesPerSec += driftCorrectionDegree;
 
-                    Status.Rotator.SitechAltAzDeRotateRate_ArcsecPerSec = arcsecPerSec * 3600.0;
-                    Request.Rotator.Rate(arcsecPerSec);
+                    Status.Rotator.SitechAltAzDeRotateRate_ArcsecPerSec = degreesPerSec * 3600.0;
+                    Request.Rotator.Rate(degreesPerSec);
                     LogDerotationRateLimited("efainfo", 1000, $"targetEnc={target}, currentEnc={current}, posErrorEnc={posError}, sendRate={Status.Rotator.SitechAltAzDeRotateRate_ArcsecPerSec} arcsec per sec");
 
                     wasDerotating = true;
@@ -558,7 +558,7 @@ namespace CALNONO
             Status.Rotator.IsMovingGoto = Status.EFADriver.IsMovingGoto[1];
 
             // calculate speed used
-            Status.Rotator.RateMeasuredMicronPerSec = (Status.Rotator.PositionDegree - previousPosition) / (dtNow - dtPreviousPosition).TotalSeconds;
+            Status.Rotator.RateMeasuredDegreePerSec = (Status.Rotator.PositionDegree - previousPosition) / (dtNow - dtPreviousPosition).TotalSeconds;
             previousPosition = Status.Rotator.PositionDegree;
             dtPreviousPosition = dtNow;
         }

@@ -38,21 +38,21 @@ namespace CALNONO
 
             dtLastGetService = dtNow;
 
-            double[] EFAset= new  double[6];
-            EFAset[0] = Status.EFADriver.CelsiusArray[0];
-            EFAset[1] = Status.EFADriver.CelsiusArray[1];
-            EFAset[2] = Status.EFADriver.CelsiusArray[2];
-            EFAset[3] = Status.DeltaTHeaterDriver.CelciusArray[0];
-            EFAset[4] = Status.DeltaTHeaterDriver.CelciusArray[1];
-            EFAset[5] = Status.DeltaTHeaterDriver.CelciusArray[2];
+            double[] sensorCelsius= new  double[6];
+            sensorCelsius[0] = Status.EFADriver.CelsiusArray[0];
+            sensorCelsius[1] = Status.EFADriver.CelsiusArray[1];
+            sensorCelsius[2] = Status.EFADriver.CelsiusArray[2];
+            sensorCelsius[3] = Status.DeltaTHeaterDriver.CelciusArray[0];
+            sensorCelsius[4] = Status.DeltaTHeaterDriver.CelciusArray[1];
+            sensorCelsius[5] = Status.DeltaTHeaterDriver.CelciusArray[2];
 
-            DateTime[] EFAsetTime = new DateTime[6];
-            EFAsetTime[0] = Status.EFADriver.DateTimeArray[0];
-            EFAsetTime[1] = Status.EFADriver.DateTimeArray[1];
-            EFAsetTime[2] = Status.EFADriver.DateTimeArray[2];
-            EFAsetTime[3] = Status.DeltaTHeaterDriver.DateTimeArray[0];
-            EFAsetTime[4] = Status.DeltaTHeaterDriver.DateTimeArray[1];
-            EFAsetTime[5] = Status.DeltaTHeaterDriver.DateTimeArray[2];
+            DateTime[] sensorTime = new DateTime[6];
+            sensorTime[0] = Status.EFADriver.DateTimeArray[0];
+            sensorTime[1] = Status.EFADriver.DateTimeArray[1];
+            sensorTime[2] = Status.EFADriver.DateTimeArray[2];
+            sensorTime[3] = Status.DeltaTHeaterDriver.DateTimeArray[0];
+            sensorTime[4] = Status.DeltaTHeaterDriver.DateTimeArray[1];
+            sensorTime[5] = Status.DeltaTHeaterDriver.DateTimeArray[2];
 
             // The ring index advances once per sample shared by all six channels, so every channel
             // writes to the same column.
@@ -68,7 +68,7 @@ namespace CALNONO
             {
                 // Readings below -200 mean no reading; that channel's slot is marked empty for this
                 // pass.
-                if (EFAset[ch] < -200)// No reading
+                if (sensorCelsius[ch] < -200)// No reading
                 {
                     Status.Temperature.AllSensors.Temperature_Celcius_PlusOffset_Matrix[ch, Status.Temperature.AllSensors.index] = -273;
                     continue;
@@ -92,8 +92,8 @@ namespace CALNONO
                     tempOffset = Config.Temperature.Offset.PrimaryBackplate;
 
 
-                Status.Temperature.AllSensors.Temperature_Celcius_NoAverage_NoOffset_Array[ch] = EFAset[ch];
-                Status.Temperature.AllSensors.DateTimeUpdated[ch] = EFAsetTime[ch];
+                Status.Temperature.AllSensors.Temperature_Celcius_NoAverage_NoOffset_Array[ch] = sensorCelsius[ch];
+                Status.Temperature.AllSensors.DateTimeUpdated[ch] = sensorTime[ch];
 
 
 

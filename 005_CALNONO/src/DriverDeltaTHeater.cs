@@ -19,7 +19,7 @@ namespace CALNONO
         internal int ID = (int)enumAddress.DeltaTHeaterDriver;
         private System.Timers.Timer TimerMessages = null;
 
-        double[] lastTemp_ForDebug = new double[3] { 10000, 10000, 10000 };
+        double[] lastTemp = new double[3] { 10000, 10000, 10000 };
 
         DateTime dtUtcLastServiceWriteDeltaTHeaterDriver = DateTime.MinValue;
 
@@ -642,7 +642,7 @@ namespace CALNONO
                                                 // Published readings and rejection flags are tied to
                                                 // the sensor last requested, not to any id in the
                                                 // reply.
-                                                debugString += String.Format("TEMP_CELSIUS, {0:0.0000}, LAST_TEMP, {1:0.0000}, ", tempC, lastTemp_ForDebug[indexDriverTempSensor_LastRequested]);
+                                                debugString += String.Format("TEMP_CELSIUS, {0:0.0000}, LAST_TEMP, {1:0.0000}, ", tempC, lastTemp[indexDriverTempSensor_LastRequested]);
 
                                                 // A reading that differs from the previous one for
                                                 // the same sensor by 3 °C or more is logged but not
@@ -650,7 +650,7 @@ namespace CALNONO
                                                 // the stored value starts at 10000. The new value is
                                                 // stored either way, so a real step is accepted on
                                                 // the next poll.
-                                                if (Math.Abs(lastTemp_ForDebug[indexDriverTempSensor_LastRequested] - tempC) < 3)
+                                                if (Math.Abs(lastTemp[indexDriverTempSensor_LastRequested] - tempC) < 3)
                                                 {
                                                     Status.DeltaTHeaterDriver.CelciusArray[indexDriverTempSensor_LastRequested] = tempC;
                                                     Status.DeltaTHeaterDriver.DateTimeArray[indexDriverTempSensor_LastRequested] = DateTime.Now;
@@ -660,7 +660,7 @@ namespace CALNONO
                                                     debugString += "REJECTED";
                                                 }
 
-                                                lastTemp_ForDebug[indexDriverTempSensor_LastRequested] = tempC;
+                                                lastTemp[indexDriverTempSensor_LastRequested] = tempC;
 
                                                 LogTemp(debugString);
                                             }

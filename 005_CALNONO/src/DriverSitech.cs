@@ -475,22 +475,22 @@ namespace CALNONO
                 }
                 else
                 {
-                    byte[] dummy = new byte[5] { (byte)89, (byte)88, (byte)82, (byte)13, (byte)239 };
+                    byte[] header = new byte[5] { (byte)89, (byte)88, (byte)82, (byte)13, (byte)239 };
                     // The target position sits well past the current motor count in the direction
                     // of travel: +1e6 counts forward or -1e8 back. The direction is that of the
                     // requested rate, the one sent in this frame.
-                    byte[] rateRL = BitConverter.GetBytes((int)(Status.SitechDriver.Theta.EncCountsMotor + 1.0E6));
+                    byte[] targetTheta = BitConverter.GetBytes((int)(Status.SitechDriver.Theta.EncCountsMotor + 1.0E6));
                     if (Request.SitechDriver.Theta.Flag_RateSet_CountsPerSec < 0)
-                        rateRL = BitConverter.GetBytes((int)(Status.SitechDriver.Theta.EncCountsMotor - 1.0E8));
+                        targetTheta = BitConverter.GetBytes((int)(Status.SitechDriver.Theta.EncCountsMotor - 1.0E8));
                     Status.SitechDriver.Theta.RateSetCountsPerSec = Request.SitechDriver.Theta.Flag_RateSet_CountsPerSec;
                     // Speed is always sent as a magnitude. Direction comes only from the target
                     // position above.
                     byte[] SpeedTheta = BitConverter.GetBytes(Theta.CountsPerSec2MotorSpeed(Status.SitechDriver.Theta.RateSetCountsPerSec));
                     if (Status.SitechDriver.Theta.RateSetCountsPerSec < 0)
                         SpeedTheta = BitConverter.GetBytes(Theta.CountsPerSec2MotorSpeed(-Status.SitechDriver.Theta.RateSetCountsPerSec));
-                    byte[] rateAA = BitConverter.GetBytes((int)(Status.SitechDriver.Phi.EncCountsMotor + 1.0E6));
+                    byte[] targetPhi = BitConverter.GetBytes((int)(Status.SitechDriver.Phi.EncCountsMotor + 1.0E6));
                     if (Request.SitechDriver.Phi.Flag_RateSet_CountsPerSec < 0)
-                        rateAA = BitConverter.GetBytes((int)(Status.SitechDriver.Phi.EncCountsMotor - 1.0E8));
+                        targetPhi = BitConverter.GetBytes((int)(Status.SitechDriver.Phi.EncCountsMotor - 1.0E8));
                     Status.SitechDriver.Phi.RateSetCountsPerSec = Request.SitechDriver.Phi.Flag_RateSet_CountsPerSec;
                     byte[] SpeedPhi = BitConverter.GetBytes(Phi.CountsPerSec2MotorSpeed(Status.SitechDriver.Phi.RateSetCountsPerSec));
                     if (Status.SitechDriver.Phi.RateSetCountsPerSec < 0)
@@ -506,33 +506,33 @@ namespace CALNONO
                     // Layout: a 5-byte header, four int32 values (Theta target, Theta speed, Phi
                     // target, Phi speed), then 16 zero bytes. That makes 37 bytes, and sendMessage
                     // appends 2 checksum bytes covering everything after the header.
-                    byte[] bytesToSend = new byte[dummy.Length + rateRL.Length + SpeedTheta.Length + rateAA.Length + SpeedPhi.Length + Dummypart.Length + Dummypart2.Length + Dummypart3.Length + Dummypart4.Length];
+                    byte[] bytesToSend = new byte[header.Length + targetTheta.Length + SpeedTheta.Length + targetPhi.Length + SpeedPhi.Length + Dummypart.Length + Dummypart2.Length + Dummypart3.Length + Dummypart4.Length];
 
-                    Array.Copy(dummy, 0, bytesToSend, 0, dummy.Length);
-                    int dummyCounter = dummy.Length;
+                    Array.Copy(header, 0, bytesToSend, 0, header.Length);
+                    int offset = header.Length;
 
-                    Array.Copy(rateRL, 0, bytesToSend, dummyCounter, rateRL.Length);
-                    dummyCounter = dummyCounter + rateRL.Length;
+                    Array.Copy(targetTheta, 0, bytesToSend, offset, targetTheta.Length);
+                    offset = offset + targetTheta.Length;
 
-                    Array.Copy(SpeedTheta, 0, bytesToSend, dummyCounter, SpeedTheta.Length);
-                    dummyCounter = dummyCounter + SpeedTheta.Length;
+                    Array.Copy(SpeedTheta, 0, bytesToSend, offset, SpeedTheta.Length);
+                    offset = offset + SpeedTheta.Length;
 
-                    Array.Copy(rateAA, 0, bytesToSend, dummyCounter, rateAA.Length);
-                    dummyCounter = dummyCounter + rateAA.Length;
+                    Array.Copy(targetPhi, 0, bytesToSend, offset, targetPhi.Length);
+                    offset = offset + targetPhi.Length;
 
-                    Array.Copy(SpeedPhi, 0, bytesToSend, dummyCounter, SpeedPhi.Length);
-                    dummyCounter = dummyCounter + SpeedPhi.Length;
+                    Array.Copy(SpeedPhi, 0, bytesToSend, offset, SpeedPhi.Length);
+                    offset = offset + SpeedPhi.Length;
 
-                    Array.Copy(Dummypart, 0, bytesToSend, dummyCounter, Dummypart.Length);
-                    dummyCounter = dummyCounter + Dummypart.Length;
+                    Array.Copy(Dummypart, 0, bytesToSend, offset, Dummypart.Length);
+                    offset = offset + Dummypart.Length;
 
-                    Array.Copy(Dummypart2, 0, bytesToSend, dummyCounter, Dummypart2.Length);
-                    dummyCounter = dummyCounter + Dummypart2.Length;
+                    Array.Copy(Dummypart2, 0, bytesToSend, offset, Dummypart2.Length);
+                    offset = offset + Dummypart2.Length;
 
-                    Array.Copy(Dummypart3, 0, bytesToSend, dummyCounter, Dummypart3.Length);
-                    dummyCounter = dummyCounter + Dummypart3.Length;
+                    Array.Copy(Dummypart3, 0, bytesToSend, offset, Dummypart3.Length);
+                    offset = offset + Dummypart3.Length;
 
-                    Array.Copy(Dummypart4, 0, bytesToSend, dummyCounter, Dummypart4.Length);
+                    Array.Copy(Dummypart4, 0, bytesToSend, offset, Dummypart4.Length);
                     // The last block needs no counter update, because it ends exactly at the
                     // array's end.
                     sendMessage(bytesToSend);

@@ -9,8 +9,8 @@ namespace CALNONO
     class HomingMountChannel
     {
         internal int ID;
-        internal bool ThetaMaskStateLastTime = false;
-        internal DateTime ThetaRateDatTimeLastRateChange = DateTime.Now.AddSeconds(-10);
+        internal bool MaskStateLastTime = false;
+        internal DateTime RateDateTimeLastRateChange = DateTime.Now.AddSeconds(-10);
         internal int State = 0;
 
         internal HomingMountChannel(int id)

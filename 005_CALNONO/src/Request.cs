@@ -571,11 +571,11 @@ namespace CALNONO
             }
 
             //Unlike Set commands above, can be called repeatedly by Focuser Goto, and Far Off profiler, during operation
-            internal static void RateEncoderPerSec(int channel, double rate_NewRateRequested_EncoderPerSec)
+            internal static void RateEncoderPerSec(int channel, double rateEncoderPerSec)
             {
                 lock (_locker)
                 {
-                    NewRateRequested_EncoderPerSec[channel] = rate_NewRateRequested_EncoderPerSec;
+                    NewRateRequested_EncoderPerSec[channel] = rateEncoderPerSec;
                     NewRateRequested_Flag[channel] = true;
                 }
             }

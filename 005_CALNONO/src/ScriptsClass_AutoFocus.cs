@@ -257,10 +257,10 @@ namespace CALNONO
 
                 case AutoFocusStep.CheckIfNeedToRepeat:
                     Status.Scripts.AutoFocus.LatestResult_Success = true;
-                    Status.Scripts.AutoFocus.LastestResult_DateTime = DateTime.Now;
+                    Status.Scripts.AutoFocus.LatestResult_DateTime = DateTime.Now;
                     Status.Scripts.AutoFocus.LatestResult_PositionMicron = afTargetMicron;
                     Status.Scripts.AutoFocus.LatestResultString = string.Format("AutoFocus done: {0:0} microns, {1:0.0} px, tolerance {2:0} microns",
-                        afTargetMicron, Status.Scripts.AutoFocus.LastestResult_DiameterPx, Status.Scripts.AutoFocus.LastestResult_TolerMicrons);
+                        afTargetMicron, Status.Scripts.AutoFocus.LatestResult_DiameterPx, Status.Scripts.AutoFocus.LatestResult_TolerMicrons);
                     AutoFocusLog(Status.Scripts.AutoFocus.LatestResultString);
                     afRepeatsDone++;
                     AutoFocusGoToStep(afRepeatsDone < Config.Scripts.AutoFocus.RepeatCount ? AutoFocusStep.WaitForValidPosition : AutoFocusStep.AutoFocusFinished);
@@ -377,8 +377,8 @@ namespace CALNONO
                 return;
             }
 
-            Status.Scripts.AutoFocus.LastestResult_DiameterPx = Math.Sqrt(minSquared);
-            Status.Scripts.AutoFocus.LastestResult_TolerMicrons = Math.Sqrt(0.21 * minSquared / a);
+            Status.Scripts.AutoFocus.LatestResult_DiameterPx = Math.Sqrt(minSquared);
+            Status.Scripts.AutoFocus.LatestResult_TolerMicrons = Math.Sqrt(0.21 * minSquared / a);
             AutoFocusLog(string.Format("Best focus {0:0} microns, diameter {1:0.00} px", best, Math.Sqrt(minSquared)));
             AutoFocusMoveFocuser(best, AutoFocusStep.CheckIfNeedToRepeat);
         }

@@ -153,12 +153,12 @@ namespace CALNONO
                     string s = Encoding.ASCII.GetString(buffer, 0, bytesRead);
 
                     // Extract clientId (if exists)
-                    string maxImSessionId = "";
-                    var sessionIDMatch = System.Text.RegularExpressions.Regex.Match(s,
+                    string clientId = "";
+                    var clientIdMatch = System.Text.RegularExpressions.Regex.Match(s,
                         @"[?&]clientId=([a-zA-Z0-9]+)");
-                    if (sessionIDMatch.Success)
+                    if (clientIdMatch.Success)
                     {
-                        maxImSessionId = sessionIDMatch.Groups[1].Value;
+                        clientId = clientIdMatch.Groups[1].Value;
                     }
 
                     if (s.Contains(" /autofocuslog"))
@@ -168,14 +168,14 @@ namespace CALNONO
                         {
                             logStreamWriter.Write("HTTP/1.1 200 OK\r\n");
                             logStreamWriter.Write("\r\n");
-                            if (maxImSessionId == "")
+                            if (clientId == "")
                             {
                                 logStreamWriter.WriteLine("ERROR: Must specify alphanumeric clientId");
                             }
                             else
                             {
                                 string[] messages =
-                                    Status.Scripts.AutoFocus.GetLogMessages(maxImSessionId);
+                                    Status.Scripts.AutoFocus.GetLogMessages(clientId);
                                 foreach (string message in messages)
                                 {
                                     logStreamWriter.WriteLine(message);
@@ -253,7 +253,7 @@ namespace CALNONO
                                     }
                                 else if (s.IndexOf("cmd=stopautofocus") > 0)
                                 {
-                                    Request.Scripts.AutoFocus(false, false, maxImSessionId);
+                                    Request.Scripts.AutoFocus(false, false, clientId);
                                 }
                                 else if (s.IndexOf("cmd=startautofocus") > 0)
                                 {
@@ -268,7 +268,7 @@ namespace CALNONO
                                     {
                                         changeFiltersAsNeeded = false;
                                     }
-                                    Request.Scripts.AutoFocus(true, false, maxImSessionId, overrideExposureSec, 
+                                    Request.Scripts.AutoFocus(true, false, clientId, overrideExposureSec, 
                                         changeFiltersAsNeeded);
                                 }
                                 else if (s.IndexOf("cmd=stop") > 0) Request.Focuser.RateMicronsPerSec(0);
@@ -555,9 +555,9 @@ namespace CALNONO
                     responseBody	= responseBody + "<auto_focus_busy>" + Status.Scripts.AutoFocus.IsStartingOrRunning.ToString() + "</auto_focus_busy>";
                     responseBody	= responseBody + "<auto_focus_permitted>" + Status.Scripts.AutoFocus.AutoFocusPermitted.ToString() + "</auto_focus_permitted>";
                     responseBody	= responseBody + "<auto_focus_last_result_success>" + Status.Scripts.AutoFocus.LatestResult_Success.ToString() + "</auto_focus_last_result_success>";
-                    responseBody	= responseBody + "<auto_focus_last_result_datetime>" + Status.Scripts.AutoFocus.LastestResult_DateTime.ToString() + "</auto_focus_last_result_datetime>";
-                    responseBody	= responseBody + "<auto_focus_last_result_diameter_px>" + Status.Scripts.AutoFocus.LastestResult_DiameterPx.ToString() + "</auto_focus_last_result_diameter_px>";
-                    responseBody	= responseBody + "<auto_focus_last_result_tolerance_microns>" + Status.Scripts.AutoFocus.LastestResult_TolerMicrons.ToString() + "</auto_focus_last_result_tolerance_microns>";
+                    responseBody	= responseBody + "<auto_focus_last_result_datetime>" + Status.Scripts.AutoFocus.LatestResult_DateTime.ToString() + "</auto_focus_last_result_datetime>";
+                    responseBody	= responseBody + "<auto_focus_last_result_diameter_px>" + Status.Scripts.AutoFocus.LatestResult_DiameterPx.ToString() + "</auto_focus_last_result_diameter_px>";
+                    responseBody	= responseBody + "<auto_focus_last_result_tolerance_microns>" + Status.Scripts.AutoFocus.LatestResult_TolerMicrons.ToString() + "</auto_focus_last_result_tolerance_microns>";
                     responseBody	= responseBody + "<auto_focus_last_result_position_microns>" + Status.Scripts.AutoFocus.LatestResult_PositionMicron.ToString() + "</auto_focus_last_result_position_microns>";
                     responseBody	= responseBody + "<auto_focus_last_result_status_text>" + Status.Scripts.AutoFocus.LatestResultString + "</auto_focus_last_result_status_text>";
                     }

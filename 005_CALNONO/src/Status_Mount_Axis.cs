@@ -39,7 +39,7 @@ namespace CALNONO
 
         internal double HomeRate = 0.0;
         internal bool HomeFindMaskStateLastTime = false;
-        internal DateTime HomeFindRateDatTimeLastRateChange = DateTime.Now.AddSeconds(-10.0);
+        internal DateTime HomeFindRateDateTimeLastRateChange = DateTime.Now.AddSeconds(-10.0);
         internal double HomeFindRatePercentage = 1.0;
         internal bool HomeFound_MotorStopped = false;
 

@@ -33,10 +33,7 @@ namespace CALNONO
                 }
             }
             internal static double TargetDegree = 0;
-            /// <summary>
-            /// The name is kept as it stands, even though the rotator works in degrees.
-            /// </summary>
-            internal static double RateMeasuredMicronPerSec = 0;
+            internal static double RateMeasuredDegreePerSec = 0;
             internal static bool ManualMoveActive = false;
             internal static bool IsMoving = false;
             internal static bool IsMovingGoto = false;

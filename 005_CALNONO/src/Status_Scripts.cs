@@ -38,9 +38,9 @@ namespace CALNONO
                 internal static int State = (int)enumAutoFocusState.NotActive;
                 internal static string LatestResultString = "";
                 internal static double LatestResult_PositionMicron = 0;
-                internal static DateTime LastestResult_DateTime;
-                internal static double LastestResult_DiameterPx = 5;
-                internal static double LastestResult_TolerMicrons = 400;
+                internal static DateTime LatestResult_DateTime;
+                internal static double LatestResult_DiameterPx = 5;
+                internal static double LatestResult_TolerMicrons = 400;
                 internal static bool LatestResult_Success = false;
 
                 internal static Countdown CountdownUntilRequestAllowed = Countdown.AlreadyExpired;

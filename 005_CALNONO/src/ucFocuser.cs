@@ -102,12 +102,12 @@ namespace CALNONO
 
             // A result time in or before the year 2000, such as the default DateTime, is treated
             // as no autofocus result yet.
-            if (Status.Scripts.AutoFocus.LastestResult_DateTime.Year > 2000)
+            if (Status.Scripts.AutoFocus.LatestResult_DateTime.Year > 2000)
             {
                 labelAutoFocusLastResult.Text = "Most Recent:  Pos = "
                     + Status.Scripts.AutoFocus.LatestResult_PositionMicron.ToString("0")
                     + " microns   Diam = "
-                    + Status.Scripts.AutoFocus.LastestResult_DiameterPx.ToString("0.0")
+                    + Status.Scripts.AutoFocus.LatestResult_DiameterPx.ToString("0.0")
                     + " px";
             }
             else labelAutoFocusLastResult.Text = "No Auto Focus results";
