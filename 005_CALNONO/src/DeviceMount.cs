@@ -86,12 +86,10 @@ namespace CALNONO
                 maxVel = Config.Mount.Theta.MaxVelRad;
             }
 
-            double desiredRate1 = desiredRate;
-
             double rate;
 
             // Adjust based on max accel
-            rate = desiredRate1;
+            rate = desiredRate;
           
             // Acceleration is clamped before velocity, so the velocity limit always wins when both
             // apply.

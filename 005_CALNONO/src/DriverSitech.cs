@@ -66,7 +66,7 @@ namespace CALNONO
         internal void GotoACS()
         {
             dtGotoACS_Sent = System.DateTime.Now;
-            byte[] bytesToSend = new byte[5] { (byte)89, (byte)88, (byte)89, (byte)49, (byte)13 };
+            byte[] bytesToSend = new byte[5] { 89, 88, 89, 49, 13 };
             try { serialPort.Write(bytesToSend, 0, bytesToSend.Length); }
             catch { MessageBox.Show("Sitech, did not Goto ACS"); }
         }
@@ -74,7 +74,7 @@ namespace CALNONO
         internal void GotoOutOfACS()
         {
             dtGotoACS_Sent = System.DateTime.Now;
-            byte[] bytesToSend = new byte[6] { (byte)89, (byte)88, (byte)89, (byte)48, (byte)13, (byte)184 };
+            byte[] bytesToSend = new byte[6] { 89, 88, 89, 48, 13, 184 };
             try { serialPort.Write(bytesToSend, 0, bytesToSend.Length); }
             catch { MessageBox.Show("Sitech did not Go Out of ACS"); }
         }
@@ -120,10 +120,10 @@ namespace CALNONO
             if (Status.SitechDriver.PcSecondsAtConnect == 0)
             {
                 Status.SitechDriver.PcDateTimeAtConnect = curDateTime;
-                Status.SitechDriver.PcSecondsAtConnect = (double)Status.SitechDriver.PcDateTimeAtConnect.Ticks * 0.0000001;
+                Status.SitechDriver.PcSecondsAtConnect = Status.SitechDriver.PcDateTimeAtConnect.Ticks * 0.0000001;
             }
             Status.SitechDriver.PcDateTime = curDateTime;
-            Status.SitechDriver.PcSecondClock = (double)Status.SitechDriver.PcDateTime.Ticks * 0.0000001 - Status.SitechDriver.PcSecondsAtConnect;
+            Status.SitechDriver.PcSecondClock = Status.SitechDriver.PcDateTime.Ticks * 0.0000001 - Status.SitechDriver.PcSecondsAtConnect;
 
 
             if (Config.SitechDriver.IsSimulator)
@@ -137,7 +137,7 @@ namespace CALNONO
                 if (Status.SitechDriver.MillisecondClockAtConnect == 0)
                     Status.SitechDriver.MillisecondClockAtConnect = Status.SitechDriver.MillisecondClock;
 
-                double dSeconds = (double)ts.Ticks * 0.0000001;
+                double dSeconds = ts.Ticks * 0.0000001;
                 // A gap of more than 10 s between simulator calls counts as no elapsed time, so a
                 // long pause does not make the simulated encoders jump.
                 if (dSeconds > 10.0)
@@ -161,7 +161,7 @@ namespace CALNONO
                 }
                 // The simulated home switch is on while the axis count lies between 0 and π times
                 // the counts per axis revolution.
-                if (Status.SitechDriver.Phi.EncCountsAxis > 0.0 && Status.SitechDriver.Phi.EncCountsAxis < Math.PI * (double)Config.Mount.Phi.EncCountsPerRevAxis)
+                if (Status.SitechDriver.Phi.EncCountsAxis > 0.0 && Status.SitechDriver.Phi.EncCountsAxis < Math.PI * Config.Mount.Phi.EncCountsPerRevAxis)
                 {
 
                     Status.SitechDriver.Phi.HomeMask = true;
@@ -169,7 +169,7 @@ namespace CALNONO
                 else
                     Status.SitechDriver.Phi.HomeMask = false;
 
-                if (Status.SitechDriver.Theta.EncCountsAxis > 0.0 && Status.SitechDriver.Theta.EncCountsAxis < Math.PI * (double)Config.Mount.Theta.EncCountsPerRevAxis)
+                if (Status.SitechDriver.Theta.EncCountsAxis > 0.0 && Status.SitechDriver.Theta.EncCountsAxis < Math.PI * Config.Mount.Theta.EncCountsPerRevAxis)
                     Status.SitechDriver.Theta.HomeMask = true;
                 else
                     Status.SitechDriver.Theta.HomeMask = false;
@@ -345,9 +345,7 @@ namespace CALNONO
                 // not retried.
                 if (Status.SitechDriver.RequestBlinkyResetPhi)
                 {
-                    byte[] bytesToSend = new byte[4];
-                    byte[] bytesToSend2 = new byte[4] { (byte)89, (byte)65, (byte)13, (byte)88 };
-                    bytesToSend = bytesToSend2;
+                    byte[] bytesToSend = new byte[4] { 89, 65, 13, 88 };
                    
                     Status.SitechDriver.RequestBlinkyResetPhi = false;
                     try
@@ -361,9 +359,7 @@ namespace CALNONO
                 }
                 else if (Status.SitechDriver.RequestBlinkyResetTheta)
                 {
-                    byte[] bytesToSend = new byte[4];
-                    byte[] bytesToSend2 = new byte[4] { (byte)88, (byte)65, (byte)13, (byte)89 };
-                    bytesToSend = bytesToSend2;
+                    byte[] bytesToSend = new byte[4] { 88, 65, 13, 89 };
                    
                     Status.SitechDriver.RequestBlinkyResetTheta = false;
                     try
@@ -393,8 +389,8 @@ namespace CALNONO
                         // example, a value of 1234 makes an 8-byte message.
                         byte[] bytesInput = System.Text.Encoding.ASCII.GetBytes(Request.SitechDriver.Phi.Flag_EncoderAxisValue.ToString("0"));
                         byte[] bytesOut = new byte[bytesInput.Length + 4];
-                        bytesOut[0] = (byte)89;
-                        bytesOut[1] = (byte)90;
+                        bytesOut[0] = 89;
+                        bytesOut[1] = 90;
                         for (int i = 0; i < bytesInput.Length; i++)
                         {
                             bytesOut[i + 2] = bytesInput[i];
@@ -416,8 +412,8 @@ namespace CALNONO
                         Request.SitechDriver.Phi.Flag_EncoderMotorSet = false;
                         byte[] bytesInput = System.Text.Encoding.ASCII.GetBytes(Request.SitechDriver.Phi.Flag_EncoderMotorValue.ToString("0"));
                         byte[] bytesOut = new byte[bytesInput.Length + 4];
-                        bytesOut[0] = (byte)89;
-                        bytesOut[1] = (byte)70;
+                        bytesOut[0] = 89;
+                        bytesOut[1] = 70;
                         for (int i = 0; i < bytesInput.Length; i++)
                         {
                             bytesOut[i + 2] = bytesInput[i];
@@ -439,8 +435,8 @@ namespace CALNONO
                         Request.SitechDriver.Theta.Flag_EncoderAxisSet = false;
                         byte[] bytesInput = System.Text.Encoding.ASCII.GetBytes(Request.SitechDriver.Theta.Flag_EncoderAxisValue.ToString("0"));
                         byte[] bytesOut = new byte[bytesInput.Length + 4];
-                        bytesOut[0] = (byte)88;
-                        bytesOut[1] = (byte)90;
+                        bytesOut[0] = 88;
+                        bytesOut[1] = 90;
                         for (int i = 0; i < bytesInput.Length; i++)
                         {
                             bytesOut[i + 2] = bytesInput[i];
@@ -462,8 +458,8 @@ namespace CALNONO
                         Request.SitechDriver.Theta.Flag_EncoderMotorSet = false;
                         byte[] bytesInput = System.Text.Encoding.ASCII.GetBytes(Request.SitechDriver.Theta.Flag_EncoderMotorValue.ToString("0"));
                         byte[] bytesOut = new byte[bytesInput.Length + 4];
-                        bytesOut[0] = (byte)88;
-                        bytesOut[1] = (byte)70;
+                        bytesOut[0] = 88;
+                        bytesOut[1] = 70;
                         for (int i = 0; i < bytesInput.Length; i++)
                         {
                             bytesOut[i + 2] = bytesInput[i];
@@ -475,7 +471,7 @@ namespace CALNONO
                 }
                 else
                 {
-                    byte[] header = new byte[5] { (byte)89, (byte)88, (byte)82, (byte)13, (byte)239 };
+                    byte[] header = new byte[5] { 89, 88, 82, 13, 239 };
                     // The target position sits well past the current motor count in the direction
                     // of travel: +1e6 counts forward or -1e8 back. The direction is that of the
                     // requested rate, the one sent in this frame.

@@ -407,7 +407,7 @@ namespace CALNONO
                             {
                             if (s.IndexOf("mode=normal") > 0)
                                 {
-                                Status.Fans.IgnoreConfig_SetFansOff = false; ;
+                                Status.Fans.IgnoreConfig_SetFansOff = false;
                                 }
                             if (s.IndexOf("mode=off") > 0)
                                 {

@@ -217,7 +217,7 @@ namespace CALNONO
                 {
                     // The index starts at -1, so the first sample goes to 0; at Length it wraps to
                     // 0 and the buffer is marked full.
-                    IndexPlotArray_Ambient = ++IndexPlotArray_Ambient;
+                    IndexPlotArray_Ambient++;
                     if (IndexPlotArray_Ambient >= TemperatureCelciusPlotArray_Ambient.Length)
                     {
                         IndexPlotArray_Ambient = 0;
@@ -235,7 +235,7 @@ namespace CALNONO
 
                 }
                 {
-                    IndexPlotArray_PrimaryMirror = ++IndexPlotArray_PrimaryMirror;
+                    IndexPlotArray_PrimaryMirror++;
                     if (IndexPlotArray_PrimaryMirror >= TemperatureCelciusPlotArray_PrimaryMirror.Length)
                     {
                         IndexPlotArray_PrimaryMirror = 0;
@@ -251,7 +251,7 @@ namespace CALNONO
 
                 }
                 {
-                    IndexPlotArray_SecondaryMirror = ++IndexPlotArray_SecondaryMirror;
+                    IndexPlotArray_SecondaryMirror++;
                     if (IndexPlotArray_SecondaryMirror >= TemperatureCelciusPlotArray_SecondaryMirror.Length)
                     {
                         IndexPlotArray_SecondaryMirror = 0;
@@ -265,7 +265,7 @@ namespace CALNONO
 
                 }
                 {
-                    IndexPlotArray_PrimaryBackplate = ++IndexPlotArray_PrimaryBackplate;
+                    IndexPlotArray_PrimaryBackplate++;
                     if (IndexPlotArray_PrimaryBackplate >= TemperatureCelciusPlotArray_PrimaryBackplate.Length)
                     {
                         IndexPlotArray_PrimaryBackplate = 0;
@@ -278,7 +278,7 @@ namespace CALNONO
                     if (oldestPlotIndex[3] >= TemperatureCelciusPlotArray_Ambient.Length) oldestPlotIndex[3] = 0;
                 }
 
-                IndexPlotArray_Ambient_EFA = ++IndexPlotArray_Ambient_EFA;
+                IndexPlotArray_Ambient_EFA++;
                 if (IndexPlotArray_Ambient_EFA >= TemperatureCelciusPlotArray_Ambient_EFA.Length)
                 {
                     IndexPlotArray_Ambient_EFA = 0;
@@ -290,7 +290,7 @@ namespace CALNONO
                 if (plotArrayFull[4]) oldestPlotIndex[4]++;
                 if (oldestPlotIndex[4] >= TemperatureCelciusPlotArray_Ambient_EFA.Length) oldestPlotIndex[4] = 0;
 
-                IndexPlotArray_Ambient_DeltaT = ++IndexPlotArray_Ambient_DeltaT;
+                IndexPlotArray_Ambient_DeltaT++;
                 if (IndexPlotArray_Ambient_DeltaT >= TemperatureCelciusPlotArray_Ambient_DeltaT.Length)
                 {
                     IndexPlotArray_Ambient_DeltaT = 0;
