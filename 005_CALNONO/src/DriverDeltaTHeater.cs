@@ -23,7 +23,7 @@ namespace CALNONO
 
         DateTime dtUtcLastServiceWriteDeltaTHeaterDriver = DateTime.MinValue;
 
-        Boolean inTimerMessages_Elapsed = false;
+        Boolean inServiceWriteIfNeeded = false;
 
         DateTime dtDisconnectStart = DateTime.Now;
 
@@ -65,10 +65,10 @@ namespace CALNONO
         /// </summary>
         internal void ServiceWriteIfNeeded()
         {
-            if (inTimerMessages_Elapsed)
+            if (inServiceWriteIfNeeded)
                 return;
 
-            inTimerMessages_Elapsed = true;
+            inServiceWriteIfNeeded = true;
 
             if ((Status.DeltaTHeaterDriver.IsConnected == true) || (Status.DeltaTHeaterDriver.IsBusyConnecting == true) || (Status.DeltaTHeaterDriver.IsBusyDisconnecting == true))
             {
@@ -78,7 +78,7 @@ namespace CALNONO
                     dtUtcLastServiceWriteDeltaTHeaterDriver = DateTime.UtcNow;
                 }
             }
-            inTimerMessages_Elapsed = false;
+            inServiceWriteIfNeeded = false;
         }
 
         bool Connect()

@@ -243,8 +243,8 @@ namespace CALNONO
                                             string numString = s.Substring(s.IndexOf(tempString) + tempString.Length);
                                             int idx2 = numString.IndexOf("&");
                                             if (idx2 >= 0) numString = numString.Substring(0, idx2);
-                                            double delta = Convert.ToDouble(numString);
-                                            Request.Focuser.NewTarget_Microns(delta);
+                                            double position = Convert.ToDouble(numString);
+                                            Request.Focuser.NewTarget_Microns(position);
                                             }
                                         }
                                     catch
@@ -306,8 +306,8 @@ namespace CALNONO
                                             string tempString = "position=";
                                             string numString = s.Substring(s.IndexOf(tempString) + tempString.Length);
                                             numString = numString.Split('&')[0].Trim();
-                                            double delta = Convert.ToDouble(numString);
-                                            Request.Rotator.NewTarget(delta);
+                                            double position = Convert.ToDouble(numString);
+                                            Request.Rotator.NewTarget(position);
                                             }
                                         }
                                     catch
@@ -347,12 +347,12 @@ namespace CALNONO
                                         string raTempString = "ra=";
                                         string raString = s.Substring(s.IndexOf(raTempString) + raTempString.Length);
                                         raString = raString.Split('&')[0].Trim();
-                                        double val = utilDisplayNum.ConvertHMS2Rad(raString.Replace("%20", " "));
+                                        double raRad = utilDisplayNum.ConvertHMS2Rad(raString.Replace("%20", " "));
 
                                         string decTempString = "dec=";
                                         string decString = s.Substring(s.IndexOf(decTempString) + decTempString.Length);
                                         decString = decString.Split('&')[0].Trim();
-                                        double val2 = utilDisplayNum.ConvertDMS2Rad(decString.Replace("%20", " "));
+                                        double decRad = utilDisplayNum.ConvertDMS2Rad(decString.Replace("%20", " "));
                                         string tempString = "tsign=";
                                         short tsign = 0;
                                         if (s.Contains(tempString))
@@ -370,19 +370,19 @@ namespace CALNONO
                                             j2000 = Boolean.Parse(decString);
                                             }
                                         Log.WriteString("Server request Target");
-                                        Request.Mount.RaDecNewTarget(val, val2, j2000, tsign);
+                                        Request.Mount.RaDecNewTarget(raRad, decRad, j2000, tsign);
                                         }
                                     else if (s.Contains("ra2000=") && s.Contains("dec2000="))
                                         {
                                         string raTempString = "ra2000=";
                                         string raString = s.Substring(s.IndexOf(raTempString) + raTempString.Length);
                                         raString = raString.Split('&')[0].Trim();
-                                        double val = utilDisplayNum.ConvertHMS2Rad(raString.Replace("%20", " "));
+                                        double raRad = utilDisplayNum.ConvertHMS2Rad(raString.Replace("%20", " "));
 
                                         string decTempString = "dec2000=";
                                         string decString = s.Substring(s.IndexOf(decTempString) + decTempString.Length);
                                         decString = decString.Split('&')[0].Trim();
-                                        double val2 = utilDisplayNum.ConvertDMS2Rad(decString.Replace("%20", " "));
+                                        double decRad = utilDisplayNum.ConvertDMS2Rad(decString.Replace("%20", " "));
                                         string tempString = "meridian_side="; 
                                         short tsign = 1;
                                         if (s.Contains(tempString))
@@ -394,7 +394,7 @@ namespace CALNONO
                                                 else tsign = 0;
                                             }
                                         Log.WriteString("Server, Mount Request Target");
-                                        Request.Mount.RaDecNewTarget(val, val2, false, tsign);
+                                        Request.Mount.RaDecNewTarget(raRad, decRad, false, tsign);
                                         }
                                     }
                                 catch { }

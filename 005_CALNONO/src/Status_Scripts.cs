@@ -54,7 +54,7 @@ namespace CALNONO
                     get
                     {
                         // Counts a pending start request as running, so a second start is not
-                        // issued before State leaves Idle.
+                        // issued before State leaves NotActive.
                         return Request.Scripts.AutoFocusStart_Flag || State != (int)enumAutoFocusState.NotActive;
                     }
                 }
