@@ -39,7 +39,7 @@ namespace CALNONO
             if( Status.IsConnectedDevice(ID) )
             {
                 // Did we tell it to heat the secondary?
-                int  index = ID - 30;
+                int  index = ID - (int)enumAddress.Heater0;
                 String x = "";
                 // Shutdown power-off has top priority and is repeated at most every 2 s until the
                 // disconnect finishes.
@@ -288,7 +288,7 @@ namespace CALNONO
         {
             if( Status.IsConnectedDevice(ID) )
             {
-                int index = ID - 30;
+                int index = ID - (int)enumAddress.Heater0;
 
                 // Get status
                 Status.Heater.PowerIsOn[index] = Status.DeltaTHeaterDriver.OutputIsOn[index];

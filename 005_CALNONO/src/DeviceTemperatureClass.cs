@@ -78,17 +78,17 @@ namespace CALNONO
 
                 // Get temp offset
                 double tempOffset = 0;
-                if(ch == 0)
+                if(ch == (int)enumTemperature.Primary_EFA)
                     tempOffset = Config.Temperature.Offset.PrimaryMirror;
-                if (ch == 1)
+                if (ch == (int)enumTemperature.Ambient_EFA)
                     tempOffset = Config.Temperature.Offset.Ambient;
-                if (ch == 2)
+                if (ch == (int)enumTemperature.Secondary_EFA)
                     tempOffset = Config.Temperature.Offset.SecondaryMirror;
-                if (ch == 3)
+                if (ch == (int)enumTemperature.Ambient_DeltaT)
                     tempOffset = Config.Temperature.Offset.Ambient;
-                if (ch == 4)
+                if (ch == (int)enumTemperature.Secondary_DeltaT)
                     tempOffset = Config.Temperature.Offset.SecondaryMirror;
-                if (ch == 5)
+                if (ch == (int)enumTemperature.PrimaryBackPlate_DeltaT)
                     tempOffset = Config.Temperature.Offset.PrimaryBackplate;
 
 

@@ -11,7 +11,7 @@ namespace CALNONO
         internal int ID;
         internal bool MaskStateLastTime = false;
         internal DateTime RateDateTimeLastRateChange = DateTime.Now.AddSeconds(-10);
-        internal int State = 0;
+        internal int State = (int)enumHomeMountState.NotActive;
 
         internal HomingMountChannel(int id)
         {

@@ -72,9 +72,9 @@ namespace CALNONO
                         }
                     }
 
-                if (Config.Server.State != 0) {
+                if (Config.Server.State != (int)enumServerState.off) {
                     try {
-                        if (Config.Server.State == 1)
+                        if (Config.Server.State == (int)enumServerState.localhost)
                             tcpListener = new TcpListener(IPAddress.Parse("127.0.0.1"), Config.Server.Port);
                         else
                             tcpListener = new TcpListener(IPAddress.Any, Config.Server.Port);

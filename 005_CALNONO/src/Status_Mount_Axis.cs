@@ -8,7 +8,7 @@ namespace CALNONO
     class Status_Mount_Axis
     {
         internal bool HomeMask = false;
-        internal int StateOfMotion = 0;
+        internal int StateOfMotion = (int)enumMountStateOfMotion.NotActive;
         internal bool HandPadButtonActive = false;
       
         internal double[] PositionRadiansArray = new double[500];

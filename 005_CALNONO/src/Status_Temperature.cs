@@ -131,7 +131,7 @@ namespace CALNONO
             {
                 get
                 {
-                    return AllSensors.Temperature_Celcius_Averaged_PlusOffset_Array[0];
+                    return AllSensors.Temperature_Celcius_Averaged_PlusOffset_Array[(int)enumTemperature.Primary_EFA];
                 }
             }
 
@@ -144,13 +144,13 @@ namespace CALNONO
             {
                 get
                 {
-                    double deltaTTemp = AllSensors.Temperature_Celcius_Averaged_PlusOffset_Array[3];
-                    double deltaTTempNoAveraging = AllSensors.Temperature_Celcius_NoAverage_NoOffset_Array[3];
-                    double efaTemp = AllSensors.Temperature_Celcius_Averaged_PlusOffset_Array[1];
-                    double efaTempNoAveraging = AllSensors.Temperature_Celcius_NoAverage_NoOffset_Array[1];
-                    TimeSpan deltaTempTimeSpan = DateTime.Now - AllSensors.DateTimeUpdated[3];
+                    double deltaTTemp = AllSensors.Temperature_Celcius_Averaged_PlusOffset_Array[(int)enumTemperature.Ambient_DeltaT];
+                    double deltaTTempNoAveraging = AllSensors.Temperature_Celcius_NoAverage_NoOffset_Array[(int)enumTemperature.Ambient_DeltaT];
+                    double efaTemp = AllSensors.Temperature_Celcius_Averaged_PlusOffset_Array[(int)enumTemperature.Ambient_EFA];
+                    double efaTempNoAveraging = AllSensors.Temperature_Celcius_NoAverage_NoOffset_Array[(int)enumTemperature.Ambient_EFA];
+                    TimeSpan deltaTempTimeSpan = DateTime.Now - AllSensors.DateTimeUpdated[(int)enumTemperature.Ambient_DeltaT];
                     bool deltaTempIsUpdating = deltaTTempNoAveraging > -200 && deltaTempTimeSpan < TimeSpan.FromSeconds(20);
-                    TimeSpan efaTempTimeSpan = DateTime.Now - AllSensors.DateTimeUpdated[1];
+                    TimeSpan efaTempTimeSpan = DateTime.Now - AllSensors.DateTimeUpdated[(int)enumTemperature.Ambient_EFA];
                     bool efaTempIsUpdating = efaTempNoAveraging > -200 && efaTempTimeSpan < TimeSpan.FromSeconds(20);
 
                     // When both are stale the EFA value is returned, even if it is still -273.
@@ -165,7 +165,7 @@ namespace CALNONO
             {
                 get
                 {
-                    return AllSensors.Temperature_Celcius_Averaged_PlusOffset_Array[1];
+                    return AllSensors.Temperature_Celcius_Averaged_PlusOffset_Array[(int)enumTemperature.Ambient_EFA];
                 }
             }
 
@@ -173,7 +173,7 @@ namespace CALNONO
             {
                 get
                 {
-                    return AllSensors.Temperature_Celcius_Averaged_PlusOffset_Array[3];
+                    return AllSensors.Temperature_Celcius_Averaged_PlusOffset_Array[(int)enumTemperature.Ambient_DeltaT];
                 }
             }
 
@@ -184,10 +184,10 @@ namespace CALNONO
             {
                 get
                 {
-                    if(AllSensors.Temperature_Celcius_NoAverage_NoOffset_Array[4] > -200)
-						return AllSensors.Temperature_Celcius_Averaged_PlusOffset_Array[4];
+                    if(AllSensors.Temperature_Celcius_NoAverage_NoOffset_Array[(int)enumTemperature.Secondary_DeltaT] > -200)
+						return AllSensors.Temperature_Celcius_Averaged_PlusOffset_Array[(int)enumTemperature.Secondary_DeltaT];
 					else
-						return AllSensors.Temperature_Celcius_Averaged_PlusOffset_Array[2];
+						return AllSensors.Temperature_Celcius_Averaged_PlusOffset_Array[(int)enumTemperature.Secondary_EFA];
                 }
             }
 
@@ -195,7 +195,7 @@ namespace CALNONO
             {
                 get
                 {
-                    return AllSensors.Temperature_Celcius_Averaged_PlusOffset_Array[5];
+                    return AllSensors.Temperature_Celcius_Averaged_PlusOffset_Array[(int)enumTemperature.PrimaryBackPlate_DeltaT];
                 }
             }
 
