@@ -629,11 +629,8 @@ namespace CALNONO
                 responseBody	+= "<fans>";
                 if (Status.EFADriver.IsConnected)
                     {
-                    if (Status.EFADriver.IsConnected)
-                        {
-                        if ( Status.Fans.IsOn) responseBody	+= "ON";
-                        else responseBody	+= "OFF";
-                        }
+                    if ( Status.Fans.IsOn) responseBody	+= "ON";
+                    else responseBody	+= "OFF";
                     }
                     responseBody	+= "</fans>";
                 responseBody	+= "</status>";
