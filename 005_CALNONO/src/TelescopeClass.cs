@@ -155,8 +155,8 @@ namespace CALNONO
 
             Log.WriteString("Shut Down");
 
-            System.Windows.Forms.Form FormShutDown = new FormShutDown();
-            FormShutDown.Show();
+            System.Windows.Forms.Form formShutDown = new FormShutDown();
+            formShutDown.Show();
 
             // Disconnect some drivers faster
             Driver.DisconnectDriver(150);
