@@ -14,7 +14,7 @@ namespace CALNONO
         internal DeviceHeaterClass Heater0;
         internal DeviceHeaterClass Heater1;
         internal DeviceFansClass Fans;
-        internal DeviceTemperatureClass TemperatureNew;
+        internal DeviceTemperatureClass Temperature;
 
         DateTime dtServiceLastServiced_Read = System.DateTime.Now;
         DateTime dtLastUpdatePlotArrays = System.DateTime.Now.AddSeconds(-1000);
@@ -24,12 +24,12 @@ namespace CALNONO
         {
             // The first argument is the device ID checked by Status.IsConnectedDevice; heaters
             // derive their channel index as ID - 30, so they must stay 30 and 31.
-            Focuser = new DeviceFocuserClass(10, 150);
-            Rotator = new DeviceRotatorClass(20, 150);
-            Heater0 = new DeviceHeaterClass(30, 140);
-            Heater1 = new DeviceHeaterClass(31, 140);
-            Fans = new DeviceFansClass(35, 150);
-            TemperatureNew = new DeviceTemperatureClass();
+            Focuser = new DeviceFocuserClass((int)enumAddress.Focuser, (int)enumAddress.EFA);
+            Rotator = new DeviceRotatorClass((int)enumAddress.Rotator, (int)enumAddress.EFA);
+            Heater0 = new DeviceHeaterClass((int)enumAddress.Heater0, (int)enumAddress.DeltaTHeaterDriver);
+            Heater1 = new DeviceHeaterClass((int)enumAddress.Heater1, (int)enumAddress.DeltaTHeaterDriver);
+            Fans = new DeviceFansClass((int)enumAddress.Fans, (int)enumAddress.EFA);
+            Temperature = new DeviceTemperatureClass();
 
             Status.Temperature.Initialize();
         }
@@ -47,7 +47,7 @@ namespace CALNONO
         }
         private void ServiceExamineRequestsAndPassRequestsToDriver()
         {
-            if (Status.IsConnectedDevice(1))
+            if (Status.IsConnectedDevice((int)enumAddress.Mount))
             {
 
             }
@@ -60,29 +60,29 @@ namespace CALNONO
         /// </summary>
         void ServiceGetStatusFromDriver()
         {
-            TemperatureNew.ServiceGetStatusFromDriver();
+            Temperature.ServiceGetStatusFromDriver();
 
-            if (Status.IsConnectedDevice(1))
+            if (Status.IsConnectedDevice((int)enumAddress.Mount))
             {
 
             }
-            if (Status.IsConnectedDevice(10))
+            if (Status.IsConnectedDevice((int)enumAddress.Focuser))
             {
                 Focuser.ServiceGetStatusFromDriver();
             }
-            if (Status.IsConnectedDevice(20))
+            if (Status.IsConnectedDevice((int)enumAddress.Rotator))
             {
                 Rotator.ServiceGetStatusFromDriver();
             }
-            if (Status.IsConnectedDevice(35))
+            if (Status.IsConnectedDevice((int)enumAddress.Fans))
             {
                 Fans.ServiceGetStatusFromDriver();
             }
-            if (Status.IsConnectedDevice(30))
+            if (Status.IsConnectedDevice((int)enumAddress.Heater0))
             {
                 Heater0.ServiceGetStatusFromDriver();
             }
-            if (Status.IsConnectedDevice(31))
+            if (Status.IsConnectedDevice((int)enumAddress.Heater1))
             {
                 Heater1.ServiceGetStatusFromDriver();
             }

@@ -9,7 +9,7 @@ namespace CALNONO
     {
         internal DriverSitechChannel Phi, Theta;
         
-        internal int ID = 128;
+        internal int ID = (int)enumAddress.Sitech;
         System.IO.Ports.SerialPort serialPort;
 
         System.DateTime dtGotoACS_Sent = System.DateTime.Now.AddSeconds(-1000);
@@ -19,8 +19,8 @@ namespace CALNONO
 
         internal DriverSitech()
         {
-            Phi = new DriverSitechChannel(129);
-            Theta = new DriverSitechChannel(130);
+            Phi = new DriverSitechChannel((int)enumAddress.SitechPhi);
+            Theta = new DriverSitechChannel((int)enumAddress.SitechTheta);
         }
 
         /// <summary>
@@ -66,7 +66,7 @@ namespace CALNONO
         internal void GotoACS()
         {
             dtGotoACS_Sent = System.DateTime.Now;
-            byte[] bytesToSend = new byte[5] { (byte)89, (byte)88, (byte)89, (byte)49, (byte)13 };
+            byte[] bytesToSend = new byte[5] { 89, 88, 89, 49, 13 };
             try { serialPort.Write(bytesToSend, 0, bytesToSend.Length); }
             catch { MessageBox.Show("Sitech, did not Goto ACS"); }
         }
@@ -74,7 +74,7 @@ namespace CALNONO
         internal void GotoOutOfACS()
         {
             dtGotoACS_Sent = System.DateTime.Now;
-            byte[] bytesToSend = new byte[6] { (byte)89, (byte)88, (byte)89, (byte)48, (byte)13, (byte)184 };
+            byte[] bytesToSend = new byte[6] { 89, 88, 89, 48, 13, 184 };
             try { serialPort.Write(bytesToSend, 0, bytesToSend.Length); }
             catch { MessageBox.Show("Sitech did not Go Out of ACS"); }
         }
@@ -120,10 +120,10 @@ namespace CALNONO
             if (Status.SitechDriver.PcSecondsAtConnect == 0)
             {
                 Status.SitechDriver.PcDateTimeAtConnect = curDateTime;
-                Status.SitechDriver.PcSecondsAtConnect = (double)Status.SitechDriver.PcDateTimeAtConnect.Ticks * 0.0000001;
+                Status.SitechDriver.PcSecondsAtConnect = Status.SitechDriver.PcDateTimeAtConnect.Ticks * 0.0000001;
             }
             Status.SitechDriver.PcDateTime = curDateTime;
-            Status.SitechDriver.PcSecondClock = (double)Status.SitechDriver.PcDateTime.Ticks * 0.0000001 - Status.SitechDriver.PcSecondsAtConnect;
+            Status.SitechDriver.PcSecondClock = Status.SitechDriver.PcDateTime.Ticks * 0.0000001 - Status.SitechDriver.PcSecondsAtConnect;
 
 
             if (Config.SitechDriver.IsSimulator)
@@ -137,7 +137,7 @@ namespace CALNONO
                 if (Status.SitechDriver.MillisecondClockAtConnect == 0)
                     Status.SitechDriver.MillisecondClockAtConnect = Status.SitechDriver.MillisecondClock;
 
-                double dSeconds = (double)ts.Ticks * 0.0000001;
+                double dSeconds = ts.Ticks * 0.0000001;
                 // A gap of more than 10 s between simulator calls counts as no elapsed time, so a
                 // long pause does not make the simulated encoders jump.
                 if (dSeconds > 10.0)
@@ -161,7 +161,7 @@ namespace CALNONO
                 }
                 // The simulated home switch is on while the axis count lies between 0 and π times
                 // the counts per axis revolution.
-                if (Status.SitechDriver.Phi.EncCountsAxis > 0.0 && Status.SitechDriver.Phi.EncCountsAxis < Math.PI * (double)Config.Mount.Phi.EncCountsPerRevAxis)
+                if (Status.SitechDriver.Phi.EncCountsAxis > 0.0 && Status.SitechDriver.Phi.EncCountsAxis < Math.PI * Config.Mount.Phi.EncCountsPerRevAxis)
                 {
 
                     Status.SitechDriver.Phi.HomeMask = true;
@@ -169,7 +169,7 @@ namespace CALNONO
                 else
                     Status.SitechDriver.Phi.HomeMask = false;
 
-                if (Status.SitechDriver.Theta.EncCountsAxis > 0.0 && Status.SitechDriver.Theta.EncCountsAxis < Math.PI * (double)Config.Mount.Theta.EncCountsPerRevAxis)
+                if (Status.SitechDriver.Theta.EncCountsAxis > 0.0 && Status.SitechDriver.Theta.EncCountsAxis < Math.PI * Config.Mount.Theta.EncCountsPerRevAxis)
                     Status.SitechDriver.Theta.HomeMask = true;
                 else
                     Status.SitechDriver.Theta.HomeMask = false;
@@ -345,9 +345,7 @@ namespace CALNONO
                 // not retried.
                 if (Status.SitechDriver.RequestBlinkyResetPhi)
                 {
-                    byte[] bytesToSend = new byte[4];
-                    byte[] bytesToSend2 = new byte[4] { (byte)89, (byte)65, (byte)13, (byte)88 };
-                    bytesToSend = bytesToSend2;
+                    byte[] bytesToSend = new byte[4] { 89, 65, 13, 88 };
                    
                     Status.SitechDriver.RequestBlinkyResetPhi = false;
                     try
@@ -361,9 +359,7 @@ namespace CALNONO
                 }
                 else if (Status.SitechDriver.RequestBlinkyResetTheta)
                 {
-                    byte[] bytesToSend = new byte[4];
-                    byte[] bytesToSend2 = new byte[4] { (byte)88, (byte)65, (byte)13, (byte)89 };
-                    bytesToSend = bytesToSend2;
+                    byte[] bytesToSend = new byte[4] { 88, 65, 13, 89 };
                    
                     Status.SitechDriver.RequestBlinkyResetTheta = false;
                     try
@@ -393,8 +389,8 @@ namespace CALNONO
                         // example, a value of 1234 makes an 8-byte message.
                         byte[] bytesInput = System.Text.Encoding.ASCII.GetBytes(Request.SitechDriver.Phi.Flag_EncoderAxisValue.ToString("0"));
                         byte[] bytesOut = new byte[bytesInput.Length + 4];
-                        bytesOut[0] = (byte)89;
-                        bytesOut[1] = (byte)90;
+                        bytesOut[0] = 89;
+                        bytesOut[1] = 90;
                         for (int i = 0; i < bytesInput.Length; i++)
                         {
                             bytesOut[i + 2] = bytesInput[i];
@@ -416,8 +412,8 @@ namespace CALNONO
                         Request.SitechDriver.Phi.Flag_EncoderMotorSet = false;
                         byte[] bytesInput = System.Text.Encoding.ASCII.GetBytes(Request.SitechDriver.Phi.Flag_EncoderMotorValue.ToString("0"));
                         byte[] bytesOut = new byte[bytesInput.Length + 4];
-                        bytesOut[0] = (byte)89;
-                        bytesOut[1] = (byte)70;
+                        bytesOut[0] = 89;
+                        bytesOut[1] = 70;
                         for (int i = 0; i < bytesInput.Length; i++)
                         {
                             bytesOut[i + 2] = bytesInput[i];
@@ -439,8 +435,8 @@ namespace CALNONO
                         Request.SitechDriver.Theta.Flag_EncoderAxisSet = false;
                         byte[] bytesInput = System.Text.Encoding.ASCII.GetBytes(Request.SitechDriver.Theta.Flag_EncoderAxisValue.ToString("0"));
                         byte[] bytesOut = new byte[bytesInput.Length + 4];
-                        bytesOut[0] = (byte)88;
-                        bytesOut[1] = (byte)90;
+                        bytesOut[0] = 88;
+                        bytesOut[1] = 90;
                         for (int i = 0; i < bytesInput.Length; i++)
                         {
                             bytesOut[i + 2] = bytesInput[i];
@@ -462,8 +458,8 @@ namespace CALNONO
                         Request.SitechDriver.Theta.Flag_EncoderMotorSet = false;
                         byte[] bytesInput = System.Text.Encoding.ASCII.GetBytes(Request.SitechDriver.Theta.Flag_EncoderMotorValue.ToString("0"));
                         byte[] bytesOut = new byte[bytesInput.Length + 4];
-                        bytesOut[0] = (byte)88;
-                        bytesOut[1] = (byte)70;
+                        bytesOut[0] = 88;
+                        bytesOut[1] = 70;
                         for (int i = 0; i < bytesInput.Length; i++)
                         {
                             bytesOut[i + 2] = bytesInput[i];
@@ -475,22 +471,22 @@ namespace CALNONO
                 }
                 else
                 {
-                    byte[] dummy = new byte[5] { (byte)89, (byte)88, (byte)82, (byte)13, (byte)239 };
+                    byte[] header = new byte[5] { 89, 88, 82, 13, 239 };
                     // The target position sits well past the current motor count in the direction
                     // of travel: +1e6 counts forward or -1e8 back. The direction is that of the
                     // requested rate, the one sent in this frame.
-                    byte[] rateRL = BitConverter.GetBytes((int)(Status.SitechDriver.Theta.EncCountsMotor + 1.0E6));
+                    byte[] targetTheta = BitConverter.GetBytes((int)(Status.SitechDriver.Theta.EncCountsMotor + 1.0E6));
                     if (Request.SitechDriver.Theta.Flag_RateSet_CountsPerSec < 0)
-                        rateRL = BitConverter.GetBytes((int)(Status.SitechDriver.Theta.EncCountsMotor - 1.0E8));
+                        targetTheta = BitConverter.GetBytes((int)(Status.SitechDriver.Theta.EncCountsMotor - 1.0E8));
                     Status.SitechDriver.Theta.RateSetCountsPerSec = Request.SitechDriver.Theta.Flag_RateSet_CountsPerSec;
                     // Speed is always sent as a magnitude. Direction comes only from the target
                     // position above.
                     byte[] SpeedTheta = BitConverter.GetBytes(Theta.CountsPerSec2MotorSpeed(Status.SitechDriver.Theta.RateSetCountsPerSec));
                     if (Status.SitechDriver.Theta.RateSetCountsPerSec < 0)
                         SpeedTheta = BitConverter.GetBytes(Theta.CountsPerSec2MotorSpeed(-Status.SitechDriver.Theta.RateSetCountsPerSec));
-                    byte[] rateAA = BitConverter.GetBytes((int)(Status.SitechDriver.Phi.EncCountsMotor + 1.0E6));
+                    byte[] targetPhi = BitConverter.GetBytes((int)(Status.SitechDriver.Phi.EncCountsMotor + 1.0E6));
                     if (Request.SitechDriver.Phi.Flag_RateSet_CountsPerSec < 0)
-                        rateAA = BitConverter.GetBytes((int)(Status.SitechDriver.Phi.EncCountsMotor - 1.0E8));
+                        targetPhi = BitConverter.GetBytes((int)(Status.SitechDriver.Phi.EncCountsMotor - 1.0E8));
                     Status.SitechDriver.Phi.RateSetCountsPerSec = Request.SitechDriver.Phi.Flag_RateSet_CountsPerSec;
                     byte[] SpeedPhi = BitConverter.GetBytes(Phi.CountsPerSec2MotorSpeed(Status.SitechDriver.Phi.RateSetCountsPerSec));
                     if (Status.SitechDriver.Phi.RateSetCountsPerSec < 0)
@@ -506,33 +502,33 @@ namespace CALNONO
                     // Layout: a 5-byte header, four int32 values (Theta target, Theta speed, Phi
                     // target, Phi speed), then 16 zero bytes. That makes 37 bytes, and sendMessage
                     // appends 2 checksum bytes covering everything after the header.
-                    byte[] bytesToSend = new byte[dummy.Length + rateRL.Length + SpeedTheta.Length + rateAA.Length + SpeedPhi.Length + Dummypart.Length + Dummypart2.Length + Dummypart3.Length + Dummypart4.Length];
+                    byte[] bytesToSend = new byte[header.Length + targetTheta.Length + SpeedTheta.Length + targetPhi.Length + SpeedPhi.Length + Dummypart.Length + Dummypart2.Length + Dummypart3.Length + Dummypart4.Length];
 
-                    Array.Copy(dummy, 0, bytesToSend, 0, dummy.Length);
-                    int dummyCounter = dummy.Length;
+                    Array.Copy(header, 0, bytesToSend, 0, header.Length);
+                    int offset = header.Length;
 
-                    Array.Copy(rateRL, 0, bytesToSend, dummyCounter, rateRL.Length);
-                    dummyCounter = dummyCounter + rateRL.Length;
+                    Array.Copy(targetTheta, 0, bytesToSend, offset, targetTheta.Length);
+                    offset = offset + targetTheta.Length;
 
-                    Array.Copy(SpeedTheta, 0, bytesToSend, dummyCounter, SpeedTheta.Length);
-                    dummyCounter = dummyCounter + SpeedTheta.Length;
+                    Array.Copy(SpeedTheta, 0, bytesToSend, offset, SpeedTheta.Length);
+                    offset = offset + SpeedTheta.Length;
 
-                    Array.Copy(rateAA, 0, bytesToSend, dummyCounter, rateAA.Length);
-                    dummyCounter = dummyCounter + rateAA.Length;
+                    Array.Copy(targetPhi, 0, bytesToSend, offset, targetPhi.Length);
+                    offset = offset + targetPhi.Length;
 
-                    Array.Copy(SpeedPhi, 0, bytesToSend, dummyCounter, SpeedPhi.Length);
-                    dummyCounter = dummyCounter + SpeedPhi.Length;
+                    Array.Copy(SpeedPhi, 0, bytesToSend, offset, SpeedPhi.Length);
+                    offset = offset + SpeedPhi.Length;
 
-                    Array.Copy(Dummypart, 0, bytesToSend, dummyCounter, Dummypart.Length);
-                    dummyCounter = dummyCounter + Dummypart.Length;
+                    Array.Copy(Dummypart, 0, bytesToSend, offset, Dummypart.Length);
+                    offset = offset + Dummypart.Length;
 
-                    Array.Copy(Dummypart2, 0, bytesToSend, dummyCounter, Dummypart2.Length);
-                    dummyCounter = dummyCounter + Dummypart2.Length;
+                    Array.Copy(Dummypart2, 0, bytesToSend, offset, Dummypart2.Length);
+                    offset = offset + Dummypart2.Length;
 
-                    Array.Copy(Dummypart3, 0, bytesToSend, dummyCounter, Dummypart3.Length);
-                    dummyCounter = dummyCounter + Dummypart3.Length;
+                    Array.Copy(Dummypart3, 0, bytesToSend, offset, Dummypart3.Length);
+                    offset = offset + Dummypart3.Length;
 
-                    Array.Copy(Dummypart4, 0, bytesToSend, dummyCounter, Dummypart4.Length);
+                    Array.Copy(Dummypart4, 0, bytesToSend, offset, Dummypart4.Length);
                     // The last block needs no counter update, because it ends exactly at the
                     // array's end.
                     sendMessage(bytesToSend);
@@ -585,7 +581,7 @@ namespace CALNONO
         internal DriverSitechChannel(int theID)
         {
             // Only ID 129 marks the Phi channel; any other ID is treated as not Phi.
-            if (theID == 129)
+            if (theID == (int)enumAddress.SitechPhi)
                 IsPhi = true;
             else
                 IsPhi = false;

@@ -72,9 +72,9 @@ namespace CALNONO
                         }
                     }
 
-                if (Config.Server.State != 0) {
+                if (Config.Server.State != (int)enumServerState.off) {
                     try {
-                        if (Config.Server.State == 1)
+                        if (Config.Server.State == (int)enumServerState.localhost)
                             tcpListener = new TcpListener(IPAddress.Parse("127.0.0.1"), Config.Server.Port);
                         else
                             tcpListener = new TcpListener(IPAddress.Any, Config.Server.Port);
@@ -153,12 +153,12 @@ namespace CALNONO
                     string s = Encoding.ASCII.GetString(buffer, 0, bytesRead);
 
                     // Extract clientId (if exists)
-                    string maxImSessionId = "";
-                    var sessionIDMatch = System.Text.RegularExpressions.Regex.Match(s,
+                    string clientId = "";
+                    var clientIdMatch = System.Text.RegularExpressions.Regex.Match(s,
                         @"[?&]clientId=([a-zA-Z0-9]+)");
-                    if (sessionIDMatch.Success)
+                    if (clientIdMatch.Success)
                     {
-                        maxImSessionId = sessionIDMatch.Groups[1].Value;
+                        clientId = clientIdMatch.Groups[1].Value;
                     }
 
                     if (s.Contains(" /autofocuslog"))
@@ -168,14 +168,14 @@ namespace CALNONO
                         {
                             logStreamWriter.Write("HTTP/1.1 200 OK\r\n");
                             logStreamWriter.Write("\r\n");
-                            if (maxImSessionId == "")
+                            if (clientId == "")
                             {
                                 logStreamWriter.WriteLine("ERROR: Must specify alphanumeric clientId");
                             }
                             else
                             {
                                 string[] messages =
-                                    Status.Scripts.AutoFocus.GetLogMessages(maxImSessionId);
+                                    Status.Scripts.AutoFocus.GetLogMessages(clientId);
                                 foreach (string message in messages)
                                 {
                                     logStreamWriter.WriteLine(message);
@@ -222,8 +222,8 @@ namespace CALNONO
                             j = s.IndexOf("cmd=");
                             if (j > 0)
                                 {
-                                if (s.IndexOf("cmd=connect") > 0) Request.ConnectDevice(10);
-                                else if (s.IndexOf("cmd=disconnect") > 0) Request.DisconnectDevice(10);
+                                if (s.IndexOf("cmd=connect") > 0) Request.ConnectDevice((int)enumAddress.Focuser);
+                                else if (s.IndexOf("cmd=disconnect") > 0) Request.DisconnectDevice((int)enumAddress.Focuser);
                                 else if (s.IndexOf("cmd=move") > 0)
                                     {
                                     try
@@ -243,8 +243,8 @@ namespace CALNONO
                                             string numString = s.Substring(s.IndexOf(tempString) + tempString.Length);
                                             int idx2 = numString.IndexOf("&");
                                             if (idx2 >= 0) numString = numString.Substring(0, idx2);
-                                            double delta = Convert.ToDouble(numString);
-                                            Request.Focuser.NewTarget_Microns(delta);
+                                            double position = Convert.ToDouble(numString);
+                                            Request.Focuser.NewTarget_Microns(position);
                                             }
                                         }
                                     catch
@@ -253,7 +253,7 @@ namespace CALNONO
                                     }
                                 else if (s.IndexOf("cmd=stopautofocus") > 0)
                                 {
-                                    Request.Scripts.AutoFocus(false, false, maxImSessionId);
+                                    Request.Scripts.AutoFocus(false, false, clientId);
                                 }
                                 else if (s.IndexOf("cmd=startautofocus") > 0)
                                 {
@@ -268,7 +268,7 @@ namespace CALNONO
                                     {
                                         changeFiltersAsNeeded = false;
                                     }
-                                    Request.Scripts.AutoFocus(true, false, maxImSessionId, overrideExposureSec, 
+                                    Request.Scripts.AutoFocus(true, false, clientId, overrideExposureSec, 
                                         changeFiltersAsNeeded);
                                 }
                                 else if (s.IndexOf("cmd=stop") > 0) Request.Focuser.RateMicronsPerSec(0);
@@ -280,8 +280,8 @@ namespace CALNONO
                             j = s.IndexOf("cmd=");
                             if (j > 0)
                                 {
-                                if (s.IndexOf("cmd=connect") > 0) Request.ConnectDevice(20);
-                                else if (s.IndexOf("cmd=disconnect") > 0) Request.DisconnectDevice(20);
+                                if (s.IndexOf("cmd=connect") > 0) Request.ConnectDevice((int)enumAddress.Rotator);
+                                else if (s.IndexOf("cmd=disconnect") > 0) Request.DisconnectDevice((int)enumAddress.Rotator);
                                 else if (s.IndexOf("cmd=move") > 0)
                                     {
                                     try
@@ -306,8 +306,8 @@ namespace CALNONO
                                             string tempString = "position=";
                                             string numString = s.Substring(s.IndexOf(tempString) + tempString.Length);
                                             numString = numString.Split('&')[0].Trim();
-                                            double delta = Convert.ToDouble(numString);
-                                            Request.Rotator.NewTarget(delta);
+                                            double position = Convert.ToDouble(numString);
+                                            Request.Rotator.NewTarget(position);
                                             }
                                         }
                                     catch
@@ -320,8 +320,8 @@ namespace CALNONO
                             }
                         else if (device == "mount")
                             {
-                            if (s.IndexOf("cmd=connect") > 0) Request.ConnectDevice(1);
-                            if (s.IndexOf("cmd=disconnect") > 0) Request.DisconnectDevice(1);
+                            if (s.IndexOf("cmd=connect") > 0) Request.ConnectDevice((int)enumAddress.Mount);
+                            if (s.IndexOf("cmd=disconnect") > 0) Request.DisconnectDevice((int)enumAddress.Mount);
                             if (s.IndexOf("cmd=move") > 0)
                                 {
                                 try
@@ -347,12 +347,12 @@ namespace CALNONO
                                         string raTempString = "ra=";
                                         string raString = s.Substring(s.IndexOf(raTempString) + raTempString.Length);
                                         raString = raString.Split('&')[0].Trim();
-                                        double val = utilDisplayNum.ConvertHMS2Rad(raString.Replace("%20", " "));
+                                        double raRad = utilDisplayNum.ConvertHMS2Rad(raString.Replace("%20", " "));
 
                                         string decTempString = "dec=";
                                         string decString = s.Substring(s.IndexOf(decTempString) + decTempString.Length);
                                         decString = decString.Split('&')[0].Trim();
-                                        double val2 = utilDisplayNum.ConvertDMS2Rad(decString.Replace("%20", " "));
+                                        double decRad = utilDisplayNum.ConvertDMS2Rad(decString.Replace("%20", " "));
                                         string tempString = "tsign=";
                                         short tsign = 0;
                                         if (s.Contains(tempString))
@@ -370,19 +370,19 @@ namespace CALNONO
                                             j2000 = Boolean.Parse(decString);
                                             }
                                         Log.WriteString("Server request Target");
-                                        Request.Mount.RaDecNewTarget(val, val2, j2000, tsign);
+                                        Request.Mount.RaDecNewTarget(raRad, decRad, j2000, tsign);
                                         }
                                     else if (s.Contains("ra2000=") && s.Contains("dec2000="))
                                         {
                                         string raTempString = "ra2000=";
                                         string raString = s.Substring(s.IndexOf(raTempString) + raTempString.Length);
                                         raString = raString.Split('&')[0].Trim();
-                                        double val = utilDisplayNum.ConvertHMS2Rad(raString.Replace("%20", " "));
+                                        double raRad = utilDisplayNum.ConvertHMS2Rad(raString.Replace("%20", " "));
 
                                         string decTempString = "dec2000=";
                                         string decString = s.Substring(s.IndexOf(decTempString) + decTempString.Length);
                                         decString = decString.Split('&')[0].Trim();
-                                        double val2 = utilDisplayNum.ConvertDMS2Rad(decString.Replace("%20", " "));
+                                        double decRad = utilDisplayNum.ConvertDMS2Rad(decString.Replace("%20", " "));
                                         string tempString = "meridian_side="; 
                                         short tsign = 1;
                                         if (s.Contains(tempString))
@@ -394,7 +394,7 @@ namespace CALNONO
                                                 else tsign = 0;
                                             }
                                         Log.WriteString("Server, Mount Request Target");
-                                        Request.Mount.RaDecNewTarget(val, val2, false, tsign);
+                                        Request.Mount.RaDecNewTarget(raRad, decRad, false, tsign);
                                         }
                                     }
                                 catch { }
@@ -407,7 +407,7 @@ namespace CALNONO
                             {
                             if (s.IndexOf("mode=normal") > 0)
                                 {
-                                Status.Fans.IgnoreConfig_SetFansOff = false; ;
+                                Status.Fans.IgnoreConfig_SetFansOff = false;
                                 }
                             if (s.IndexOf("mode=off") > 0)
                                 {
@@ -481,19 +481,19 @@ namespace CALNONO
                                 mode = mode.ToLower().Trim();
                                 if (mode == "on")
                                     {
-                                    Config.Heater.State[index] = 1;
+                                    Config.Heater.State[index] = (int)EnumHeater_ConfigStates.ALWAYS_ON;
                                     }
                                 else if (mode == "off")
                                     {
-                                    Config.Heater.State[index] = 0;
+                                    Config.Heater.State[index] = (int)EnumHeater_ConfigStates.OFF;
                                     }
                                 else if (mode == "on_when_less_than")
                                     {
-                                    Config.Heater.State[index] = 3;
+                                    Config.Heater.State[index] = (int)EnumHeater_ConfigStates.ON_WHEN;
                                     }
                                 else if (mode == "control")
                                     {
-                                    Config.Heater.State[index] = 2;
+                                    Config.Heater.State[index] = (int)EnumHeater_ConfigStates.CONTROL;
                                     }
                                 else
                                 {
@@ -555,9 +555,9 @@ namespace CALNONO
                     responseBody	= responseBody + "<auto_focus_busy>" + Status.Scripts.AutoFocus.IsStartingOrRunning.ToString() + "</auto_focus_busy>";
                     responseBody	= responseBody + "<auto_focus_permitted>" + Status.Scripts.AutoFocus.AutoFocusPermitted.ToString() + "</auto_focus_permitted>";
                     responseBody	= responseBody + "<auto_focus_last_result_success>" + Status.Scripts.AutoFocus.LatestResult_Success.ToString() + "</auto_focus_last_result_success>";
-                    responseBody	= responseBody + "<auto_focus_last_result_datetime>" + Status.Scripts.AutoFocus.LastestResult_DateTime.ToString() + "</auto_focus_last_result_datetime>";
-                    responseBody	= responseBody + "<auto_focus_last_result_diameter_px>" + Status.Scripts.AutoFocus.LastestResult_DiameterPx.ToString() + "</auto_focus_last_result_diameter_px>";
-                    responseBody	= responseBody + "<auto_focus_last_result_tolerance_microns>" + Status.Scripts.AutoFocus.LastestResult_TolerMicrons.ToString() + "</auto_focus_last_result_tolerance_microns>";
+                    responseBody	= responseBody + "<auto_focus_last_result_datetime>" + Status.Scripts.AutoFocus.LatestResult_DateTime.ToString() + "</auto_focus_last_result_datetime>";
+                    responseBody	= responseBody + "<auto_focus_last_result_diameter_px>" + Status.Scripts.AutoFocus.LatestResult_DiameterPx.ToString() + "</auto_focus_last_result_diameter_px>";
+                    responseBody	= responseBody + "<auto_focus_last_result_tolerance_microns>" + Status.Scripts.AutoFocus.LatestResult_TolerMicrons.ToString() + "</auto_focus_last_result_tolerance_microns>";
                     responseBody	= responseBody + "<auto_focus_last_result_position_microns>" + Status.Scripts.AutoFocus.LatestResult_PositionMicron.ToString() + "</auto_focus_last_result_position_microns>";
                     responseBody	= responseBody + "<auto_focus_last_result_status_text>" + Status.Scripts.AutoFocus.LatestResultString + "</auto_focus_last_result_status_text>";
                     }
@@ -576,9 +576,9 @@ namespace CALNONO
                     }
                 responseBody	+= "</rotator>";
                 responseBody	+= "<mount>";
-                if (Status.IsConnectedDevice(1))
+                if (Status.IsConnectedDevice((int)enumAddress.Mount))
                     {
-                    responseBody	= responseBody + "<connected>" + Status.IsConnectedDevice(1).ToString() + "</connected>";
+                    responseBody	= responseBody + "<connected>" + Status.IsConnectedDevice((int)enumAddress.Mount).ToString() + "</connected>";
                     responseBody	= responseBody + "<moving>" + Status.Mount.IsSlewing.ToString() + "</moving>";
                     responseBody	= responseBody + "<tracking>" + Status.Mount.TargetIsActive.ToString() + "</tracking>";
                     responseBody	= responseBody + "<ra>" + utilDisplayNum.RadToHMS(Status.Mount.Ra, 3) + "</ra>";
@@ -629,11 +629,8 @@ namespace CALNONO
                 responseBody	+= "<fans>";
                 if (Status.EFADriver.IsConnected)
                     {
-                    if (Status.EFADriver.IsConnected)
-                        {
-                        if ( Status.Fans.IsOn) responseBody	+= "ON";
-                        else responseBody	+= "OFF";
-                        }
+                    if ( Status.Fans.IsOn) responseBody	+= "ON";
+                    else responseBody	+= "OFF";
                     }
                     responseBody	+= "</fans>";
                 responseBody	+= "</status>";

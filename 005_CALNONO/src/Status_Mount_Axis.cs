@@ -8,7 +8,7 @@ namespace CALNONO
     class Status_Mount_Axis
     {
         internal bool HomeMask = false;
-        internal int StateOfMotion = 0;
+        internal int StateOfMotion = (int)enumMountStateOfMotion.NotActive;
         internal bool HandPadButtonActive = false;
       
         internal double[] PositionRadiansArray = new double[500];
@@ -39,7 +39,7 @@ namespace CALNONO
 
         internal double HomeRate = 0.0;
         internal bool HomeFindMaskStateLastTime = false;
-        internal DateTime HomeFindRateDatTimeLastRateChange = DateTime.Now.AddSeconds(-10.0);
+        internal DateTime HomeFindRateDateTimeLastRateChange = DateTime.Now.AddSeconds(-10.0);
         internal double HomeFindRatePercentage = 1.0;
         internal bool HomeFound_MotorStopped = false;
 

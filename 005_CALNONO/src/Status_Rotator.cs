@@ -7,7 +7,7 @@ namespace CALNONO
         internal static class Rotator
         {
             internal static int DriverID = 0;
-            internal static int ID = 20;
+            internal static int ID = (int)enumAddress.Rotator;
             internal static string StringStatus = "Rotator";
             internal static System.Drawing.Color ColorStatus = System.Drawing.Color.FromArgb(128, 128, 128);
             internal static DateTime LastPositionUpdate = DateTime.MinValue;
@@ -33,10 +33,7 @@ namespace CALNONO
                 }
             }
             internal static double TargetDegree = 0;
-            /// <summary>
-            /// The name is kept as it stands, even though the rotator works in degrees.
-            /// </summary>
-            internal static double RateMeasuredMicronPerSec = 0;
+            internal static double RateMeasuredDegreePerSec = 0;
             internal static bool ManualMoveActive = false;
             internal static bool IsMoving = false;
             internal static bool IsMovingGoto = false;

@@ -20,7 +20,7 @@ namespace CALNONO
                 {
                     get
                     {
-                        if (Theta.State == 1 || Phi.State == 1)
+                        if (Theta.State == (int)enumHomeMountState.Active || Phi.State == (int)enumHomeMountState.Active)
                         {
                             return true;
                         }
@@ -29,8 +29,8 @@ namespace CALNONO
                     }
                 }
                 internal static int ScriptIndex = 0;
-                internal static HomingMountChannel Theta = new HomingMountChannel(3);
-                internal static HomingMountChannel Phi = new HomingMountChannel(2);
+                internal static HomingMountChannel Theta = new HomingMountChannel((int)enumAddress.MountTheta);
+                internal static HomingMountChannel Phi = new HomingMountChannel((int)enumAddress.MountPhi);
             }
 
             internal static class AutoFocus
@@ -38,9 +38,9 @@ namespace CALNONO
                 internal static int State = (int)enumAutoFocusState.NotActive;
                 internal static string LatestResultString = "";
                 internal static double LatestResult_PositionMicron = 0;
-                internal static DateTime LastestResult_DateTime;
-                internal static double LastestResult_DiameterPx = 5;
-                internal static double LastestResult_TolerMicrons = 400;
+                internal static DateTime LatestResult_DateTime;
+                internal static double LatestResult_DiameterPx = 5;
+                internal static double LatestResult_TolerMicrons = 400;
                 internal static bool LatestResult_Success = false;
 
                 internal static Countdown CountdownUntilRequestAllowed = Countdown.AlreadyExpired;
@@ -54,7 +54,7 @@ namespace CALNONO
                     get
                     {
                         // Counts a pending start request as running, so a second start is not
-                        // issued before State leaves Idle.
+                        // issued before State leaves NotActive.
                         return Request.Scripts.AutoFocusStart_Flag || State != (int)enumAutoFocusState.NotActive;
                     }
                 }

@@ -25,7 +25,7 @@ namespace CALNONO
             if (IsConnectedDriver((int)enumAddress.Sitech)) c = Color.Green;
             // Auto mount model turns the mount red even when idle; a later "Goto" state keeps red,
             // while "Parked" or "Tracking" leave it red too.
-            if (Status.Scripts.AutoMountModel.State != 0)
+            if (Status.Scripts.AutoMountModel.State != (int)enumAutoMountModelState.NotActive)
             {
                 c = Color.Red;
                 x += " Auto Model";
@@ -59,12 +59,12 @@ namespace CALNONO
                 c = Color.Green;
                 // Order sets priority: autofocus hides homing, and homing hides a plain move.
                 // Index 0 of HomingState belongs to the focuser.
-                if (Scripts.AutoFocus.State == 1) // Executing.
+                if (Scripts.AutoFocus.State == (int)enumAutoFocusState.Active)
                 {
                     x += " AutoFocus";
                     c = Color.Red;
                 }
-                else if (Scripts.HomingState[0] != 0)
+                else if (Scripts.HomingState[0] != (int)enumEfaMotorHomingState.NotActive)
                 {
                     x += " Homing";
                     c = Color.Red;
@@ -88,7 +88,7 @@ namespace CALNONO
             {
                 c = Color.Green;
                 // Index 1 of HomingState belongs to the rotator.
-                if (Scripts.HomingState[1] != 0)
+                if (Scripts.HomingState[1] != (int)enumEfaMotorHomingState.NotActive)
                 {
                     x += " Homing";
                     c = Color.Red;
@@ -182,17 +182,17 @@ namespace CALNONO
         {
             switch (idDevice)
             {
-                case 10:
+                case (int)enumAddress.Focuser:
                     return Focuser.StringStatus;
-                case 20:
+                case (int)enumAddress.Rotator:
                     return Rotator.StringStatus;
-                case 30:
+                case (int)enumAddress.Heater0:
                     return Heater.StringStatus[0];
-                case 31:
+                case (int)enumAddress.Heater1:
                     return Heater.StringStatus[1];
-                case 1:
+                case (int)enumAddress.Mount:
                     return Mount.StringStatus;
-                case 35:
+                case (int)enumAddress.Fans:
                     return Fans.StringStatus;
                 default:
                     break;
@@ -208,17 +208,17 @@ namespace CALNONO
         {
             switch (idDevice)
             {
-                case 10:
+                case (int)enumAddress.Focuser:
                     return Focuser.ColorStatus;
-                case 20:
+                case (int)enumAddress.Rotator:
                     return Rotator.ColorStatus;
-                case 30:
+                case (int)enumAddress.Heater0:
                     return Heater.ColorStatus[0];
-                case 31:
+                case (int)enumAddress.Heater1:
                     return Heater.ColorStatus[1];
-                case 35:
+                case (int)enumAddress.Fans:
                     return Fans.ColorStatus;
-                case 1:
+                case (int)enumAddress.Mount:
                     return Mount.ColorStatus;
                 default:
                     break;
@@ -253,17 +253,17 @@ namespace CALNONO
         {
             switch (ID)
             {
-                case 1:
+                case (int)enumAddress.Mount:
                     return IsConnectedDriver(Config.Mount.DriverID);
-                case 10:
+                case (int)enumAddress.Focuser:
                     return IsConnectedDriver(Config.Focuser.DriverID);
-                case 20:
+                case (int)enumAddress.Rotator:
                     return IsConnectedDriver(Config.Rotator.DriverID);
-                case 35:
+                case (int)enumAddress.Fans:
                     return IsConnectedDriver(Config.Fans.DriverID);
-                case 30:
+                case (int)enumAddress.Heater0:
                     return IsConnectedDriver(Config.Heater.DriverID[0]);
-                case 31:
+                case (int)enumAddress.Heater1:
                     return IsConnectedDriver(Config.Heater.DriverID[1]);
                 default:
                     break;
