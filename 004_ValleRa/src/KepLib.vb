@@ -330,19 +330,19 @@ Public Class KepLib
         Dim Dist As Double
         Dim Cat1(300000) As TychoSAOType
         Dim NumCat1 As Integer
-        Dim ZoneRARadMax As Double              'RA of the star being examined
-        Dim ZoneDecRadMax As Double             'Dec of the star being examined
+        Dim StarRARad As Double                 'RA of the star being examined
+        Dim StarDecRad As Double                'Dec of the star being examined
         Dim ZoneRADegMin As Integer             'Zone being examined min RA
         Dim ZoneRADegMax As Integer             'Zone being examined max RA
-        Dim xEast(180), xEast2(180) As Double
-        Dim DecstepRad As Double, j As Integer
+        Dim ZoneRARadMin(180), ZoneRARadMax(180) As Double
+        Dim AngleStepRad As Double, j As Integer
         Dim Zone As Integer, Dec As Double, RARad As Double
         Dim ControlPt As Double
         Dim ControlPnt1 As MathLib.Vect3
-        Dim GammaRad As Double, Epsilon As Double
+        Dim GammaRad As Double, DecRad As Double
         Dim X, Y, Z As MathLib.Vect3
         Dim Theta1, Phi1 As Double
-        Dim IA, IB As Double
+        Dim CosAngle, SinAngle As Double
         '
         'Coordinate system:  X is along DecRad0, PhiRad0.  Y is in the DecRad0 plane, 90 degrees East
         '  of North.  Z corresponds to the direction to the center of the pole.
@@ -355,44 +355,44 @@ Public Class KepLib
         If RARad0 < 0 Then RARad0 = RARad0 + 2 * Math.PI
         'Find minimum and maximum RA for each zone
         For Zone = 1 To 180                                             'Start all zones out the same
-            xEast(Zone) = RARad0
-            xEast2(Zone) = RARad0
+            ZoneRARadMin(Zone) = RARad0
+            ZoneRARadMax(Zone) = RARad0
         Next
         ' The arc between perimeter points is RadRad * step, so points are about 0.005 rad apart.
         ' RadRad = 1 gives a step of 0.005 and about 1257 points; RadRad = 0.01 gives 0.5, capped
         ' to 0.05, so about 126 points.
-        DecstepRad = 0.005 / RadRad                                     'Angular step around the perimeter
-        If DecstepRad > 0.05 Then DecstepRad = 0.05
-        Dim DecRadStep As Double
+        AngleStepRad = 0.005 / RadRad                                   'Angular step around the perimeter
+        If AngleStepRad > 0.05 Then AngleStepRad = 0.05
+        Dim AngleRad As Double
         '---------------------------------------------------------------------------------
         '  Find min and max for each zone around the perimeter.
         GammaRad = Math.PI / 2 - DecRad0                        'Gamma = ang from pole to star center in animation coords
         RARad = RARad0
         X = ACT.ThetaPhiToX(GammaRad, RARad)             'Star's location vector
         MathLib.TangentPlane(X, Y, Z)                       'Tangent plane vectors at center of star.
-        For DecRadStep = 0 To 2 * Math.PI Step DecstepRad
-            IA = Math.Cos(DecRadStep)
-            IB = Math.Sin(DecRadStep)
-            ControlPnt1.X = X.X + RadRad * (IA * Y.X + IB * Z.X)
-            ControlPnt1.Y = X.Y + RadRad * (IA * Y.Y + IB * Z.Y)
-            ControlPnt1.Z = X.Z + RadRad * (IA * Y.Z + IB * Z.Z)
+        For AngleRad = 0 To 2 * Math.PI Step AngleStepRad
+            CosAngle = Math.Cos(AngleRad)
+            SinAngle = Math.Sin(AngleRad)
+            ControlPnt1.X = X.X + RadRad * (CosAngle * Y.X + SinAngle * Z.X)
+            ControlPnt1.Y = X.Y + RadRad * (CosAngle * Y.Y + SinAngle * Z.Y)
+            ControlPnt1.Z = X.Z + RadRad * (CosAngle * Y.Z + SinAngle * Z.Z)
             '
             ACT.XtoThetaPhi(ControlPnt1, 1, Theta1, Phi1)
             ControlPt = Phi1
-            Epsilon = Math.PI / 2 - Theta1             'Dec position in radians
-            Dec = MathLib.RadToDeg(Epsilon)
+            DecRad = Math.PI / 2 - Theta1              'Dec position in radians
+            Dec = MathLib.RadToDeg(DecRad)
             ' Dec from -90 to just under +90 maps to zones 0 to 179; exactly +90 gives 180, which
             ' the arrays still hold.
             Zone = Int(Dec + 90)
             ' Keep RA continuous across RA = 0. Near the seam a perimeter point is moved by 2 PI,
-            ' so xEast can go below 0 and xEast2 above 2 PI; the zone loop below splits those
-            ' ranges.
+            ' so ZoneRARadMin can go below 0 and ZoneRARadMax above 2 PI; the zone loop below
+            ' splits those ranges.
             If Math.Abs(ControlPt - RARad0) >= Math.PI Then
                 If RARad0 < Math.PI And ControlPt >= Math.PI Then ControlPt = ControlPt - 2 * Math.PI
                 If RARad0 >= Math.PI And ControlPt < Math.PI Then ControlPt = ControlPt + 2 * Math.PI
             End If
-            xEast(Zone) = Math.Min(xEast(Zone), ControlPt)     'Find any smaller and greater
-            xEast2(Zone) = Math.Max(xEast2(Zone), ControlPt)   '  RA's.
+            ZoneRARadMin(Zone) = Math.Min(ZoneRARadMin(Zone), ControlPt)  'Find any smaller and greater
+            ZoneRARadMax(Zone) = Math.Max(ZoneRARadMax(Zone), ControlPt)  '  RA's.
         Next
         '
         'Code to fill in zones around the north or south poles.
@@ -402,13 +402,13 @@ Public Class KepLib
             ZoneMax = Int(-ControlPt * (180 / Math.PI))
             For j = 0 To ZoneMax                                     'North Zones will need to be searched
                 Zone = 179 - j
-                xEast(Zone) = 0                               'Fill in zones around the North Pole
-                xEast2(Zone) = 2 * Math.PI
+                ZoneRARadMin(Zone) = 0                        'Fill in zones around the North Pole
+                ZoneRARadMax(Zone) = 2 * Math.PI
             Next
         End If
         If MathLib.RadToDeg(Math.Abs(ControlPt)) <= 1 Then
-            xEast(179) = 0                                              'Show core needs to be searched
-            xEast2(179) = 2 * Math.PI
+            ZoneRARadMin(179) = 0                                       'Show core needs to be searched
+            ZoneRARadMax(179) = 2 * Math.PI
         End If
         '
         ControlPt = GammaRad + RadRad               'Location of a point other than the R-A0 point.
@@ -417,47 +417,47 @@ Public Class KepLib
             ZoneMax = Int((ControlPt - Math.PI) * (180 / Math.PI))
             For j = 0 To ZoneMax
                 Zone = j
-                xEast(Zone) = 0                               'Fill in zones around the South Pole
-                xEast2(Zone) = 2 * Math.PI
+                ZoneRARadMin(Zone) = 0                        'Fill in zones around the South Pole
+                ZoneRARadMax(Zone) = 2 * Math.PI
             Next
         End If
         If MathLib.RadToDeg(Math.Abs(ControlPt - Math.PI)) <= 1 Then
-            xEast(0) = 0                                                'Show core needs to be searched
-            xEast2(0) = 2 * Math.PI
+            ZoneRARadMin(0) = 0                                         'Show core needs to be searched
+            ZoneRARadMax(0) = 2 * Math.PI
         End If
         '
         '  If Zone = 0 has an RA of 0 t0 2.Pi, then the southern core is involved.
         '
         For Zone = 0 To 179
-            ' Zones the perimeter never touched still have xEast = xEast2 = RARad0 and are
-            ' skipped.
-            If xEast(Zone) <> xEast2(Zone) Then                         'Check for special case
+            ' Zones the perimeter never touched still have ZoneRARadMin = ZoneRARadMax = RARad0 and
+            ' are skipped.
+            If ZoneRARadMin(Zone) <> ZoneRARadMax(Zone) Then            'Check for special case
                 ' Minimum below 0: read [360 + min, 360] and [0, max + 1]. Int rounds the low
                 ' bound down and 1 + Int rounds the high bound up to whole degrees.
-                If xEast(Zone) < 0 Then
-                    ZoneRADegMin = Int(360 + MathLib.RadToDeg(xEast(Zone)))
+                If ZoneRARadMin(Zone) < 0 Then
+                    ZoneRADegMin = Int(360 + MathLib.RadToDeg(ZoneRARadMin(Zone)))
                     ZoneRADegMax = 360
                     ReadTycSubCat(Zone, ZoneRADegMin, ZoneRADegMax, MagLim, Cat1, NumCat1)
                     ZoneRADegMin = 0
-                    ZoneRADegMax = 1 + Int(MathLib.RadToDeg(xEast2(Zone)))          'East2 could be too large
+                    ZoneRADegMax = 1 + Int(MathLib.RadToDeg(ZoneRARadMax(Zone)))    'ZoneRARadMax could be too large
                     If ZoneRADegMax > 360 Then ZoneRADegMax = 360           'Fix if needed
                     ReadTycSubCat(Zone, ZoneRADegMin, ZoneRADegMax, MagLim, Cat1, NumCat1)
                 End If
 
                 ' Maximum past 2 PI: read [min, 360] and [0, max - 360 + 1].
-                If xEast2(Zone) > 2 * Math.PI Then
-                    ZoneRADegMin = Int(MathLib.RadToDeg(xEast(Zone)))
+                If ZoneRARadMax(Zone) > 2 * Math.PI Then
+                    ZoneRADegMin = Int(MathLib.RadToDeg(ZoneRARadMin(Zone)))
                     ZoneRADegMax = 360
                     ReadTycSubCat(Zone, ZoneRADegMin, ZoneRADegMax, MagLim, Cat1, NumCat1)
                     ZoneRADegMin = 0
-                    ZoneRADegMax = 1 + Int(MathLib.RadToDeg(xEast2(Zone)) - 360)    'East2 could extend around RA=0
+                    ZoneRADegMax = 1 + Int(MathLib.RadToDeg(ZoneRARadMax(Zone)) - 360)  'ZoneRARadMax could extend around RA=0
                     If ZoneRADegMax > 360 Then ZoneRADegMax = 360
                     ReadTycSubCat(Zone, ZoneRADegMin, ZoneRADegMax, MagLim, Cat1, NumCat1)
                 End If
 
-                If xEast(Zone) >= 0 And xEast2(Zone) <= 2 * Math.PI Then
-                    ZoneRADegMin = Int(MathLib.RadToDeg(xEast(Zone)))
-                    ZoneRADegMax = 1 + Int(MathLib.RadToDeg(xEast2(Zone)))
+                If ZoneRARadMin(Zone) >= 0 And ZoneRARadMax(Zone) <= 2 * Math.PI Then
+                    ZoneRADegMin = Int(MathLib.RadToDeg(ZoneRARadMin(Zone)))
+                    ZoneRADegMax = 1 + Int(MathLib.RadToDeg(ZoneRARadMax(Zone)))
                     If ZoneRADegMax > 360 Then ZoneRADegMax = 360
                     ReadTycSubCat(Zone, ZoneRADegMin, ZoneRADegMax, MagLim, Cat1, NumCat1)
                 End If
@@ -472,10 +472,10 @@ Public Class KepLib
             ' are kept.
             If NumCat < CInt(Cat.Length - 1) Then
                 Cat(NumCat) = Cat1(j)
-                ZoneRARadMax = MathLib.MasToRad(Cat1(j).RAmAS)
-                ZoneDecRadMax = MathLib.MasToRad(Cat1(j).DecmAS)
+                StarRARad = MathLib.MasToRad(Cat1(j).RAmAS)
+                StarDecRad = MathLib.MasToRad(Cat1(j).DecmAS)
                 ' Distance uses the catalogue J2000 positions, with no proper motion applied.
-                Dist = MathLib.ArcLengthRADec(RARad0, DecRad0, ZoneRARadMax, ZoneDecRadMax)
+                Dist = MathLib.ArcLengthRADec(RARad0, DecRad0, StarRARad, StarDecRad)
                 If Dist < RadRad And NumCat < MaxStars Then
                     NumCat = NumCat + 1
                 End If
