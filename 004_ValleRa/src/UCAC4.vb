@@ -595,9 +595,7 @@ Public Class UCAC4
             ByRef NumCat As Integer, ByVal MaxStars As Integer)
         Dim j, k, n As Integer
         Dim Theta, Phi, RadT, RARadT, DecRadT, DistRad As Double
-        ' RARadMax collects the smallest RA seen in each zone and RARadMin the largest. Later code
-        ' depends on this order.
-        Dim RARadMax(180), RARadMin(180) As Double
+        Dim RARadMin(180), RARadMax(180) As Double
         Dim Zone1 As Integer
         Dim Rec0, Rec1 As Integer
         Dim Dec1T, Dec2T As Double
@@ -612,8 +610,8 @@ Public Class UCAC4
         ' Both bounds start at the centre RA, so a zone the circle never touches keeps equal
         ' values and is skipped at the read loop.
         For Zone1 = 1 To 180
-            RARadMax(Zone1) = RARad0
             RARadMin(Zone1) = RARad0
+            RARadMax(Zone1) = RARad0
         Next
 
         ' Maximum distance between calculated data points for catalog extraction.
@@ -656,8 +654,8 @@ Public Class UCAC4
                 If RARad0 < Math.PI And Phi0 >= Math.PI Then Phi0 = Phi0 - 2 * Math.PI
                 If RARad0 >= Math.PI And Phi0 < Math.PI Then Phi0 = Phi0 + 2 * Math.PI
             End If
-            RARadMax(Zone1) = Math.Min(RARadMax(Zone1), Phi0)
-            RARadMin(Zone1) = Math.Max(RARadMin(Zone1), Phi0)
+            RARadMin(Zone1) = Math.Min(RARadMin(Zone1), Phi0)
+            RARadMax(Zone1) = Math.Max(RARadMax(Zone1), Phi0)
         Next
 
         ' Make values of all sets of RAs for all zones that could cross the 
@@ -668,60 +666,60 @@ Public Class UCAC4
             n = Int(-RadT * (180 / Math.PI))
             For j = 0 To n
                 Zone1 = 179 - j
-                RARadMax(Zone1) = 0
-                RARadMin(Zone1) = 2 * Math.PI
+                RARadMin(Zone1) = 0
+                RARadMax(Zone1) = 2 * Math.PI
             Next
         End If
         ' Within one degree of the pole, zone 179 is read in full as well.
         If MathLib.RadToDeg(Math.Abs(RadT)) <= 1 Then
-            RARadMax(179) = 0
-            RARadMin(179) = 2 * Math.PI
+            RARadMin(179) = 0
+            RARadMax(179) = 2 * Math.PI
         End If
         RadT = Dec1T + RadRad
         If RadT > Math.PI Then
             n = Int((RadT - Math.PI) * (180 / Math.PI))
             For j = 0 To n
                 Zone1 = j
-                RARadMax(Zone1) = 0
-                RARadMin(Zone1) = 2 * Math.PI
+                RARadMin(Zone1) = 0
+                RARadMax(Zone1) = 2 * Math.PI
             Next
         End If
         ' Same rule for the south pole and zone 0.
         If MathLib.RadToDeg(Math.Abs(RadT - Math.PI)) <= 1 Then
-            RARadMax(0) = 0
-            RARadMin(0) = 2 * Math.PI
+            RARadMin(0) = 0
+            RARadMax(0) = 2 * Math.PI
         End If
 
         'The messy algorithm is to account for when the FOV crosses the prime meridian
         For Zone1 = 0 To 179
-            If RARadMax(Zone1) <> RARadMin(Zone1) Then
-                If RARadMax(Zone1) < 0 Then
+            If RARadMin(Zone1) <> RARadMax(Zone1) Then
+                If RARadMin(Zone1) < 0 Then
                     ' Splits a crossing into two reads. For example, a lower bound of -0.083 rad
                     ' (-4.77°) reads RA degrees 355 to 360, then 0 up to one past the upper bound.
-                    Rec0 = Int(360 + MathLib.RadToDeg(RARadMax(Zone1)))
+                    Rec0 = Int(360 + MathLib.RadToDeg(RARadMin(Zone1)))
                     Rec1 = 360
                     ' k starts at zero and grows with every call, so UC4 is filled as one running
                     ' buffer across all zones.
                     Call ReadUC4SubCat(Zone1, Rec0, Rec1, MagLim, UC4, k)
                     Rec0 = 0
-                    Rec1 = 1 + Int(MathLib.RadToDeg(RARadMin(Zone1)))
+                    Rec1 = 1 + Int(MathLib.RadToDeg(RARadMax(Zone1)))
                     If Rec1 > 360 Then Rec1 = 360
                     Call ReadUC4SubCat(Zone1, Rec0, Rec1, MagLim, UC4, k)
                 End If
-                If RARadMin(Zone1) > 2 * Math.PI Then
-                    Rec0 = Int(MathLib.RadToDeg(RARadMax(Zone1)))
+                If RARadMax(Zone1) > 2 * Math.PI Then
+                    Rec0 = Int(MathLib.RadToDeg(RARadMin(Zone1)))
                     Rec1 = 360
                     Call ReadUC4SubCat(Zone1, Rec0, Rec1, MagLim, UC4, k)
                     Rec0 = 0
-                    Rec1 = 1 + Int(MathLib.RadToDeg(RARadMin(Zone1)) - 360)
+                    Rec1 = 1 + Int(MathLib.RadToDeg(RARadMax(Zone1)) - 360)
                     If Rec1 > 360 Then Rec1 = 360
                     Call ReadUC4SubCat(Zone1, Rec0, Rec1, MagLim, UC4, k)
                 End If
-                If RARadMax(Zone1) >= 0 And RARadMin(Zone1) <= 2 * Math.PI Then
-                    Rec0 = Int(MathLib.RadToDeg(RARadMax(Zone1)))
+                If RARadMin(Zone1) >= 0 And RARadMax(Zone1) <= 2 * Math.PI Then
+                    Rec0 = Int(MathLib.RadToDeg(RARadMin(Zone1)))
                     ' Int truncates, so adding 1 keeps the degree bin holding the upper RA. For
                     ' example, 10.4° reads up to bin 11.
-                    Rec1 = 1 + Int(MathLib.RadToDeg(RARadMin(Zone1)))
+                    Rec1 = 1 + Int(MathLib.RadToDeg(RARadMax(Zone1)))
                     If Rec1 > 360 Then Rec1 = 360
                     Call ReadUC4SubCat(Zone1, Rec0, Rec1, MagLim, UC4, k)
                 End If
