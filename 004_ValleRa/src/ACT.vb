@@ -556,7 +556,7 @@ Public Class ACT
     Public Shared Sub RiseSetTransit(ByVal RARad2000 As Double, ByVal DecRad2000 As Double, ByVal JD As Double, ByVal LSTRad As Double, ByVal Latitude As Double, ByVal LTRad As Double, ByRef Circumpolar As Boolean, ByRef LTRiseRad As Double, ByRef LTSetRad As Double, ByRef LTTransitRad As Double)
         ' Latitude is in degrees. When Circumpolar is True, LTRiseRad and LTSetRad are not
         ' assigned and keep their incoming values.
-        Dim Elevation As Double
+        Dim DayFraction As Double
         Dim DecRadApp As Double
         Dim DHourAngle As Double
         Dim Observlat As Double = MathLib.DegToRad(Latitude)
@@ -582,26 +582,26 @@ Public Class ACT
             Dim Temp1 As Double = Sqrt(1 - x ^ 2)
             DHourAngle = Atan2(Temp1, x)
             HourAngleRise = RARadApp - DHourAngle
-            ' Elevation here holds a fraction of a solar day, not an altitude. The angle still to
-            ' turn is brought within one turn; a negative value is then moved forward by one
-            ' sidereal turn: 2 * PI / 6.300388668550643 of a solar day.
-            Elevation = ((HourAngleRise - LSTRad) Mod (2 * PI)) / 6.300388668550643
-            If Elevation < 0 Then Elevation = Elevation + 2 * PI / 6.300388668550643
-            LTRiseRad = LTRad + Elevation * 2 * PI
+            ' The angle still to turn is brought within one turn and expressed as a fraction of a
+            ' solar day; a negative value is then moved forward by one sidereal turn: 2 * PI /
+            ' 6.300388668550643 of a solar day.
+            DayFraction = ((HourAngleRise - LSTRad) Mod (2 * PI)) / 6.300388668550643
+            If DayFraction < 0 Then DayFraction = DayFraction + 2 * PI / 6.300388668550643
+            LTRiseRad = LTRad + DayFraction * 2 * PI
 
             If LTRiseRad > 2 * PI Then LTRiseRad = LTRiseRad - 2 * PI
             HourAngleSet = RARadApp + DHourAngle
-            Elevation = ((HourAngleSet - LSTRad) Mod (2 * PI)) / 6.300388668550643
-            If Elevation < 0 Then Elevation = Elevation + 2 * PI / 6.300388668550643
-            LTSetRad = LTRad + Elevation * 2 * PI
+            DayFraction = ((HourAngleSet - LSTRad) Mod (2 * PI)) / 6.300388668550643
+            If DayFraction < 0 Then DayFraction = DayFraction + 2 * PI / 6.300388668550643
+            LTSetRad = LTRad + DayFraction * 2 * PI
 
             If LTSetRad > 2 * PI Then LTSetRad = LTSetRad - 2 * PI
         End If
         'Compute local time of object passing through local meridian
         HourAngleTransit = RARadApp
-        Elevation = (HourAngleTransit - LSTRad) / 6.300388668550643
-        If Elevation < 0 Then Elevation = Elevation + 2 * PI / 6.300388668550643
-        LTTransitRad = LTRad + Elevation * 2 * PI
+        DayFraction = (HourAngleTransit - LSTRad) / 6.300388668550643
+        If DayFraction < 0 Then DayFraction = DayFraction + 2 * PI / 6.300388668550643
+        LTTransitRad = LTRad + DayFraction * 2 * PI
 
         If LTTransitRad > 2 * PI Then LTTransitRad = LTTransitRad - 2 * PI
         '
