@@ -283,7 +283,7 @@ Public Class ComplexLib
     Dim ix, iy As Integer
     Dim Phi, Theta As Double
     Dim ApScale As Double
-    Dim P, RSq2, IMax, IMin As Double
+    Dim P, Radius, IMax, IMin As Double
     Dim ArraySize As Integer
 
     ArraySize = 2 ^ M
@@ -303,8 +303,8 @@ Public Class ComplexLib
     For ix = -M1 To M1
       For iy = -M1 To M1
 
-        RSq2 = Math.Sqrt(ix ^ 2 + iy ^ 2)
-        Apod = ApScale * Apodize(RSq2, RCO, Rap, Sigma)
+        Radius = Math.Sqrt(ix ^ 2 + iy ^ 2)
+        Apod = ApScale * Apodize(Radius, RCO, Rap, Sigma)
         ' Linear phase ramp, in radians per pixel, that tilts the beam.
         Theta = ix * Xtilt + iy * Ytilt
         CData(CInt(ix + ArraySize / 2), CInt(iy + ArraySize / 2)).X = Apod * Math.Cos(Phase(CInt(ix + ArraySize / 2), CInt(iy + ArraySize / 2)) + Theta)
@@ -322,7 +322,7 @@ Public Class ComplexLib
     'annular aperture between the central obscuration CO and the unit radius.
 
     Dim r, ybase, xbase As Double
-    Dim Rsq, RCol, RRow As Double
+    Dim Radius, RCol, RRow As Double
     Dim NumPoints As Double
     Dim Sum, Sum2 As Double
 
@@ -332,10 +332,10 @@ Public Class ComplexLib
     Do While RRow <= 100.0#
       RCol = -100.0#
       Do While RCol <= 100.0#
-        Rsq = (Math.Sqrt(RRow ^ 2 + RCol ^ 2)) / 100.0#
+        Radius = (Math.Sqrt(RRow ^ 2 + RCol ^ 2)) / 100.0#
         ' Samples the annulus CO <= r <= 1 on a grid of step 0.01. If CO > 1, no point qualifies
         ' and the result is 0/0, which is NaN.
-        If Rsq <= 1.0# And Rsq >= CO Then
+        If Radius <= 1.0# And Radius >= CO Then
           xbase = RRow / 100.0#  'convert to fractional vales relatve to 1 CO
           ybase = RCol / 100.0#  'convert to fractional vales relatve to 1 CO
 
@@ -475,7 +475,7 @@ Public Class ComplexLib
 
     Dim SimSize As Integer
     Dim Phi As Double
-    Dim Rsq As Double
+    Dim Radius As Double
     Dim ix, iy As Integer
     Dim r As Double
     ' An unseeded Random draws a different screen on each call. On .NET Framework, instances made
@@ -493,15 +493,15 @@ Public Class ComplexLib
     For ix = 0 To SimSize - 1
       For iy = 0 To SimSize - 1
         'Working in Polar coordinates
-        Rsq = Math.Sqrt((ix - SimSize / 2.0#) ^ 2 + (iy - SimSize / 2.0#) ^ 2)
-        ' The centre frequency is left at zero: no piston term, and it avoids Rsq^(-11/3) at Rsq =
-        ' 0.
-        If (Rsq > 0.0#) Then
-          ' Amplitude goes as Rsq^(-11/6), so power goes as the Kolmogorov k^(-11/3) with an
-          ' r0^(-5/3) factor. Doubling Rsq scales amplitude by about 0.28.
-          r = Math.Sqrt(Rfried ^ (-1.6667) * ran.NextDouble * Rsq ^ (-110.0# / 30))
-          ' Boosts the lowest frequencies: the factor is 1.67 at Rsq = 1 and 1.02 at Rsq = 10.
-          r = r * (1.0# + Math.Exp(-Rsq / 2.5))
+        Radius = Math.Sqrt((ix - SimSize / 2.0#) ^ 2 + (iy - SimSize / 2.0#) ^ 2)
+        ' The centre frequency is left at zero: no piston term, and it avoids Radius^(-11/3) at
+        ' Radius = 0.
+        If (Radius > 0.0#) Then
+          ' Amplitude goes as Radius^(-11/6), so power goes as the Kolmogorov k^(-11/3) with an
+          ' r0^(-5/3) factor. Doubling Radius scales amplitude by about 0.28.
+          r = Math.Sqrt(Rfried ^ (-1.6667) * ran.NextDouble * Radius ^ (-110.0# / 30))
+          ' Boosts the lowest frequencies: the factor is 1.67 at Radius = 1 and 1.02 at Radius = 10.
+          r = r * (1.0# + Math.Exp(-Radius / 2.5))
           'By trial and error guess at what is the correct value to produce a rough fit to "20 second" for D=256.0#
           r = r * DforTest * (SimSize / 512) ^ 0.83335
           Phi = 2 * Math.PI * ran.NextDouble()
