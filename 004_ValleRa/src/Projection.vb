@@ -83,7 +83,7 @@ Public Class Projection
     ''' </summary>
     Public Function GetOrientation() As Double
 
-        Dim Amall As Double
+        Dim ThetaStep As Double
         Dim deltX As Double
         Dim DeltY As Double
         Dim Alfa As Double
@@ -92,11 +92,11 @@ Public Class Projection
         Dim Phi As Double
         Dim S As MathLib.Vect2
 
-        Amall = 0.00001
+        ThetaStep = 0.00001
         Valid = ScreenToThetaPhi(Center, Theta, Phi)
-        Theta = Theta - Amall
+        Theta = Theta - ThetaStep
 
-        S = ThetaPhiToScreen(Theta - Amall, Phi, Valid)
+        S = ThetaPhiToScreen(Theta - ThetaStep, Phi, Valid)
         deltX = S.X - Center.X
         DeltY = S.Y - Center.Y
 
