@@ -1980,25 +1980,25 @@ Public Class MathLib
         'Fit Point data to a polynomial surface of Zernikes returning Z[]
         '----------------------------------------------------------------------
         Dim Am(NumZern, NumZern) As Double, Bm(NumZern) As Double
-        Dim i As Integer, pbdm1 As Integer, j As Integer
+        Dim i As Integer, k As Integer, j As Integer
 
         ' The array is reallocated with NumZern + 1 slots, and the last slot stays 0.
         ReDim Zernike(NumZern)
         For i = 1 To NumZern
             For j = 1 To NumZern
                 Am(i, j) = 0
-                For pbdm1 = 0 To NumPoints - 1
-                    Am(i, j) = Am(i, j) + MathLib.Zernike(i - 1, P(pbdm1).X, P(pbdm1).Y) _
-                        * MathLib.Zernike(j - 1, P(pbdm1).X, P(pbdm1).Y)
-                Next pbdm1
+                For k = 0 To NumPoints - 1
+                    Am(i, j) = Am(i, j) + MathLib.Zernike(i - 1, P(k).X, P(k).Y) _
+                        * MathLib.Zernike(j - 1, P(k).X, P(k).Y)
+                Next k
             Next j
         Next i
         '   copy b array
         For i = 1 To NumZern
             Bm(i) = 0
-            For pbdm1 = 0 To NumPoints - 1
-                Bm(i) = Bm(i) + P(pbdm1).Z * MathLib.Zernike(i - 1, P(pbdm1).X, P(pbdm1).Y)
-            Next pbdm1
+            For k = 0 To NumPoints - 1
+                Bm(i) = Bm(i) + P(k).Z * MathLib.Zernike(i - 1, P(k).X, P(k).Y)
+            Next k
         Next i
         '   solve A*C=B
         ZernikeFit = MatrixInversion(Am, Bm, NumZern)
