@@ -509,8 +509,8 @@ Public Class ImageLib
         Dim R As Integer
         Dim Dist As Double
         Dim R2 As Integer
-        Dim d2 As Double
-        Dim btemp As Integer
+        Dim MinDist As Double
+        Dim NearestR As Integer
 
         'loops over every region, another for loop goes over every other region,
         'then it calculates a distance between them in both the x and y coordinates
@@ -519,24 +519,24 @@ Public Class ImageLib
 
             ' With a single region, Dist stays 1E30 and Nearest stays 0. The work grows as
             ' NumRegions squared.
-            d2 = 1.0E+30
+            MinDist = 1.0E+30
 
             For R2 = 1 To NumRegions
 
                 If R2 <> R Then
 
                     Dist = Math.Sqrt((Stats(R2).Xcen - Stats(R).Xcen) ^ 2 + (Stats(R2).Ycen - Stats(R).Ycen) ^ 2)
-                    If Dist < d2 Then
-                        d2 = Dist
-                        btemp = R2
+                    If Dist < MinDist Then
+                        MinDist = Dist
+                        NearestR = R2
                     End If
 
                 End If
 
             Next R2
 
-            Stats(R).Dist = d2
-            Stats(R).Nearest = btemp
+            Stats(R).Dist = MinDist
+            Stats(R).Nearest = NearestR
 
         Next R
 
