@@ -152,7 +152,7 @@ Public Class GraphicsLib
 
     'code to fill outside a circle
     Public Sub FillOutsideCircle(ByVal Icen As Double, ByVal Jcen As Double, ByVal Radius As Double, ByVal R As Byte, ByVal G As Byte, ByVal B As Byte, Optional ByVal AddToRegion As Boolean = False)
-        Dim I, Y, J As Integer
+        Dim I, Position, J As Integer
         Dim X2, Y2, R2 As Double
         Dim Ymin, Ymax As Integer
         R2 = Math.Pow(Radius, 2)
@@ -166,31 +166,31 @@ Public Class GraphicsLib
                 Ymin = Math.Round(Jcen - Y2)
                 Ymax = Math.Round(Jcen + Y2)
                 For J = ScreenMin.Y To Ymin
-                    Y = 4 * (J * picW + I)
-                    If Y >= 0 And Y < NumBytes Then
+                    Position = 4 * (J * picW + I)
+                    If Position >= 0 And Position < NumBytes Then
                         If AddToRegion Then Region(I, J) = 1
-                        ByteArray(Y + 0) = B
-                        ByteArray(Y + 1) = G
-                        ByteArray(Y + 2) = R
+                        ByteArray(Position + 0) = B
+                        ByteArray(Position + 1) = G
+                        ByteArray(Position + 2) = R
                     End If
                 Next J
                 For J = Ymax To ScreenMax.Y
-                    Y = 4 * (J * picW + I)
-                    If Y >= 0 And Y < NumBytes Then
+                    Position = 4 * (J * picW + I)
+                    If Position >= 0 And Position < NumBytes Then
                         If AddToRegion Then Region(I, J) = 1
-                        ByteArray(Y + 0) = B
-                        ByteArray(Y + 1) = G
-                        ByteArray(Y + 2) = R
+                        ByteArray(Position + 0) = B
+                        ByteArray(Position + 1) = G
+                        ByteArray(Position + 2) = R
                     End If
                 Next J
             Else
                 For J = ScreenMin.Y To ScreenMax.Y
-                    Y = 4 * (J * picW + I)
-                    If Y >= 0 And Y < NumBytes Then
+                    Position = 4 * (J * picW + I)
+                    If Position >= 0 And Position < NumBytes Then
                         If AddToRegion Then Region(I, J) = 1
-                        ByteArray(Y + 0) = B
-                        ByteArray(Y + 1) = G
-                        ByteArray(Y + 2) = R
+                        ByteArray(Position + 0) = B
+                        ByteArray(Position + 1) = G
+                        ByteArray(Position + 2) = R
                     End If
                 Next J
             End If
