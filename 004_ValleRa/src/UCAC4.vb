@@ -280,7 +280,7 @@ Public Class UCAC4
         Dim Fo As New System.IO.FileInfo(F)
 
         ' CInt rounds the record count. ReDim leaves one spare slot at the end.
-        NumCat = CInt(Fo.Length / 20)
+        NumCat = CInt(Fo.Length / NumBytesPerUC4)
 
         ReDim UC4(NumCat)
 
@@ -318,7 +318,7 @@ Public Class UCAC4
         Dim F As String = KeplerDirectory & DirUC4Mag14 & FileName
         Dim Fo As New System.IO.FileInfo(F)
 
-        NumCat = CInt(Fo.Length / 20)
+        NumCat = CInt(Fo.Length / NumBytesPerUC4)
 
         ReDim UC4Mag14(NumCat)
 
@@ -363,7 +363,7 @@ Public Class UCAC4
         If MagLim <= 14000 Then F = KeplerDirectory & DirUC4Mag14 & FileName
         Dim Fo As New System.IO.FileInfo(F)
 
-        NumCat = CInt(Fo.Length / 20)
+        NumCat = CInt(Fo.Length / NumBytesPerUC4)
         Rec0a = Rec0
         Rec1a = Rec1
 
@@ -416,7 +416,7 @@ Public Class UCAC4
         Dim F As String = KeplerDirectory & DirectoryUC4 & FileName
         Dim Fo As New System.IO.FileInfo(F)
 
-        NumCat = CInt(Fo.Length / 20)
+        NumCat = CInt(Fo.Length / NumBytesPerUC4)
         ' Record numbers outside the file return a record with all fields zero.
         If RecNum < 0 Or RecNum > NumCat - 1 Then Exit Function
 
@@ -444,7 +444,7 @@ Public Class UCAC4
         Dim F As String = KeplerDirectory & DirectoryUC4 & FileName
         Dim Fo As New System.IO.FileInfo(F)
 
-        NumCat = CInt(Fo.Length / 20)
+        NumCat = CInt(Fo.Length / NumBytesPerUC4)
         ' Record numbers outside the file write nothing. Writing in place never changes the file
         ' length.
         If RecNum < 0 Or RecNum > NumCat - 1 Then Exit Sub
