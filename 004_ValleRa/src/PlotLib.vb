@@ -358,7 +358,7 @@ Public Class PlotLib
                     Xstring = Convert.ToString(Round(tx, 7)) 'and major gridlines have numbers beneath them
                     ' The 4 px tick below the axis is drawn only when the label was drawn, so a
                     ' skipped label leaves no tick.
-                    If DrawText(Xstring, xpix, picH - BottomMargin + 5, TextColor, 0, -1, 0, 8, True, False) Then Drawline(xpix, TopMargin, xpix, picH - BottomMargin + 4, gridColor)
+                    If DrawText(Xstring, xpix, picH - BottomMargin + 5, TextColor, CENTER, LEFT, 0, 8, True, False) Then Drawline(xpix, TopMargin, xpix, picH - BottomMargin + 4, gridColor)
                 End If
             End If
             ' Repeated addition builds up rounding error. The Round applied to the label text
@@ -443,7 +443,7 @@ Public Class PlotLib
                     Ystring = Convert.ToString(Round(ty, 6)) 'and major gridlines have numbers beside them
                     ' The label is right-justified 5 px left of the axis. The tick is added only
                     ' when the label was drawn.
-                    If DrawText(Ystring, LeftMargin - 5, ypix, TextColor, 1, 0, 0, 8, True, False) Then Drawline(LeftMargin - 4, ypix, picW - RightMargin, ypix, gridColor)
+                    If DrawText(Ystring, LeftMargin - 5, ypix, TextColor, RIGHT, CENTER, 0, 8, True, False) Then Drawline(LeftMargin - 4, ypix, picW - RightMargin, ypix, gridColor)
                 End If
             End If
             ty += gx
@@ -534,7 +534,7 @@ Public Class PlotLib
                     Drawline(xpix, TopMargin, xpix, picH - BottomMargin, gridColor) 'gridlines are drawn between margins
                     If xy = 0 Then
                         Xstring = Convert.ToString(Round(xstep, 5)) 'and major gridlines have numbers beneath them
-                        Dim TextSuccess As Boolean = DrawText(Xstring, xpix, picH - BottomMargin + 5, TextColor, 0, -1, 0, 8, True, False)
+                        Dim TextSuccess As Boolean = DrawText(Xstring, xpix, picH - BottomMargin + 5, TextColor, CENTER, LEFT, 0, 8, True, False)
                         If TextSuccess Then Drawline(xpix, TopMargin, xpix, picH - BottomMargin + 4, gridColor) 'gridlines are drawn between margins
                     End If
                 End If
@@ -620,7 +620,7 @@ Public Class PlotLib
                     Drawline(LeftMargin, ypix, picW - RightMargin, ypix, gridColor) 'gridlines are drawn between margins
                     If xy = 0 Then
                         Ystring = Convert.ToString(Round(ystep, 5)) 'and major gridlines have numbers beside them
-                        Dim TextSuccess As Boolean = DrawText(Ystring, LeftMargin - 5, ypix, TextColor, 1, 0, 0, 8, True, False)
+                        Dim TextSuccess As Boolean = DrawText(Ystring, LeftMargin - 5, ypix, TextColor, RIGHT, CENTER, 0, 8, True, False)
                         If TextSuccess Then Drawline(LeftMargin - 4, ypix, picW - RightMargin, ypix, gridColor) 'gridlines are drawn between margins
                     End If
                 End If
