@@ -28,7 +28,7 @@ Public Class FakePlate
     RARadCenter = 0.0#
     DecRadCenter = 0.0#
     ' Arcseconds per radian, so one pixel per arcsecond. With the 1 degree default, Nx = 3600.
-    PixPerRadian = 206264.80624709636
+    PixPerRadian = MathLib.ASPerRad
     Distortion = 0.0#
     MaxStars = 1000
     Epoch = 2013.5
