@@ -487,10 +487,10 @@ Public Class GraphicsLib
 
         Oc = CInt(X)
         Or_ = CInt(Y)
-        Fnt = New Font("Arial", Size, FontStyle.Regular, GraphicsUnit.Point, CType(0, Byte))
+        Fnt = New Font("Arial", Size, FontStyle.Regular, GraphicsUnit.Point, 0)
         If Italic = True Then
             Fnt.Dispose()
-            Fnt = New Font("Arial", Size, FontStyle.Italic, GraphicsUnit.Point, CType(0, Byte))
+            Fnt = New Font("Arial", Size, FontStyle.Italic, GraphicsUnit.Point, 0)
         End If
 
         Fsize = grph.MeasureString(S, Fnt)
@@ -561,7 +561,7 @@ Skipper:
         mPen.Dispose()
         myRotation.Dispose()
 
-        Return X + CInt(Width)
+        Return X + Width
 
     End Function
 
@@ -634,7 +634,7 @@ Skipper:
                 If AddToRegion Then Region(I, J) = 1
             End If
 
-            If (CInt(I) = CInt(I1) And (CInt(J) = CInt(J1))) Then Exit While
+            If I = I1 And J = J1 Then Exit While
 
             error2 = 2.0# * [error]
 

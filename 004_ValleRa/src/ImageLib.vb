@@ -1191,7 +1191,7 @@ Public Class ImageLib
                                 ' This is the percent complete across all planes, refreshed every
                                 ' tenth row. With N3 = 3, plane K = 1 and J half way through, it
                                 ' gives 100 * 1.5 / 3 = 50.
-                                Progress(PB, 100 * (K + CDbl(J) / CDbl(Im.N2)) / Im.N3)
+                                Progress(PB, 100 * (K + J / Im.N2) / Im.N3)
                             End If
                         End If
 
@@ -1225,7 +1225,7 @@ Public Class ImageLib
 
                         If Not IsNothing(PB) Then
                             If J Mod 10 = 0 Then
-                                Progress(PB, 100 * (K + CDbl(J) / CDbl(Im.N2)) / Im.N3)
+                                Progress(PB, 100 * (K + J / Im.N2) / Im.N3)
                             End If
                         End If
 
@@ -1269,7 +1269,7 @@ Public Class ImageLib
 
                         If Not IsNothing(PB) Then
                             If J Mod 10 = 0 Then
-                                Progress(PB, 100 * (K + CDbl(J) / CDbl(Im.N2)) / Im.N3)
+                                Progress(PB, 100 * (K + J / Im.N2) / Im.N3)
                             End If
                         End If
 
@@ -1317,7 +1317,7 @@ Public Class ImageLib
 
                         If Not IsNothing(PB) Then
                             If J Mod 10 = 0 Then
-                                Progress(PB, 100 * (K + CDbl(J) / CDbl(Im.N2)) / Im.N3)
+                                Progress(PB, 100 * (K + J / Im.N2) / Im.N3)
                             End If
                         End If
 
@@ -1887,7 +1887,7 @@ Public Class ImageLib
 
         For Ix = 1 To IL - 2
             For Iy = 1 To JL - 2
-                max = CDbl(Math.Max(Im0.Data(Ix - 1, Iy), Im0.Data(Ix + 1, Iy)))
+                max = Math.Max(Im0.Data(Ix - 1, Iy), Im0.Data(Ix + 1, Iy))
                 max = Math.Max(max, Im0.Data(Ix, Iy - 1))
                 max = Math.Max(max, Im0.Data(Ix, Iy + 1))
                 ' A pixel is replaced only when it exceeds its brightest side neighbour by more
@@ -2001,7 +2001,7 @@ Public Class ImageLib
 
         For Ix = 0 To NP1 - 1
             For Iy = 0 To NP2 - 1
-                DSS(Ix, Iy) = CDbl(Im0.Data(Ix * Ifac, Iy * Jfac))
+                DSS(Ix, Iy) = Im0.Data(Ix * Ifac, Iy * Jfac)
             Next Iy
         Next Ix
 
@@ -2168,7 +2168,7 @@ Public Class ImageLib
             I += 1
         End While
 
-        Return N1 + (N2 - N1) * CDbl(I) / (Nbins - 1)
+        Return N1 + (N2 - N1) * I / (Nbins - 1)
 
     End Function
 

@@ -470,7 +470,7 @@ Public Class KepLib
             ' NumCat advances only when it lies inside RadRad, so a rejected star is overwritten
             ' by the next one. The last slot of Cat is never filled, and at most MaxStars stars
             ' are kept.
-            If NumCat < CInt(Cat.Length - 1) Then
+            If NumCat < Cat.Length - 1 Then
                 Cat(NumCat) = Cat1(j)
                 StarRARad = MathLib.MasToRad(Cat1(j).RAmAS)
                 StarDecRad = MathLib.MasToRad(Cat1(j).DecmAS)

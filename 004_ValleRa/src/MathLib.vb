@@ -1245,8 +1245,8 @@ Public Class MathLib
             ' For example, entry I = 125 lies between knots 2 and 3 at fraction 0.5, giving R = 0,
             ' G = 75, B = 200.
             R = ClrVect(J - 1).X + ((ClrVect(J).X - ClrVect(J - 1).X) * (I - Angle(J - 1)) / (Angle(J) - Angle(J - 1)))
-            G = CDbl(ClrVect(J - 1).Y) + (CDbl(ClrVect(J).Y - ClrVect(J - 1).Y) * (I - Angle(J - 1)) / (Angle(J) - Angle(J - 1)))
-            B = CDbl(ClrVect(J - 1).Z) + (CDbl(ClrVect(J).Z - ClrVect(J - 1).Z) * (I - Angle(J - 1)) / (Angle(J) - Angle(J - 1)))
+            G = ClrVect(J - 1).Y + ((ClrVect(J).Y - ClrVect(J - 1).Y) * (I - Angle(J - 1)) / (Angle(J) - Angle(J - 1)))
+            B = ClrVect(J - 1).Z + ((ClrVect(J).Z - ClrVect(J - 1).Z) * (I - Angle(J - 1)) / (Angle(J) - Angle(J - 1)))
 
             ' Int truncates, and every knot value is at most 255, so CByte cannot overflow.
             CC.R = CByte(Int(R))

@@ -329,7 +329,7 @@ Public Class StringLib
             StrToDegrees = -1.0E+100
             Exit Function
         Else
-            StrToDegrees = CDbl(DecSign * DSign * MSign) * (Dec + DecC / 60 + DecS / 3600)
+            StrToDegrees = DecSign * DSign * MSign * (Dec + DecC / 60 + DecS / 3600)
         End If
     End Function
 

@@ -75,7 +75,7 @@ Public Class TimeLib
         UTtoGST = UTC
         JDD = JD0(UTC)
         'GST at UT 0 hrs 
-        T = (JDD - CDbl(2415020)) / 36525
+        T = (JDD - 2415020) / 36525
         ThGmn = 6.6460656 + 2400.051262 * T + 0.00002581 * T * T
         rHrs = UTC.Hour + UTC.Minute / 60.0 + UTC.Second / 3600.0 + UTC.Millisecond / 3600000.0
         Hr = rHrs
@@ -114,10 +114,10 @@ Public Class TimeLib
         ' Longitude is in degrees with east positive, so -75 becomes -5 hours.
         LonHr = Longitude / 15.0
         GSTtoLST = GST
-        HrG = CDbl(GST.Hour)
-        MinG = CDbl(GST.Minute)
-        SecG = CDbl(GST.Second)
-        MilliSecG = CDbl(GST.Millisecond)
+        HrG = GST.Hour
+        MinG = GST.Minute
+        SecG = GST.Second
+        MilliSecG = GST.Millisecond
         GSTD = HrG + MinG / 60.0 + SecG / 3600.0 + MilliSecG / 3600000.0 + LonHr
         LST = GSTD
         ' A single wrap is enough for a longitude within ±360. The date is kept unchanged even
@@ -137,11 +137,11 @@ Public Class TimeLib
 
     Public Shared Function LSTtoLSTRad(ByVal LST As Date) As Double
         Dim XHrh, XMinh, XSech, XMillisech, XHours As Double
-        XHrh = CDbl(LST.Hour)
-        XMinh = CDbl(LST.Minute)
-        XSech = CDbl(LST.Second)
-        XMillisech = CDbl(LST.Millisecond)
-        XHours = CDbl(XHrh + XMinh / 60.0 + XSech / 3600.0 + XMillisech / 3600000.0)
+        XHrh = LST.Hour
+        XMinh = LST.Minute
+        XSech = LST.Second
+        XMillisech = LST.Millisecond
+        XHours = XHrh + XMinh / 60.0 + XSech / 3600.0 + XMillisech / 3600000.0
         'LST Rad = Hours x Pi / 12.0 .
         LSTtoLSTRad = XHours * Math.PI / 12.0
         MathLib.DeSpin0To2Pi(LSTtoLSTRad)
