@@ -25,8 +25,8 @@ Public Class ComplexLib
     'Data(D) - The FFT will be performed on these data points. After execution
     '          Data(D) will contain the results of the FFT.
 
-    Dim i, j, k, l, mm, ip, Mmax As Long
-    Dim wtemp, wr, wi, wpr, wpi, theta As Double
+    Dim i, j, l, mm, ip, Mmax As Long
+    Dim wtemp, wr, wi, wpr, wpi As Double
     Dim tempR, tempI As Double
     Dim N As Long
     Dim T As MathLib.Vect2
@@ -277,13 +277,12 @@ Public Class ComplexLib
     'Xtilt,Ytilt - The tilt of the beam in terms of X and Y
     '              used for adding tilts when combining telescopes
 
-    Dim Gain, Apod As Double
-    Dim M2, M1, M3 As Integer
-    Dim r As Double
+    Dim Apod As Double
+    Dim M1 As Integer
     Dim ix, iy As Integer
-    Dim Phi, Theta As Double
+    Dim Theta As Double
     Dim ApScale As Double
-    Dim P, Radius, IMax, IMin As Double
+    Dim P, Radius, IMax As Double
     Dim ArraySize As Integer
 
     ArraySize = 2 ^ M
@@ -324,7 +323,7 @@ Public Class ComplexLib
     Dim r, ybase, xbase As Double
     Dim Radius, RCol, RRow As Double
     Dim NumPoints As Double
-    Dim Sum, Sum2 As Double
+    Dim Sum2 As Double
 
 
     NumPoints = 0.0#
@@ -359,7 +358,6 @@ Public Class ComplexLib
     'Works out value of wavefront at fractional position given by U and V, given the
     'set of Zernike coefficients in NumZern
     Dim i As Integer
-    Dim ret As Double
 
     Wavefront = 0.0#
     ' The loop is inclusive, so NumZern + 1 terms are summed and Z must have index NumZern.
@@ -528,7 +526,6 @@ Public Class ComplexLib
 
   Public Shared Sub AddSource(ByVal M As Integer, ByVal Xpix As Double, ByVal YPix As Double, ByVal Intensity As Double, ByRef CData(,) As MathLib.Vect2)
 
-    Dim Xtilt As Double
     Dim ix, iy, ArraySize As Integer
     Dim Phi As Double
 

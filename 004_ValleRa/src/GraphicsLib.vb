@@ -469,9 +469,8 @@ Public Class GraphicsLib
         Dim Width As Integer
         Dim ta, t1, t2, t3, t4 As Integer
         Dim Fsize As SizeF
-        Dim mPen As Pen
         Dim myRotation As New Drawing2D.Matrix
-        Dim LeftImage, RightImage As Boolean ' can keep track if something is going to ruin the display.
+        Dim LeftImage As Boolean ' can keep track if something is going to ruin the display.
 
         ' Set up the transform spot in rotation.
         grph.ResetTransform()
@@ -498,7 +497,6 @@ Public Class GraphicsLib
 
         ta = Fsize.Height
 
-        mPen = New Pen(System.Drawing.Color.Red)
         ' Change justification to upper left dot.
         If Hjustify = 0 Then
             ' Example: text 60 wide drawn at X=100 with Hjustify 0 starts at 70.
@@ -558,7 +556,6 @@ Skipper:
         ' Need a new brush for each color.
         MyBrush.Dispose()
         Fnt.Dispose()
-        mPen.Dispose()
         myRotation.Dispose()
 
         Return X + Width
@@ -752,7 +749,6 @@ Finish:
     End Sub
     Public Sub GetTextSize(ByVal S As String, ByVal F As Font, ByRef Width As Double, ByRef Height As Double)
         Dim Q As SizeF
-        Dim Q2 As SizeF
         Q = grph.MeasureString(S, F)
         Width = Round(Q.Width)
         Height = Round(Q.Height)

@@ -458,17 +458,12 @@ Public Class PlotLib
     ''' </summary>
     Private Sub DrawLogXGrid()
         Dim extent As Double
-        Dim tx As Double
         Dim gridColor As Color
-        Dim LogScale As Double
         Dim X0 As Double
         Dim xstep As Double
         Dim dx As Double
         Dim Shift As Double
-        Dim XE As Double
-        Dim xgrid As Double
         Dim xmul As Integer
-        Dim minorstep As Integer
         Dim XGridSpacing As Double = 1.0
         Dim xpix As Double
         Dim Xstring As String
@@ -476,7 +471,6 @@ Public Class PlotLib
         Dim MajorPerMinor As Double
         Dim alow As Double
         Dim ahigh As Double
-        Dim xTick As Double
         Dim pscale As Double
         Dim xy As Integer
         alow = Floor(Log10(Xmin))
@@ -556,17 +550,12 @@ Public Class PlotLib
     ''' </summary>
     Private Sub DrawLogYGrid()
         Dim extent As Double
-        Dim ty As Double
         Dim gridColor As Color
-        Dim LogScale As Double
         Dim Y0 As Double
         Dim ystep As Double
         Dim dy As Double
         Dim Shift As Double
-        Dim YE As Double
-        Dim ygrid As Double
         Dim ymul As Integer
-        Dim minorstep As Integer
         Dim YGridSpacing As Double = 1.0
         Dim ypix As Double
         Dim Ystring As String
@@ -574,7 +563,6 @@ Public Class PlotLib
         Dim MajorPerMinor As Double
         Dim alow As Double
         Dim ahigh As Double
-        Dim yTick As Double
         Dim pscale As Double
         Dim xy As Integer
 
@@ -705,7 +693,6 @@ Public Class PlotLib
         Dim size0 As SizeF = grph.MeasureString(S, font)
         Dim W As Integer = CInt(Round(size0.Width))
         Dim H As Integer = CInt(Round(size0.Height))
-        Dim pen As New Pen(Color.Red)
         ' W / 2 is a Double. Assigning it to the Integer rounds half to even, so an odd width can
         ' shift the text by one pixel.
         If Hjustify = CENTER Then x0 = x0 - W / 2
@@ -761,7 +748,6 @@ DoNotDrawText:
         brushText.Dispose()
         brushBG.Dispose()
         font.Dispose()
-        pen.Dispose()
         o.Dispose()
         Return Success
     End Function
@@ -794,7 +780,6 @@ DoNotDrawText:
     ''' </summary>
     Private Sub DrawLegend()
         Dim j As Integer
-        Dim col As Integer
         Dim W As Integer
         Dim y0 As Integer
         Dim H0 As Integer
@@ -804,7 +789,6 @@ DoNotDrawText:
         Dim boxY0 As Integer
         Dim boxY1 As Integer
         Dim SymW As Integer
-        Dim TxtH As Integer
         Dim TxtW As Integer
         If numLeg = 0 Then Exit Sub
         Dim font As New Font("Arial", LegendFontSize, FontStyle.Regular, GraphicsUnit.Point, 0)
@@ -1137,9 +1121,8 @@ DoNotDrawText:
         LibName = LibName.Remove(LibName.IndexOf(","))
         Dim Version = System.Reflection.Assembly.GetCallingAssembly.FullName
         Dim x As Integer = Version.IndexOf("=") + 1
-        Dim y As Integer = 0
         ' This drops everything up to the first "=" and keeps the version up to the next ",".
-        Version = Version.Remove(y, x)
+        Version = Version.Remove(0, x)
         Version = Version.Remove(Version.IndexOf(","))
         Return LibName + " " + Version
     End Function
