@@ -467,8 +467,8 @@ Public Class PlotLib
         Dim XGridSpacing As Double = 1.0
         Dim xpix As Double
         Dim Xstring As String
-        Dim MinorPerMajor As Double
-        Dim MajorPerMinor As Double
+        Dim PlotScale As Double
+        Dim MajorSpacing As Double
         Dim alow As Double
         Dim ahigh As Double
         Dim pscale As Double
@@ -507,8 +507,8 @@ Public Class PlotLib
             ' Digit intervals get narrower on screen as the digit grows, so the spacing is chosen
             ' again for each interval. Example: 200 px per decade at digit 1 gives 100, so
             ' LogGridSpacing(15, 100) picks a step of 0.2*10^X0 with every 5th line major.
-            MinorPerMajor = extent / (ahigh + 1)
-            LogGridSpacing(XGridDensity, MinorPerMajor, XGridSpacing, MajorPerMinor)
+            PlotScale = extent / (ahigh + 1)
+            LogGridSpacing(XGridDensity, PlotScale, XGridSpacing, MajorSpacing)
             XGridSpacing = XGridSpacing * 10 ^ X0
             dx = X0
             xstep = ahigh * 10 ^ dx
@@ -534,9 +534,9 @@ Public Class PlotLib
                 End If
                 xstep += XGridSpacing
                 xy = xy + 1
-                ' xy wraps every MajorPerMinor lines. The first line of each digit interval, and
-                ' every MajorPerMinor-th line after it, are major and labelled.
-                If xy = MajorPerMinor Then xy = 0
+                ' xy wraps every MajorSpacing lines. The first line of each digit interval, and
+                ' every MajorSpacing-th line after it, are major and labelled.
+                If xy = MajorSpacing Then xy = 0
             End While
             ahigh += 1
             ' After digit 9 the walk moves on to digit 1 of the next decade.
@@ -559,8 +559,8 @@ Public Class PlotLib
         Dim YGridSpacing As Double = 1.0
         Dim ypix As Double
         Dim Ystring As String
-        Dim MinorPerMajor As Double
-        Dim MajorPerMinor As Double
+        Dim PlotScale As Double
+        Dim MajorSpacing As Double
         Dim alow As Double
         Dim ahigh As Double
         Dim pscale As Double
@@ -590,8 +590,8 @@ Public Class PlotLib
         ymul = picH - BottomMargin - TopMargin
         extent = ymul / Log10(Ymax / Ymin)
         While ahigh * 10 ^ Y0 <= Ymax * pscale
-            MinorPerMajor = extent / (ahigh + 1)
-            LogGridSpacing(YGridDensity, MinorPerMajor, YGridSpacing, MajorPerMinor)
+            PlotScale = extent / (ahigh + 1)
+            LogGridSpacing(YGridDensity, PlotScale, YGridSpacing, MajorSpacing)
             YGridSpacing = YGridSpacing * 10 ^ Y0
             dy = Y0
             ystep = ahigh * 10 ^ dy
@@ -614,7 +614,7 @@ Public Class PlotLib
                 End If
                 ystep = ystep + YGridSpacing
                 xy = xy + 1
-                If xy = MajorPerMinor Then xy = 0
+                If xy = MajorSpacing Then xy = 0
             End While
             ahigh = ahigh + 1
             If ahigh = 10.0 Then ahigh = 1.0 : Y0 = Y0 + 1.0
