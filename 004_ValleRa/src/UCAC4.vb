@@ -597,7 +597,7 @@ Public Class UCAC4
         Dim Theta, Phi, RadT, RARadT, DecRadT, DistRad As Double
         Dim RARadMin(180), RARadMax(180) As Double
         Dim Zone1 As Integer
-        Dim Rec0, Rec1 As Integer
+        Dim RADeg0, RADeg1 As Integer
         Dim Dec1T, Dec2T As Double
         Dim Rad As Double
         Dim Center, P1, PTemp1, PTemp2 As MathLib.Vect3
@@ -696,32 +696,32 @@ Public Class UCAC4
                 If RARadMin(Zone1) < 0 Then
                     ' Splits a crossing into two reads. For example, a lower bound of -0.083 rad
                     ' (-4.77°) reads RA degrees 355 to 360, then 0 up to one past the upper bound.
-                    Rec0 = Int(360 + MathLib.RadToDeg(RARadMin(Zone1)))
-                    Rec1 = 360
+                    RADeg0 = Int(360 + MathLib.RadToDeg(RARadMin(Zone1)))
+                    RADeg1 = 360
                     ' k starts at zero and grows with every call, so UC4 is filled as one running
                     ' buffer across all zones.
-                    Call ReadUC4SubCat(Zone1, Rec0, Rec1, MagLim, UC4, k)
-                    Rec0 = 0
-                    Rec1 = 1 + Int(MathLib.RadToDeg(RARadMax(Zone1)))
-                    If Rec1 > 360 Then Rec1 = 360
-                    Call ReadUC4SubCat(Zone1, Rec0, Rec1, MagLim, UC4, k)
+                    Call ReadUC4SubCat(Zone1, RADeg0, RADeg1, MagLim, UC4, k)
+                    RADeg0 = 0
+                    RADeg1 = 1 + Int(MathLib.RadToDeg(RARadMax(Zone1)))
+                    If RADeg1 > 360 Then RADeg1 = 360
+                    Call ReadUC4SubCat(Zone1, RADeg0, RADeg1, MagLim, UC4, k)
                 End If
                 If RARadMax(Zone1) > 2 * Math.PI Then
-                    Rec0 = Int(MathLib.RadToDeg(RARadMin(Zone1)))
-                    Rec1 = 360
-                    Call ReadUC4SubCat(Zone1, Rec0, Rec1, MagLim, UC4, k)
-                    Rec0 = 0
-                    Rec1 = 1 + Int(MathLib.RadToDeg(RARadMax(Zone1)) - 360)
-                    If Rec1 > 360 Then Rec1 = 360
-                    Call ReadUC4SubCat(Zone1, Rec0, Rec1, MagLim, UC4, k)
+                    RADeg0 = Int(MathLib.RadToDeg(RARadMin(Zone1)))
+                    RADeg1 = 360
+                    Call ReadUC4SubCat(Zone1, RADeg0, RADeg1, MagLim, UC4, k)
+                    RADeg0 = 0
+                    RADeg1 = 1 + Int(MathLib.RadToDeg(RARadMax(Zone1)) - 360)
+                    If RADeg1 > 360 Then RADeg1 = 360
+                    Call ReadUC4SubCat(Zone1, RADeg0, RADeg1, MagLim, UC4, k)
                 End If
                 If RARadMin(Zone1) >= 0 And RARadMax(Zone1) <= 2 * Math.PI Then
-                    Rec0 = Int(MathLib.RadToDeg(RARadMin(Zone1)))
+                    RADeg0 = Int(MathLib.RadToDeg(RARadMin(Zone1)))
                     ' Int truncates, so adding 1 keeps the degree bin holding the upper RA. For
                     ' example, 10.4° reads up to bin 11.
-                    Rec1 = 1 + Int(MathLib.RadToDeg(RARadMax(Zone1)))
-                    If Rec1 > 360 Then Rec1 = 360
-                    Call ReadUC4SubCat(Zone1, Rec0, Rec1, MagLim, UC4, k)
+                    RADeg1 = 1 + Int(MathLib.RadToDeg(RARadMax(Zone1)))
+                    If RADeg1 > 360 Then RADeg1 = 360
+                    Call ReadUC4SubCat(Zone1, RADeg0, RADeg1, MagLim, UC4, k)
                 End If
             End If
         Next
