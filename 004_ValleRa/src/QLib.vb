@@ -100,17 +100,17 @@ Public Class QLib
     Public Shared Function MakeRotationQuaternion(ByVal V As MathLib.Vect3, ByVal Alfa As Double) As Quaternion
         '******* Make a Rotation Quaternion from a Vector and angle
         Dim Q As Quaternion
-        Dim Sinud As Double
+        Dim SinHalf As Double
         Dim Vn As New MathLib.Vect3
         Vn = Normalize(V)
         ' Rotation quaternions use half angles. For example, Alfa = PI gives T near 0 and the full
         ' unit axis as the vector part.
-        Sinud = Math.Sin(Alfa / 2)
-        If (Not IsNumeric(Sinud)) Then Sinud = 0
+        SinHalf = Math.Sin(Alfa / 2)
+        If (Not IsNumeric(SinHalf)) Then SinHalf = 0
         Q.T = Math.Cos(Alfa / 2)
-        Q.X = Sinud * Vn.X
-        Q.Y = Sinud * Vn.Y
-        Q.Z = Sinud * Vn.Z
+        Q.X = SinHalf * Vn.X
+        Q.Y = SinHalf * Vn.Y
+        Q.Z = SinHalf * Vn.Z
         Return Q
     End Function
 
