@@ -131,7 +131,7 @@ Public Class StringLib
         Dim I As Double
         Dim SS As Double
         Dim DegInt, MinInt As Integer
-        Dim DIgn As Integer
+        Dim DSign As Integer
         Dim D As Double
         If Double.IsNaN(Val) Then
             DegToStrDegMinSec = "NaN"
@@ -149,8 +149,8 @@ Public Class StringLib
             If D > +360 Then Exit Function
             ' The sign is removed before Int so that truncation works on the magnitude. Int(-1.5)
             ' would give -2, but -1.5 correctly becomes "-01 30 00".
-            If D < 0.0 Then DIgn = -1 Else DIgn = +1
-            D = DIgn * D                    'Make all angles positive.
+            If D < 0.0 Then DSign = -1 Else DSign = +1
+            D = DSign * D                   'Make all angles positive.
             DegInt = CInt(Int(D))           'Separate degrees of arc.
             D = (D - DegInt) * 60.0         'Remainder to minutes of arc.
             MinInt = CInt(Int(D))           'Separate minutes of arc.
@@ -169,7 +169,7 @@ Public Class StringLib
             SRet = DegInt.ToString("D2") & " " & _
                    MinInt.ToString("D2") & " " & _
                    Format(SS, SFormat)
-            If DIgn < 0 Then SRet = "-" & SRet
+            If DSign < 0 Then SRet = "-" & SRet
             DegToStrDegMinSec = SRet
         End If
     End Function
