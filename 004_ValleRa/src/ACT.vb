@@ -765,7 +765,7 @@ Public Class ACT
 
         ' Angles are in radians. Forward adds the nutation and otherwise it is subtracted, so two
         ' calls with opposite Forward values nearly cancel.
-        Dim BetaRad200 As Double
+        Dim BetaRad As Double
         Dim deltaDecNutation As Double
         Dim deltaEpsilon As Double
         Dim Direction As Double
@@ -779,7 +779,7 @@ Public Class ACT
         Dim deltaPsi As Double
         Dim deltaRANutation As Double
         Dim ecliptic As Double
-        Dim LambdaRad200 As Double
+        Dim LambdaRad As Double
         ' Above 86 degrees Tan(Dec) exceeds 14.3, so the equatorial formulas are replaced by a
         ' shift in ecliptic longitude.
         If Abs(DecRad0 * 180 / PI) > 86 Then
@@ -787,11 +787,11 @@ Public Class ACT
             ' A mean place goes out with the mean obliquity and back with the true one; a true
             ' place the other way round.
             If Forward Then
-                CelestialToEclipticMean(JD, RARad0, DecRad0, LambdaRad200, BetaRad200)
-                EclipticToCelestialTrue(JD, LambdaRad200 + Direction * NLongitude(JD), BetaRad200, RARad1, DecRad1)
+                CelestialToEclipticMean(JD, RARad0, DecRad0, LambdaRad, BetaRad)
+                EclipticToCelestialTrue(JD, LambdaRad + Direction * NLongitude(JD), BetaRad, RARad1, DecRad1)
             Else
-                CelestialToEclipticTrue(JD, RARad0, DecRad0, LambdaRad200, BetaRad200)
-                EclipticToCelestialMean(JD, LambdaRad200 + Direction * NLongitude(JD), BetaRad200, RARad1, DecRad1)
+                CelestialToEclipticTrue(JD, RARad0, DecRad0, LambdaRad, BetaRad)
+                EclipticToCelestialMean(JD, LambdaRad + Direction * NLongitude(JD), BetaRad, RARad1, DecRad1)
             End If
 
             'Check for declinations that have gone over the top of the pole
@@ -825,7 +825,7 @@ Public Class ACT
     'if Forward = False, the aberration is removed.
     Public Shared Sub Aberrate(ByVal Forward As Boolean, ByVal JD As Double, ByVal RARad0 As Double, ByVal DecRad0 As Double, ByRef RARad1 As Double, ByRef DecRad1 As Double)
 
-        Dim BetaRad2000 As Double
+        Dim BetaRad As Double
         Dim deltaBetaAberration As Double
         Dim deltaDecAberration As Double
         Dim Direction As Double
@@ -840,7 +840,7 @@ Public Class ACT
 
         LongitudeOfTheSun = LongitudeSun(JD)
         EarthOrbitEccentricity = Eccentricity(JD)
-        Dim LambdaRad2000 As Double
+        Dim LambdaRad As Double
         Dim LongitudeOfPerihelionOfTheEarth0 As Double = LongitudeOfPerihelion(JD)
         ecliptic = TrueObliquity(JD)
 
@@ -854,20 +854,20 @@ Public Class ACT
         ' coordinates instead.
         If Abs(DecRad0 * 180 / PI) > 85 Then
             'Near the poles, apply the aberration in ecliptic coordinates
-            CelestialToEclipticTrue(JD, RARad0, DecRad0, LambdaRad2000, BetaRad2000)
+            CelestialToEclipticTrue(JD, RARad0, DecRad0, LambdaRad, BetaRad)
 
             ' The eccentricity terms carry the perihelion longitude. They shift positions by at
             ' most about 0.34 arcseconds.
-            deltaLambdaAberration = ConstantOfAberration * (-Cos(LongitudeOfTheSun - LambdaRad2000) + _
-            EarthOrbitEccentricity * Cos(LongitudeOfPerihelionOfTheEarth0 - LambdaRad2000)) / Cos(BetaRad2000)
+            deltaLambdaAberration = ConstantOfAberration * (-Cos(LongitudeOfTheSun - LambdaRad) + _
+            EarthOrbitEccentricity * Cos(LongitudeOfPerihelionOfTheEarth0 - LambdaRad)) / Cos(BetaRad)
             deltaLambdaAberration = deltaLambdaAberration / 3600.0# * PI / 180
 
-            deltaBetaAberration = -ConstantOfAberration * Sin(BetaRad2000) * _
-            (Sin(LongitudeOfTheSun - LambdaRad2000) - EarthOrbitEccentricity * Sin(LongitudeOfPerihelionOfTheEarth0 - LambdaRad2000))
+            deltaBetaAberration = -ConstantOfAberration * Sin(BetaRad) * _
+            (Sin(LongitudeOfTheSun - LambdaRad) - EarthOrbitEccentricity * Sin(LongitudeOfPerihelionOfTheEarth0 - LambdaRad))
             deltaBetaAberration = deltaBetaAberration / 3600.0# * PI / 180
 
             'Forward mode adds the aberration corrections, otherwise they are subtracted
-            EclipticToCelestialTrue(JD, LambdaRad2000 + Direction * deltaLambdaAberration, BetaRad2000 + Direction * deltaBetaAberration, RARad1, DecRad1)
+            EclipticToCelestialTrue(JD, LambdaRad + Direction * deltaLambdaAberration, BetaRad + Direction * deltaBetaAberration, RARad1, DecRad1)
 
             'Check for declinations that have gone over the top of the pole
             If DecRad1 > PI / 2 Then
