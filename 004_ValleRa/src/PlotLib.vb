@@ -780,8 +780,8 @@ DoNotDrawText:
     ''' </summary>
     Private Sub DrawLegend()
         Dim j As Integer
-        Dim W As Integer
-        Dim y0 As Integer
+        Dim BoxH As Integer
+        Dim PlotH As Integer
         Dim H0 As Integer
         Dim y As Integer
         Dim boxX0 As Integer
@@ -806,20 +806,20 @@ DoNotDrawText:
             TxtW = Max(Round(size.Width), TxtW)
             ' Each entry adds one text row height plus 3 px. Example: H0 15 and 4 entries give 72,
             ' and with the 10 added below the box is 82 px tall.
-            W = W + H0 + 3
+            BoxH = BoxH + H0 + 3
         Next
-        y0 = picH - (TopMargin + BottomMargin)
+        PlotH = picH - (TopMargin + BottomMargin)
         TxtW = TxtW + 10 + SymW
-        W = W + 10
+        BoxH = BoxH + 10
         ' This centres the box vertically on the plot area between the top and bottom margins.
-        boxY0 = TopMargin + y0 / 2 - W / 2
+        boxY0 = TopMargin + PlotH / 2 - BoxH / 2
         ' This replaces any RightMargin set by the caller. The box then starts 10 px right of the
         ' plot border and ends 10 px short of the picture edge. Example: a widest label of 60 px
         ' plus SymW 20 gives TxtW 90, so RightMargin is 110 and the box spans picW-100 to picW-10.
         RightMargin = TxtW + 20
         boxX0 = picW - RightMargin + 10
         boxX1 = boxX0 + TxtW
-        boxY1 = boxY0 + W
+        boxY1 = boxY0 + BoxH
         Dim BoxColor As Color = BorderColor
         Drawline(boxX0, boxY0, boxX0, boxY1, BoxColor)
         Drawline(boxX1, boxY0, boxX1, boxY1, BoxColor)
