@@ -1008,8 +1008,6 @@ Public Class ImageLib
         I = InStr(ParmStr, "/")
         If I > 0 Then
             ParmStr = Trim(StringLib.Extract(ParmStr, 1, I - 1)) 'Trim 03FEB2016
-        Else
-            ParmStr = ParmStr
         End If
         Return KeyWord
     End Function

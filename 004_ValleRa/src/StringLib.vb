@@ -522,17 +522,13 @@ Public Class StringLib
         'Remove the character C from the ends of the string S 
         Dim SS As String
         SS = S
-        If Len(SS) = 0 Then
-            SS = SS
-        Else
+        If Len(SS) > 0 Then
             Dim I As Integer
             I = InStr(SS, C)
             If I = 1 Then
                 SS = Right(SS, Len(SS) - 1)
             End If
-            If Len(SS) = 0 Then
-                SS = SS
-            Else
+            If Len(SS) > 0 Then
                 I = InStrRev(SS, C)
                 If I = Len(SS) Then
                     SS = Left(SS, Len(SS) - 1)
