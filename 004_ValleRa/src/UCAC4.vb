@@ -598,7 +598,7 @@ Public Class UCAC4
         Dim RARadMin(180), RARadMax(180) As Double
         Dim Zone1 As Integer
         Dim RADeg0, RADeg1 As Integer
-        Dim Dec1T, Dec2T As Double
+        Dim Theta0, Dec2T As Double
         Dim Rad As Double
         Dim Center, P1, PTemp1, PTemp2 As MathLib.Vect3
         Dim UC4(250000) As UC4Type
@@ -620,12 +620,12 @@ Public Class UCAC4
         DistRad = 0.005 / RadRad
         If DistRad > 0.05 Then DistRad = 0.05
 
-        Dec1T = Math.PI / 2 - DecRad0
+        Theta0 = Math.PI / 2 - DecRad0
 
         ' Distance to farthest part of the field-of-view area.
         ' Center of the region
         RARadT = RARad0
-        Center = ACT.ThetaPhiToX(Dec1T, RARadT)
+        Center = ACT.ThetaPhiToX(Theta0, RARadT)
 
         ' The loop uses PTemp1 and PTemp2 as the two axes along which the circle points are laid
         ' out around Center.
@@ -661,7 +661,7 @@ Public Class UCAC4
         ' Make values of all sets of RAs for all zones that could cross the 
         ' the region celestial poles equal to zero and 2pi.  This includes
         ' the two edges and the two corners.
-        RadT = Dec1T - RadRad
+        RadT = Theta0 - RadRad
         If RadT <= 0 Then
             n = Int(-RadT * (180 / Math.PI))
             For j = 0 To n
@@ -675,7 +675,7 @@ Public Class UCAC4
             RARadMin(179) = 0
             RARadMax(179) = 2 * Math.PI
         End If
-        RadT = Dec1T + RadRad
+        RadT = Theta0 + RadRad
         If RadT > Math.PI Then
             n = Int((RadT - Math.PI) * (180 / Math.PI))
             For j = 0 To n
