@@ -152,7 +152,7 @@ Public Class GraphicsLib
 
     'code to fill outside a circle
     Public Sub FillOutsideCircle(ByVal Icen As Double, ByVal Jcen As Double, ByVal Radius As Double, ByVal R As Byte, ByVal G As Byte, ByVal B As Byte, Optional ByVal AddToRegion As Boolean = False)
-        Dim I, Y, J As Integer
+        Dim I, Position, J As Integer
         Dim X2, Y2, R2 As Double
         Dim Ymin, Ymax As Integer
         R2 = Math.Pow(Radius, 2)
@@ -166,31 +166,31 @@ Public Class GraphicsLib
                 Ymin = Math.Round(Jcen - Y2)
                 Ymax = Math.Round(Jcen + Y2)
                 For J = ScreenMin.Y To Ymin
-                    Y = 4 * (J * picW + I)
-                    If Y >= 0 And Y < NumBytes Then
+                    Position = 4 * (J * picW + I)
+                    If Position >= 0 And Position < NumBytes Then
                         If AddToRegion Then Region(I, J) = 1
-                        ByteArray(Y + 0) = B
-                        ByteArray(Y + 1) = G
-                        ByteArray(Y + 2) = R
+                        ByteArray(Position + 0) = B
+                        ByteArray(Position + 1) = G
+                        ByteArray(Position + 2) = R
                     End If
                 Next J
                 For J = Ymax To ScreenMax.Y
-                    Y = 4 * (J * picW + I)
-                    If Y >= 0 And Y < NumBytes Then
+                    Position = 4 * (J * picW + I)
+                    If Position >= 0 And Position < NumBytes Then
                         If AddToRegion Then Region(I, J) = 1
-                        ByteArray(Y + 0) = B
-                        ByteArray(Y + 1) = G
-                        ByteArray(Y + 2) = R
+                        ByteArray(Position + 0) = B
+                        ByteArray(Position + 1) = G
+                        ByteArray(Position + 2) = R
                     End If
                 Next J
             Else
                 For J = ScreenMin.Y To ScreenMax.Y
-                    Y = 4 * (J * picW + I)
-                    If Y >= 0 And Y < NumBytes Then
+                    Position = 4 * (J * picW + I)
+                    If Position >= 0 And Position < NumBytes Then
                         If AddToRegion Then Region(I, J) = 1
-                        ByteArray(Y + 0) = B
-                        ByteArray(Y + 1) = G
-                        ByteArray(Y + 2) = R
+                        ByteArray(Position + 0) = B
+                        ByteArray(Position + 1) = G
+                        ByteArray(Position + 2) = R
                     End If
                 Next J
             End If
@@ -469,9 +469,8 @@ Public Class GraphicsLib
         Dim Width As Integer
         Dim ta, t1, t2, t3, t4 As Integer
         Dim Fsize As SizeF
-        Dim mPen As Pen
         Dim myRotation As New Drawing2D.Matrix
-        Dim LeftImage, RightImage As Boolean ' can keep track if something is going to ruin the display.
+        Dim LeftImage As Boolean ' can keep track if something is going to ruin the display.
 
         ' Set up the transform spot in rotation.
         grph.ResetTransform()
@@ -487,10 +486,10 @@ Public Class GraphicsLib
 
         Oc = CInt(X)
         Or_ = CInt(Y)
-        Fnt = New Font("Arial", Size, FontStyle.Regular, GraphicsUnit.Point, CType(0, Byte))
+        Fnt = New Font("Arial", Size, FontStyle.Regular, GraphicsUnit.Point, 0)
         If Italic = True Then
             Fnt.Dispose()
-            Fnt = New Font("Arial", Size, FontStyle.Italic, GraphicsUnit.Point, CType(0, Byte))
+            Fnt = New Font("Arial", Size, FontStyle.Italic, GraphicsUnit.Point, 0)
         End If
 
         Fsize = grph.MeasureString(S, Fnt)
@@ -498,7 +497,6 @@ Public Class GraphicsLib
 
         ta = Fsize.Height
 
-        mPen = New Pen(System.Drawing.Color.Red)
         ' Change justification to upper left dot.
         If Hjustify = 0 Then
             ' Example: text 60 wide drawn at X=100 with Hjustify 0 starts at 70.
@@ -558,10 +556,9 @@ Skipper:
         ' Need a new brush for each color.
         MyBrush.Dispose()
         Fnt.Dispose()
-        mPen.Dispose()
         myRotation.Dispose()
 
-        Return X + CInt(Width)
+        Return X + Width
 
     End Function
 
@@ -634,7 +631,7 @@ Skipper:
                 If AddToRegion Then Region(I, J) = 1
             End If
 
-            If (CInt(I) = CInt(I1) And (CInt(J) = CInt(J1))) Then Exit While
+            If I = I1 And J = J1 Then Exit While
 
             error2 = 2.0# * [error]
 
@@ -752,7 +749,6 @@ Finish:
     End Sub
     Public Sub GetTextSize(ByVal S As String, ByVal F As Font, ByRef Width As Double, ByRef Height As Double)
         Dim Q As SizeF
-        Dim Q2 As SizeF
         Q = grph.MeasureString(S, F)
         Width = Round(Q.Width)
         Height = Round(Q.Height)

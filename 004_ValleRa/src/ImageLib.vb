@@ -509,8 +509,8 @@ Public Class ImageLib
         Dim R As Integer
         Dim Dist As Double
         Dim R2 As Integer
-        Dim d2 As Double
-        Dim btemp As Integer
+        Dim MinDist As Double
+        Dim NearestR As Integer
 
         'loops over every region, another for loop goes over every other region,
         'then it calculates a distance between them in both the x and y coordinates
@@ -519,24 +519,24 @@ Public Class ImageLib
 
             ' With a single region, Dist stays 1E30 and Nearest stays 0. The work grows as
             ' NumRegions squared.
-            d2 = 1.0E+30
+            MinDist = 1.0E+30
 
             For R2 = 1 To NumRegions
 
                 If R2 <> R Then
 
                     Dist = Math.Sqrt((Stats(R2).Xcen - Stats(R).Xcen) ^ 2 + (Stats(R2).Ycen - Stats(R).Ycen) ^ 2)
-                    If Dist < d2 Then
-                        d2 = Dist
-                        btemp = R2
+                    If Dist < MinDist Then
+                        MinDist = Dist
+                        NearestR = R2
                     End If
 
                 End If
 
             Next R2
 
-            Stats(R).Dist = d2
-            Stats(R).Nearest = btemp
+            Stats(R).Dist = MinDist
+            Stats(R).Nearest = NearestR
 
         Next R
 
@@ -1008,8 +1008,6 @@ Public Class ImageLib
         I = InStr(ParmStr, "/")
         If I > 0 Then
             ParmStr = Trim(StringLib.Extract(ParmStr, 1, I - 1)) 'Trim 03FEB2016
-        Else
-            ParmStr = ParmStr
         End If
         Return KeyWord
     End Function
@@ -1191,7 +1189,7 @@ Public Class ImageLib
                                 ' This is the percent complete across all planes, refreshed every
                                 ' tenth row. With N3 = 3, plane K = 1 and J half way through, it
                                 ' gives 100 * 1.5 / 3 = 50.
-                                Progress(PB, 100 * (K + CDbl(J) / CDbl(Im.N2)) / Im.N3)
+                                Progress(PB, 100 * (K + J / Im.N2) / Im.N3)
                             End If
                         End If
 
@@ -1225,7 +1223,7 @@ Public Class ImageLib
 
                         If Not IsNothing(PB) Then
                             If J Mod 10 = 0 Then
-                                Progress(PB, 100 * (K + CDbl(J) / CDbl(Im.N2)) / Im.N3)
+                                Progress(PB, 100 * (K + J / Im.N2) / Im.N3)
                             End If
                         End If
 
@@ -1269,7 +1267,7 @@ Public Class ImageLib
 
                         If Not IsNothing(PB) Then
                             If J Mod 10 = 0 Then
-                                Progress(PB, 100 * (K + CDbl(J) / CDbl(Im.N2)) / Im.N3)
+                                Progress(PB, 100 * (K + J / Im.N2) / Im.N3)
                             End If
                         End If
 
@@ -1317,7 +1315,7 @@ Public Class ImageLib
 
                         If Not IsNothing(PB) Then
                             If J Mod 10 = 0 Then
-                                Progress(PB, 100 * (K + CDbl(J) / CDbl(Im.N2)) / Im.N3)
+                                Progress(PB, 100 * (K + J / Im.N2) / Im.N3)
                             End If
                         End If
 
@@ -1887,7 +1885,7 @@ Public Class ImageLib
 
         For Ix = 1 To IL - 2
             For Iy = 1 To JL - 2
-                max = CDbl(Math.Max(Im0.Data(Ix - 1, Iy), Im0.Data(Ix + 1, Iy)))
+                max = Math.Max(Im0.Data(Ix - 1, Iy), Im0.Data(Ix + 1, Iy))
                 max = Math.Max(max, Im0.Data(Ix, Iy - 1))
                 max = Math.Max(max, Im0.Data(Ix, Iy + 1))
                 ' A pixel is replaced only when it exceeds its brightest side neighbour by more
@@ -2001,7 +1999,7 @@ Public Class ImageLib
 
         For Ix = 0 To NP1 - 1
             For Iy = 0 To NP2 - 1
-                DSS(Ix, Iy) = CDbl(Im0.Data(Ix * Ifac, Iy * Jfac))
+                DSS(Ix, Iy) = Im0.Data(Ix * Ifac, Iy * Jfac)
             Next Iy
         Next Ix
 
@@ -2168,7 +2166,7 @@ Public Class ImageLib
             I += 1
         End While
 
-        Return N1 + (N2 - N1) * CDbl(I) / (Nbins - 1)
+        Return N1 + (N2 - N1) * I / (Nbins - 1)
 
     End Function
 

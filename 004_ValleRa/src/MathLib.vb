@@ -1245,8 +1245,8 @@ Public Class MathLib
             ' For example, entry I = 125 lies between knots 2 and 3 at fraction 0.5, giving R = 0,
             ' G = 75, B = 200.
             R = ClrVect(J - 1).X + ((ClrVect(J).X - ClrVect(J - 1).X) * (I - Angle(J - 1)) / (Angle(J) - Angle(J - 1)))
-            G = CDbl(ClrVect(J - 1).Y) + (CDbl(ClrVect(J).Y - ClrVect(J - 1).Y) * (I - Angle(J - 1)) / (Angle(J) - Angle(J - 1)))
-            B = CDbl(ClrVect(J - 1).Z) + (CDbl(ClrVect(J).Z - ClrVect(J - 1).Z) * (I - Angle(J - 1)) / (Angle(J) - Angle(J - 1)))
+            G = ClrVect(J - 1).Y + ((ClrVect(J).Y - ClrVect(J - 1).Y) * (I - Angle(J - 1)) / (Angle(J) - Angle(J - 1)))
+            B = ClrVect(J - 1).Z + ((ClrVect(J).Z - ClrVect(J - 1).Z) * (I - Angle(J - 1)) / (Angle(J) - Angle(J - 1)))
 
             ' Int truncates, and every knot value is at most 255, so CByte cannot overflow.
             CC.R = CByte(Int(R))
@@ -1980,25 +1980,25 @@ Public Class MathLib
         'Fit Point data to a polynomial surface of Zernikes returning Z[]
         '----------------------------------------------------------------------
         Dim Am(NumZern, NumZern) As Double, Bm(NumZern) As Double
-        Dim i As Integer, pbdm1 As Integer, j As Integer
+        Dim i As Integer, k As Integer, j As Integer
 
         ' The array is reallocated with NumZern + 1 slots, and the last slot stays 0.
         ReDim Zernike(NumZern)
         For i = 1 To NumZern
             For j = 1 To NumZern
                 Am(i, j) = 0
-                For pbdm1 = 0 To NumPoints - 1
-                    Am(i, j) = Am(i, j) + MathLib.Zernike(i - 1, P(pbdm1).X, P(pbdm1).Y) _
-                        * MathLib.Zernike(j - 1, P(pbdm1).X, P(pbdm1).Y)
-                Next pbdm1
+                For k = 0 To NumPoints - 1
+                    Am(i, j) = Am(i, j) + MathLib.Zernike(i - 1, P(k).X, P(k).Y) _
+                        * MathLib.Zernike(j - 1, P(k).X, P(k).Y)
+                Next k
             Next j
         Next i
         '   copy b array
         For i = 1 To NumZern
             Bm(i) = 0
-            For pbdm1 = 0 To NumPoints - 1
-                Bm(i) = Bm(i) + P(pbdm1).Z * MathLib.Zernike(i - 1, P(pbdm1).X, P(pbdm1).Y)
-            Next pbdm1
+            For k = 0 To NumPoints - 1
+                Bm(i) = Bm(i) + P(k).Z * MathLib.Zernike(i - 1, P(k).X, P(k).Y)
+            Next k
         Next i
         '   solve A*C=B
         ZernikeFit = MatrixInversion(Am, Bm, NumZern)

@@ -358,7 +358,7 @@ Public Class PlotLib
                     Xstring = Convert.ToString(Round(tx, 7)) 'and major gridlines have numbers beneath them
                     ' The 4 px tick below the axis is drawn only when the label was drawn, so a
                     ' skipped label leaves no tick.
-                    If DrawText(Xstring, xpix, picH - BottomMargin + 5, TextColor, 0, -1, 0, 8, True, False) Then Drawline(xpix, TopMargin, xpix, picH - BottomMargin + 4, gridColor)
+                    If DrawText(Xstring, xpix, picH - BottomMargin + 5, TextColor, CENTER, LEFT, 0, 8, True, False) Then Drawline(xpix, TopMargin, xpix, picH - BottomMargin + 4, gridColor)
                 End If
             End If
             ' Repeated addition builds up rounding error. The Round applied to the label text
@@ -443,7 +443,7 @@ Public Class PlotLib
                     Ystring = Convert.ToString(Round(ty, 6)) 'and major gridlines have numbers beside them
                     ' The label is right-justified 5 px left of the axis. The tick is added only
                     ' when the label was drawn.
-                    If DrawText(Ystring, LeftMargin - 5, ypix, TextColor, 1, 0, 0, 8, True, False) Then Drawline(LeftMargin - 4, ypix, picW - RightMargin, ypix, gridColor)
+                    If DrawText(Ystring, LeftMargin - 5, ypix, TextColor, RIGHT, CENTER, 0, 8, True, False) Then Drawline(LeftMargin - 4, ypix, picW - RightMargin, ypix, gridColor)
                 End If
             End If
             ty += gx
@@ -458,25 +458,19 @@ Public Class PlotLib
     ''' </summary>
     Private Sub DrawLogXGrid()
         Dim extent As Double
-        Dim tx As Double
         Dim gridColor As Color
-        Dim LogScale As Double
         Dim X0 As Double
         Dim xstep As Double
         Dim dx As Double
         Dim Shift As Double
-        Dim XE As Double
-        Dim xgrid As Double
         Dim xmul As Integer
-        Dim minorstep As Integer
         Dim XGridSpacing As Double = 1.0
         Dim xpix As Double
         Dim Xstring As String
-        Dim MinorPerMajor As Double
-        Dim MajorPerMinor As Double
+        Dim PlotScale As Double
+        Dim MajorSpacing As Double
         Dim alow As Double
         Dim ahigh As Double
-        Dim xTick As Double
         Dim pscale As Double
         Dim xy As Integer
         alow = Floor(Log10(Xmin))
@@ -513,8 +507,8 @@ Public Class PlotLib
             ' Digit intervals get narrower on screen as the digit grows, so the spacing is chosen
             ' again for each interval. Example: 200 px per decade at digit 1 gives 100, so
             ' LogGridSpacing(15, 100) picks a step of 0.2*10^X0 with every 5th line major.
-            MinorPerMajor = extent / (ahigh + 1)
-            LogGridSpacing(XGridDensity, MinorPerMajor, XGridSpacing, MajorPerMinor)
+            PlotScale = extent / (ahigh + 1)
+            LogGridSpacing(XGridDensity, PlotScale, XGridSpacing, MajorSpacing)
             XGridSpacing = XGridSpacing * 10 ^ X0
             dx = X0
             xstep = ahigh * 10 ^ dx
@@ -534,15 +528,15 @@ Public Class PlotLib
                     Drawline(xpix, TopMargin, xpix, picH - BottomMargin, gridColor) 'gridlines are drawn between margins
                     If xy = 0 Then
                         Xstring = Convert.ToString(Round(xstep, 5)) 'and major gridlines have numbers beneath them
-                        Dim TextSuccess As Boolean = DrawText(Xstring, xpix, picH - BottomMargin + 5, TextColor, 0, -1, 0, 8, True, False)
+                        Dim TextSuccess As Boolean = DrawText(Xstring, xpix, picH - BottomMargin + 5, TextColor, CENTER, LEFT, 0, 8, True, False)
                         If TextSuccess Then Drawline(xpix, TopMargin, xpix, picH - BottomMargin + 4, gridColor) 'gridlines are drawn between margins
                     End If
                 End If
                 xstep += XGridSpacing
                 xy = xy + 1
-                ' xy wraps every MajorPerMinor lines. The first line of each digit interval, and
-                ' every MajorPerMinor-th line after it, are major and labelled.
-                If xy = MajorPerMinor Then xy = 0
+                ' xy wraps every MajorSpacing lines. The first line of each digit interval, and
+                ' every MajorSpacing-th line after it, are major and labelled.
+                If xy = MajorSpacing Then xy = 0
             End While
             ahigh += 1
             ' After digit 9 the walk moves on to digit 1 of the next decade.
@@ -556,25 +550,19 @@ Public Class PlotLib
     ''' </summary>
     Private Sub DrawLogYGrid()
         Dim extent As Double
-        Dim ty As Double
         Dim gridColor As Color
-        Dim LogScale As Double
         Dim Y0 As Double
         Dim ystep As Double
         Dim dy As Double
         Dim Shift As Double
-        Dim YE As Double
-        Dim ygrid As Double
         Dim ymul As Integer
-        Dim minorstep As Integer
         Dim YGridSpacing As Double = 1.0
         Dim ypix As Double
         Dim Ystring As String
-        Dim MinorPerMajor As Double
-        Dim MajorPerMinor As Double
+        Dim PlotScale As Double
+        Dim MajorSpacing As Double
         Dim alow As Double
         Dim ahigh As Double
-        Dim yTick As Double
         Dim pscale As Double
         Dim xy As Integer
 
@@ -602,8 +590,8 @@ Public Class PlotLib
         ymul = picH - BottomMargin - TopMargin
         extent = ymul / Log10(Ymax / Ymin)
         While ahigh * 10 ^ Y0 <= Ymax * pscale
-            MinorPerMajor = extent / (ahigh + 1)
-            LogGridSpacing(YGridDensity, MinorPerMajor, YGridSpacing, MajorPerMinor)
+            PlotScale = extent / (ahigh + 1)
+            LogGridSpacing(YGridDensity, PlotScale, YGridSpacing, MajorSpacing)
             YGridSpacing = YGridSpacing * 10 ^ Y0
             dy = Y0
             ystep = ahigh * 10 ^ dy
@@ -620,13 +608,13 @@ Public Class PlotLib
                     Drawline(LeftMargin, ypix, picW - RightMargin, ypix, gridColor) 'gridlines are drawn between margins
                     If xy = 0 Then
                         Ystring = Convert.ToString(Round(ystep, 5)) 'and major gridlines have numbers beside them
-                        Dim TextSuccess As Boolean = DrawText(Ystring, LeftMargin - 5, ypix, TextColor, 1, 0, 0, 8, True, False)
+                        Dim TextSuccess As Boolean = DrawText(Ystring, LeftMargin - 5, ypix, TextColor, RIGHT, CENTER, 0, 8, True, False)
                         If TextSuccess Then Drawline(LeftMargin - 4, ypix, picW - RightMargin, ypix, gridColor) 'gridlines are drawn between margins
                     End If
                 End If
                 ystep = ystep + YGridSpacing
                 xy = xy + 1
-                If xy = MajorPerMinor Then xy = 0
+                If xy = MajorSpacing Then xy = 0
             End While
             ahigh = ahigh + 1
             If ahigh = 10.0 Then ahigh = 1.0 : Y0 = Y0 + 1.0
@@ -705,7 +693,6 @@ Public Class PlotLib
         Dim size0 As SizeF = grph.MeasureString(S, font)
         Dim W As Integer = CInt(Round(size0.Width))
         Dim H As Integer = CInt(Round(size0.Height))
-        Dim pen As New Pen(Color.Red)
         ' W / 2 is a Double. Assigning it to the Integer rounds half to even, so an odd width can
         ' shift the text by one pixel.
         If Hjustify = CENTER Then x0 = x0 - W / 2
@@ -761,7 +748,6 @@ DoNotDrawText:
         brushText.Dispose()
         brushBG.Dispose()
         font.Dispose()
-        pen.Dispose()
         o.Dispose()
         Return Success
     End Function
@@ -794,9 +780,8 @@ DoNotDrawText:
     ''' </summary>
     Private Sub DrawLegend()
         Dim j As Integer
-        Dim col As Integer
-        Dim W As Integer
-        Dim y0 As Integer
+        Dim BoxH As Integer
+        Dim PlotH As Integer
         Dim H0 As Integer
         Dim y As Integer
         Dim boxX0 As Integer
@@ -804,7 +789,6 @@ DoNotDrawText:
         Dim boxY0 As Integer
         Dim boxY1 As Integer
         Dim SymW As Integer
-        Dim TxtH As Integer
         Dim TxtW As Integer
         If numLeg = 0 Then Exit Sub
         Dim font As New Font("Arial", LegendFontSize, FontStyle.Regular, GraphicsUnit.Point, 0)
@@ -822,20 +806,20 @@ DoNotDrawText:
             TxtW = Max(Round(size.Width), TxtW)
             ' Each entry adds one text row height plus 3 px. Example: H0 15 and 4 entries give 72,
             ' and with the 10 added below the box is 82 px tall.
-            W = W + H0 + 3
+            BoxH = BoxH + H0 + 3
         Next
-        y0 = picH - (TopMargin + BottomMargin)
+        PlotH = picH - (TopMargin + BottomMargin)
         TxtW = TxtW + 10 + SymW
-        W = W + 10
+        BoxH = BoxH + 10
         ' This centres the box vertically on the plot area between the top and bottom margins.
-        boxY0 = TopMargin + y0 / 2 - W / 2
+        boxY0 = TopMargin + PlotH / 2 - BoxH / 2
         ' This replaces any RightMargin set by the caller. The box then starts 10 px right of the
         ' plot border and ends 10 px short of the picture edge. Example: a widest label of 60 px
         ' plus SymW 20 gives TxtW 90, so RightMargin is 110 and the box spans picW-100 to picW-10.
         RightMargin = TxtW + 20
         boxX0 = picW - RightMargin + 10
         boxX1 = boxX0 + TxtW
-        boxY1 = boxY0 + W
+        boxY1 = boxY0 + BoxH
         Dim BoxColor As Color = BorderColor
         Drawline(boxX0, boxY0, boxX0, boxY1, BoxColor)
         Drawline(boxX1, boxY0, boxX1, boxY1, BoxColor)
@@ -1137,9 +1121,8 @@ DoNotDrawText:
         LibName = LibName.Remove(LibName.IndexOf(","))
         Dim Version = System.Reflection.Assembly.GetCallingAssembly.FullName
         Dim x As Integer = Version.IndexOf("=") + 1
-        Dim y As Integer = 0
         ' This drops everything up to the first "=" and keeps the version up to the next ",".
-        Version = Version.Remove(y, x)
+        Version = Version.Remove(0, x)
         Version = Version.Remove(Version.IndexOf(","))
         Return LibName + " " + Version
     End Function

@@ -280,7 +280,7 @@ Public Class UCAC4
         Dim Fo As New System.IO.FileInfo(F)
 
         ' CInt rounds the record count. ReDim leaves one spare slot at the end.
-        NumCat = CInt(Fo.Length / 20)
+        NumCat = CInt(Fo.Length / NumBytesPerUC4)
 
         ReDim UC4(NumCat)
 
@@ -318,7 +318,7 @@ Public Class UCAC4
         Dim F As String = KeplerDirectory & DirUC4Mag14 & FileName
         Dim Fo As New System.IO.FileInfo(F)
 
-        NumCat = CInt(Fo.Length / 20)
+        NumCat = CInt(Fo.Length / NumBytesPerUC4)
 
         ReDim UC4Mag14(NumCat)
 
@@ -363,7 +363,7 @@ Public Class UCAC4
         If MagLim <= 14000 Then F = KeplerDirectory & DirUC4Mag14 & FileName
         Dim Fo As New System.IO.FileInfo(F)
 
-        NumCat = CInt(Fo.Length / 20)
+        NumCat = CInt(Fo.Length / NumBytesPerUC4)
         Rec0a = Rec0
         Rec1a = Rec1
 
@@ -416,7 +416,7 @@ Public Class UCAC4
         Dim F As String = KeplerDirectory & DirectoryUC4 & FileName
         Dim Fo As New System.IO.FileInfo(F)
 
-        NumCat = CInt(Fo.Length / 20)
+        NumCat = CInt(Fo.Length / NumBytesPerUC4)
         ' Record numbers outside the file return a record with all fields zero.
         If RecNum < 0 Or RecNum > NumCat - 1 Then Exit Function
 
@@ -444,7 +444,7 @@ Public Class UCAC4
         Dim F As String = KeplerDirectory & DirectoryUC4 & FileName
         Dim Fo As New System.IO.FileInfo(F)
 
-        NumCat = CInt(Fo.Length / 20)
+        NumCat = CInt(Fo.Length / NumBytesPerUC4)
         ' Record numbers outside the file write nothing. Writing in place never changes the file
         ' length.
         If RecNum < 0 Or RecNum > NumCat - 1 Then Exit Sub
@@ -595,12 +595,10 @@ Public Class UCAC4
             ByRef NumCat As Integer, ByVal MaxStars As Integer)
         Dim j, k, n As Integer
         Dim Theta, Phi, RadT, RARadT, DecRadT, DistRad As Double
-        ' RARadMax collects the smallest RA seen in each zone and RARadMin the largest. Later code
-        ' depends on this order.
-        Dim RARadMax(180), RARadMin(180) As Double
+        Dim RARadMin(180), RARadMax(180) As Double
         Dim Zone1 As Integer
-        Dim Rec0, Rec1 As Integer
-        Dim Dec1T, Dec2T As Double
+        Dim RADeg0, RADeg1 As Integer
+        Dim Theta0, Dec2T As Double
         Dim Rad As Double
         Dim Center, P1, PTemp1, PTemp2 As MathLib.Vect3
         Dim UC4(250000) As UC4Type
@@ -612,8 +610,8 @@ Public Class UCAC4
         ' Both bounds start at the centre RA, so a zone the circle never touches keeps equal
         ' values and is skipped at the read loop.
         For Zone1 = 1 To 180
-            RARadMax(Zone1) = RARad0
             RARadMin(Zone1) = RARad0
+            RARadMax(Zone1) = RARad0
         Next
 
         ' Maximum distance between calculated data points for catalog extraction.
@@ -622,12 +620,12 @@ Public Class UCAC4
         DistRad = 0.005 / RadRad
         If DistRad > 0.05 Then DistRad = 0.05
 
-        Dec1T = Math.PI / 2 - DecRad0
+        Theta0 = Math.PI / 2 - DecRad0
 
         ' Distance to farthest part of the field-of-view area.
         ' Center of the region
         RARadT = RARad0
-        Center = ACT.ThetaPhiToX(Dec1T, RARadT)
+        Center = ACT.ThetaPhiToX(Theta0, RARadT)
 
         ' The loop uses PTemp1 and PTemp2 as the two axes along which the circle points are laid
         ' out around Center.
@@ -656,74 +654,74 @@ Public Class UCAC4
                 If RARad0 < Math.PI And Phi0 >= Math.PI Then Phi0 = Phi0 - 2 * Math.PI
                 If RARad0 >= Math.PI And Phi0 < Math.PI Then Phi0 = Phi0 + 2 * Math.PI
             End If
-            RARadMax(Zone1) = Math.Min(RARadMax(Zone1), Phi0)
-            RARadMin(Zone1) = Math.Max(RARadMin(Zone1), Phi0)
+            RARadMin(Zone1) = Math.Min(RARadMin(Zone1), Phi0)
+            RARadMax(Zone1) = Math.Max(RARadMax(Zone1), Phi0)
         Next
 
         ' Make values of all sets of RAs for all zones that could cross the 
         ' the region celestial poles equal to zero and 2pi.  This includes
         ' the two edges and the two corners.
-        RadT = Dec1T - RadRad
+        RadT = Theta0 - RadRad
         If RadT <= 0 Then
             n = Int(-RadT * (180 / Math.PI))
             For j = 0 To n
                 Zone1 = 179 - j
-                RARadMax(Zone1) = 0
-                RARadMin(Zone1) = 2 * Math.PI
+                RARadMin(Zone1) = 0
+                RARadMax(Zone1) = 2 * Math.PI
             Next
         End If
         ' Within one degree of the pole, zone 179 is read in full as well.
         If MathLib.RadToDeg(Math.Abs(RadT)) <= 1 Then
-            RARadMax(179) = 0
-            RARadMin(179) = 2 * Math.PI
+            RARadMin(179) = 0
+            RARadMax(179) = 2 * Math.PI
         End If
-        RadT = Dec1T + RadRad
+        RadT = Theta0 + RadRad
         If RadT > Math.PI Then
             n = Int((RadT - Math.PI) * (180 / Math.PI))
             For j = 0 To n
                 Zone1 = j
-                RARadMax(Zone1) = 0
-                RARadMin(Zone1) = 2 * Math.PI
+                RARadMin(Zone1) = 0
+                RARadMax(Zone1) = 2 * Math.PI
             Next
         End If
         ' Same rule for the south pole and zone 0.
         If MathLib.RadToDeg(Math.Abs(RadT - Math.PI)) <= 1 Then
-            RARadMax(0) = 0
-            RARadMin(0) = 2 * Math.PI
+            RARadMin(0) = 0
+            RARadMax(0) = 2 * Math.PI
         End If
 
         'The messy algorithm is to account for when the FOV crosses the prime meridian
         For Zone1 = 0 To 179
-            If RARadMax(Zone1) <> RARadMin(Zone1) Then
-                If RARadMax(Zone1) < 0 Then
+            If RARadMin(Zone1) <> RARadMax(Zone1) Then
+                If RARadMin(Zone1) < 0 Then
                     ' Splits a crossing into two reads. For example, a lower bound of -0.083 rad
                     ' (-4.77°) reads RA degrees 355 to 360, then 0 up to one past the upper bound.
-                    Rec0 = Int(360 + MathLib.RadToDeg(RARadMax(Zone1)))
-                    Rec1 = 360
+                    RADeg0 = Int(360 + MathLib.RadToDeg(RARadMin(Zone1)))
+                    RADeg1 = 360
                     ' k starts at zero and grows with every call, so UC4 is filled as one running
                     ' buffer across all zones.
-                    Call ReadUC4SubCat(Zone1, Rec0, Rec1, MagLim, UC4, k)
-                    Rec0 = 0
-                    Rec1 = 1 + Int(MathLib.RadToDeg(RARadMin(Zone1)))
-                    If Rec1 > 360 Then Rec1 = 360
-                    Call ReadUC4SubCat(Zone1, Rec0, Rec1, MagLim, UC4, k)
+                    Call ReadUC4SubCat(Zone1, RADeg0, RADeg1, MagLim, UC4, k)
+                    RADeg0 = 0
+                    RADeg1 = 1 + Int(MathLib.RadToDeg(RARadMax(Zone1)))
+                    If RADeg1 > 360 Then RADeg1 = 360
+                    Call ReadUC4SubCat(Zone1, RADeg0, RADeg1, MagLim, UC4, k)
                 End If
-                If RARadMin(Zone1) > 2 * Math.PI Then
-                    Rec0 = Int(MathLib.RadToDeg(RARadMax(Zone1)))
-                    Rec1 = 360
-                    Call ReadUC4SubCat(Zone1, Rec0, Rec1, MagLim, UC4, k)
-                    Rec0 = 0
-                    Rec1 = 1 + Int(MathLib.RadToDeg(RARadMin(Zone1)) - 360)
-                    If Rec1 > 360 Then Rec1 = 360
-                    Call ReadUC4SubCat(Zone1, Rec0, Rec1, MagLim, UC4, k)
+                If RARadMax(Zone1) > 2 * Math.PI Then
+                    RADeg0 = Int(MathLib.RadToDeg(RARadMin(Zone1)))
+                    RADeg1 = 360
+                    Call ReadUC4SubCat(Zone1, RADeg0, RADeg1, MagLim, UC4, k)
+                    RADeg0 = 0
+                    RADeg1 = 1 + Int(MathLib.RadToDeg(RARadMax(Zone1)) - 360)
+                    If RADeg1 > 360 Then RADeg1 = 360
+                    Call ReadUC4SubCat(Zone1, RADeg0, RADeg1, MagLim, UC4, k)
                 End If
-                If RARadMax(Zone1) >= 0 And RARadMin(Zone1) <= 2 * Math.PI Then
-                    Rec0 = Int(MathLib.RadToDeg(RARadMax(Zone1)))
+                If RARadMin(Zone1) >= 0 And RARadMax(Zone1) <= 2 * Math.PI Then
+                    RADeg0 = Int(MathLib.RadToDeg(RARadMin(Zone1)))
                     ' Int truncates, so adding 1 keeps the degree bin holding the upper RA. For
                     ' example, 10.4° reads up to bin 11.
-                    Rec1 = 1 + Int(MathLib.RadToDeg(RARadMin(Zone1)))
-                    If Rec1 > 360 Then Rec1 = 360
-                    Call ReadUC4SubCat(Zone1, Rec0, Rec1, MagLim, UC4, k)
+                    RADeg1 = 1 + Int(MathLib.RadToDeg(RARadMax(Zone1)))
+                    If RADeg1 > 360 Then RADeg1 = 360
+                    Call ReadUC4SubCat(Zone1, RADeg0, RADeg1, MagLim, UC4, k)
                 End If
             End If
         Next
