@@ -1,5 +1,5 @@
 // Stand-in for the MaxIm DL camera objects (MaxIm.CCDCamera, MaxIm.Application); there is no COM
-// and no camera here. Only the members that CALNONO calls (MaximCam.cs, FormConfig.2.cs) exist.
+// and no camera here. Only the members that CALNONO calls (MaximCam.cs, FormConfig.Handlers.cs) exist.
 // The two MaxIm enums of 003_MaxIm/src/Interop.MaxIm.cs stay in CALNONO; this assembly defines
 // none.
 //
