@@ -513,7 +513,7 @@ namespace CALNONO
                 efaRangeMinEncoder[0] = dlg.rangeMin;
                 Config.EFA.MinPositionEncoder[0] = efaRangeMinEncoder[0];
 
-                efaBacklashEncoder[0] = dlg.BacklashEncoder;
+                efaBacklashEncoder[0] = dlg.backlashEnc;
                 Config.EFA.BacklashEncoder[0] = efaBacklashEncoder[0];
 
                 focuserOffset = dlg.offset;
@@ -556,7 +556,7 @@ namespace CALNONO
                 efaRangeMinEncoder[1] = dlg.rangeMin;
                 Config.EFA.MinPositionEncoder[1] = efaRangeMinEncoder[1];
 
-                efaBacklashEncoder[1] = dlg.BacklashEncoder;
+                efaBacklashEncoder[1] = dlg.backlashEnc;
                 Config.EFA.BacklashEncoder[1] = efaBacklashEncoder[1];
 
                 rotatorOffset = dlg.offset;

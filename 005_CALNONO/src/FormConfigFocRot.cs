@@ -11,7 +11,7 @@ namespace CALNONO
     public class FormConfigFocRot : Form
     {
         public bool reverse;
-        public double maxRateEncPerSec, rangeMax, rangeMin, BacklashEncoder, offset, gotoSlowRange, conversion, homeEnc;
+        public double maxRateEncPerSec, rangeMax, rangeMin, backlashEnc, offset, gotoSlowRange, conversion, homeEnc;
 
         CheckBox checkBoxReverse = new CheckBox();
         TextBox[] textBoxes = new TextBox[8];
@@ -75,7 +75,7 @@ namespace CALNONO
             }
             reverse = checkBoxReverse.Checked;
             conversion = v[0]; offset = v[1]; rangeMax = v[2]; rangeMin = v[3];
-            BacklashEncoder = v[4]; gotoSlowRange = v[5]; homeEnc = v[6]; maxRateEncPerSec = v[7];
+            backlashEnc = v[4]; gotoSlowRange = v[5]; homeEnc = v[6]; maxRateEncPerSec = v[7];
             DialogResult = DialogResult.OK;
         }
     }
