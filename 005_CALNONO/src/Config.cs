@@ -23,18 +23,18 @@ namespace CALNONO
             string configForm = "";
             switch (deviceID)
             {
-                // Several device IDs share one page: 10, 20 and 35 all open "EFA", and 140, 30 and
-                // 31 all open "Delta T Heater".
-                case 80: configForm = "Temperature"; break;
-                case 1: configForm = "Mount"; break;
-                case 10: configForm = "EFA"; break;
-                case 20: configForm = "EFA"; break;
-                case 35: configForm = "EFA"; break;
-                case 140: configForm = "Delta T Heater"; break;
-                case 30: configForm = "Delta T Heater"; break;
-                case 31: configForm = "Delta T Heater"; break;
-                case 200: configForm = "Server"; break;
-                case 203: configForm = "Auto Focus"; break;
+                // Several device IDs share one page: the focuser, rotator and fans all open "EFA",
+                // and the Delta T driver and both heaters open "Delta T Heater".
+                case (int)enumAddress.Temperature: configForm = "Temperature"; break;
+                case (int)enumAddress.Mount: configForm = "Mount"; break;
+                case (int)enumAddress.Focuser: configForm = "EFA"; break;
+                case (int)enumAddress.Rotator: configForm = "EFA"; break;
+                case (int)enumAddress.Fans: configForm = "EFA"; break;
+                case (int)enumAddress.DeltaTHeaterDriver: configForm = "Delta T Heater"; break;
+                case (int)enumAddress.Heater0: configForm = "Delta T Heater"; break;
+                case (int)enumAddress.Heater1: configForm = "Delta T Heater"; break;
+                case (int)enumAddress.Server: configForm = "Server"; break;
+                case (int)enumAddress.ScriptsAutoFocus: configForm = "Auto Focus"; break;
             }
             FormConfig c = new FormConfig(configForm);
             System.Windows.Forms.DialogResult ret = c.ShowDialog();
@@ -553,7 +553,7 @@ namespace CALNONO
             internal static double DeadZoneCelcius = 0.5;
             internal static bool FanPowerOffUponSoftwareExit = true;
             internal static string StringID = "Fans";
-            internal static int DriverID = 150;
+            internal static int DriverID = (int)enumAddress.EFA;
         }
 
         internal static class Focuser
@@ -574,7 +574,7 @@ namespace CALNONO
         internal static class FocuserHedrickFocuser_Default
         {
             internal static int HardwareID = 1;
-            internal static int DriverID = 150;
+            internal static int DriverID = (int)enumAddress.EFA;
             internal static string unitString = "Microns";
             internal static int DecimalPlaces = 0;
             internal static double EncoderCountsPerUnit =115.1344;
@@ -583,7 +583,7 @@ namespace CALNONO
         }
         internal static class FocuserIRF90_Default
         {
-            internal static int DriverID = 150;
+            internal static int DriverID = (int)enumAddress.EFA;
             internal static string unitString = "Microns";
             internal static int DecimalPlaces = 0;
             internal static double EncoderCountsPerUnit = 207.2876;
@@ -598,7 +598,7 @@ namespace CALNONO
             /// directly. Making an array shorter would make reading and writing throw.
             /// </summary>
             internal static string[] StringID = new string[] { "Prim Heat", "Sec Heat" };
-            internal static int[] DriverID = new int[] { 140, 140 };
+            internal static int[] DriverID = new int[] { (int)enumAddress.DeltaTHeaterDriver, (int)enumAddress.DeltaTHeaterDriver };
             /// <summary>
             /// This holds one entry per heater, index 0 for the primary and index 1 for the
             /// secondary, and the _0 and _1 keys in the file use the same order. new int[2] starts
@@ -618,7 +618,7 @@ namespace CALNONO
         internal static class Heater_Default
         {
             internal static string[] StringID = new string[] { "Prim Heat", "Sec Heat" };
-            internal static int[] DriverID = new int[] { 140, 140 };
+            internal static int[] DriverID = new int[] { (int)enumAddress.DeltaTHeaterDriver, (int)enumAddress.DeltaTHeaterDriver };
             internal static int[] State = new int[2];
             internal static double[] PowerPercent_WhenOn = new double[] { 70, 30 };
             internal static double[] PowerPercent_WhenAmbientLessThan = new double[] { 70, 30 };
@@ -630,7 +630,7 @@ namespace CALNONO
         internal static class Mount
         {
             internal static string StringID = "Mount";
-            internal static int DriverID = 128;
+            internal static int DriverID = (int)enumAddress.Sitech;
             internal static string defaultPxpFileName = "Default_Mount_Model.PXP";
             /// <summary>
             /// These axis values are compiled in and are not saved to the config file.
@@ -765,7 +765,7 @@ namespace CALNONO
                 return outValue;
             }
             internal static string StringID = "IRF90 Rotator";
-            internal static int DriverID = 150;
+            internal static int DriverID = (int)enumAddress.EFA;
             internal static int HardwareID = 3;
             internal static string unitString = "Degree";
             internal static int DecimalPlaces = 3;
@@ -780,7 +780,7 @@ namespace CALNONO
         internal static class Rotator_IRF90_Default
         {
             internal static string StringID = "IRF90 Rotator";
-            internal static int DriverID = 150;
+            internal static int DriverID = (int)enumAddress.EFA;
             internal static int HardwareID = 3;
             internal static string unitString = "Degree";
             internal static int DecimalPlaces = 3;
@@ -791,7 +791,7 @@ namespace CALNONO
 
         internal static class DeltaTHeaterDriver
         {
-            internal static int ID = 140;
+            internal static int ID = (int)enumAddress.DeltaTHeaterDriver;
             internal static string ComPortString = "COM1";
             internal static bool AutoConnectAtStartUp = true;
             internal static double AutoRequestData_Seconds = 0.1;
@@ -816,7 +816,7 @@ namespace CALNONO
         }
         internal static class DeltaTHeaterDriver_Default
         {
-            internal static int ID = 140;
+            internal static int ID = (int)enumAddress.DeltaTHeaterDriver;
             internal static bool AutoConnectAtStartUp = true;
             internal static bool PowerOffUponSoftwareExit = true;
             internal static int[] SensorID_Array = { 1, 2, 3 };
@@ -840,7 +840,7 @@ namespace CALNONO
                 else
                     return (16777216 - ((16777216 - 40000 * Config.Focuser.EncoderCountsPerUnit) / 2));
             }
-            internal static int ID = 150;
+            internal static int ID = (int)enumAddress.EFA;
             internal static string ComPortString = "COM1";
             internal static bool AutoConnectAtStartUp = true;
             internal static double AutoRequestData_Seconds = 0.1;
@@ -905,7 +905,7 @@ namespace CALNONO
             /// The SITECH driver starts in simulator mode until the file sets IsSimulator to false.
             /// </summary>
             internal static bool IsSimulator = true;
-            internal static int ID = 128;
+            internal static int ID = (int)enumAddress.Sitech;
             internal static string ComPortString = "COM5";
             internal static bool AutoConnectAtStartUp = true;
             internal static double TimePeriodWrite_Seconds = 0.04;

@@ -279,15 +279,15 @@ namespace CALNONO
 
 
         /// <summary>
-        /// Maps the combo position to a driver ID: 1 gives 150, 2 gives 140, and index 0 or -1 (no
-        /// selection) gives 0.
+        /// Maps the combo position to a driver ID: 1 gives the EFA, 2 the Delta T heater driver, and
+        /// index 0 or -1 (no selection) gives 0.
         /// </summary>
         int getDriverIDFromComboBox(ComboBox cb)
         {
             switch (cb.SelectedIndex)
             {
-                case 1: return 150;
-                case 2: return 140;
+                case 1: return (int)enumAddress.EFA;
+                case 2: return (int)enumAddress.DeltaTHeaterDriver;
                 default: return 0;
             }
         }

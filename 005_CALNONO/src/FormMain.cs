@@ -25,12 +25,12 @@ namespace CALNONO
 
             var menu = new MenuStrip();
             var settings = new ToolStripMenuItem("Settings");
-            AddSettingsItem(settings, "Temperature...", 80);
-            AddSettingsItem(settings, "Mount...", 1);
-            AddSettingsItem(settings, "EFA...", 10);
-            AddSettingsItem(settings, "Delta T Heater...", 140);
-            AddSettingsItem(settings, "Server...", 200);
-            AddSettingsItem(settings, "Auto Focus...", 203);
+            AddSettingsItem(settings, "Temperature...", (int)enumAddress.Temperature);
+            AddSettingsItem(settings, "Mount...", (int)enumAddress.Mount);
+            AddSettingsItem(settings, "EFA...", (int)enumAddress.Focuser);
+            AddSettingsItem(settings, "Delta T Heater...", (int)enumAddress.DeltaTHeaterDriver);
+            AddSettingsItem(settings, "Server...", (int)enumAddress.Server);
+            AddSettingsItem(settings, "Auto Focus...", (int)enumAddress.ScriptsAutoFocus);
             menu.Items.Add(settings);
 
             focuser = new ucFocuser();

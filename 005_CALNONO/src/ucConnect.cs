@@ -12,7 +12,7 @@ namespace CALNONO
         private Button buttonConnect;
         private Label labelStatus;
 
-        /// <summary>Device ID as in Request.ConnectDevice (10 focuser, 20 rotator, ...).</summary>
+        /// <summary>Device ID as in Request.ConnectDevice (an enumAddress value).</summary>
         public int DeviceID = 0;
 
         public ucConnect()

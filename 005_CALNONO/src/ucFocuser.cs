@@ -12,7 +12,7 @@ namespace CALNONO
 
         FormAutoFocusScheduler _formAutoFocusScheduler = new FormAutoFocusScheduler();
 
-        public int DeviceID = 10;
+        public int DeviceID = (int)enumAddress.Focuser;
 
         /// <summary>
         /// Start this 10000 s in the past so the 2 s autofocus hold-off below is not in effect when
@@ -27,7 +27,7 @@ namespace CALNONO
 
         private void ucFocuser_Load(object sender, EventArgs e)
         {
-            ucConnect1.DeviceID = 10;
+            ucConnect1.DeviceID = (int)enumAddress.Focuser;
             // Selecting index 0 raises SelectedIndexChanged, which keeps the increment box hidden.
             comboBoxButtonSpeed.SelectedIndex = 0; // fast
         }
@@ -282,7 +282,7 @@ namespace CALNONO
 
         private void buttonAutoFocusConfig_Click(object sender, EventArgs e)
         {
-            Config.ShowConfigDialog(203);
+            Config.ShowConfigDialog((int)enumAddress.ScriptsAutoFocus);
         }
 
         private void ButtonAutoFocusSchedule_Click(object sender, EventArgs e)
