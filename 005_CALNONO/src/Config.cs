@@ -573,7 +573,7 @@ namespace CALNONO
         }
         internal static class FocuserHedrickFocuser_Default
         {
-            internal static int HardwareID = 1;
+            internal static int HardwareID = (int)enumDeviceHardware.FocuserHedrick;
             internal static int DriverID = (int)enumAddress.EFA;
             internal static string unitString = "Microns";
             internal static int DecimalPlaces = 0;
@@ -766,7 +766,7 @@ namespace CALNONO
             }
             internal static string StringID = "IRF90 Rotator";
             internal static int DriverID = (int)enumAddress.EFA;
-            internal static int HardwareID = 3;
+            internal static int HardwareID = (int)enumDeviceHardware.RotatorIRF90;
             internal static string unitString = "Degree";
             internal static int DecimalPlaces = 3;
             internal static double EncoderCountsPerUnit = 36408.0;
@@ -781,7 +781,7 @@ namespace CALNONO
         {
             internal static string StringID = "IRF90 Rotator";
             internal static int DriverID = (int)enumAddress.EFA;
-            internal static int HardwareID = 3;
+            internal static int HardwareID = (int)enumDeviceHardware.RotatorIRF90;
             internal static string unitString = "Degree";
             internal static int DecimalPlaces = 3;
             internal static double EncoderCountsPerUnit = 36408.0;

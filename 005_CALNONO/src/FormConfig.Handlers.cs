@@ -42,7 +42,7 @@ namespace CALNONO
                 // still apply.
                 switch ( Config.Focuser.HardwareID)
                 {
-                    case (int)(enumDeviceHardware.FocuserHedrick):
+                    case (int)enumDeviceHardware.FocuserHedrick:
 
                         // Index 0 holds the focuser axis. The Hedrick case sets only this axis, so
                         // the rotator values at index 1 stay as they were.
@@ -57,7 +57,7 @@ namespace CALNONO
                         this.focuserConversion = Config.FocuserHedrickFocuser_Default.EncoderCountsPerUnit;
                         break;
 
-                    case (int)(enumDeviceHardware.FocuserIRF90):
+                    case (int)enumDeviceHardware.FocuserIRF90:
 
                         this.efaMaxRate[0] = Config.EfaIRF90_Default.MaxSpeedEncPerSec[0];
                         this.efaRangeMaxEncoder[0] = Config.EfaIRF90_Default.MaxPositionEncoder[0];

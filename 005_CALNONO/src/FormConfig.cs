@@ -428,17 +428,17 @@ namespace CALNONO
                 DialogResult dr = MessageBox.Show("You are about to set the Config to the " + s + " Default.  Do you want to continue.", "Set to Default", MessageBoxButtons.YesNo);
                 if (dr == DialogResult.No) return;
 
-                // Hardware ID 1 is the Hedrick focuser and 2 is the IRF90. Reselecting the preset
-                // that is already active changes nothing, so any custom tuning is kept.
-                if ((comboBoxFocuserSelect.SelectedIndex == 0 && focuserHardwareID != 1) || (comboBoxFocuserSelect.SelectedIndex == 1 && focuserHardwareID != 2))
+                // Reselecting the preset that is already active changes nothing, so any custom
+                // tuning is kept.
+                if ((comboBoxFocuserSelect.SelectedIndex == 0 && focuserHardwareID != (int)enumDeviceHardware.FocuserHedrick) || (comboBoxFocuserSelect.SelectedIndex == 1 && focuserHardwareID != (int)enumDeviceHardware.FocuserIRF90))
                 {
                     if (comboBoxFocuserSelect.SelectedIndex == 1)
                     {
                         // set the rotating FOcuser default
-                        focuserHardwareID = 2;
-                        // The IRF90 carries a rotator, given ID 3, so both EFA axes and the
-                        // rotator settings are reset.
-                        rotatorHardwareID = 3;
+                        focuserHardwareID = (int)enumDeviceHardware.FocuserIRF90;
+                        // The IRF90 carries a rotator, so both EFA axes and the rotator settings
+                        // are reset.
+                        rotatorHardwareID = (int)enumDeviceHardware.RotatorIRF90;
 
                         buttonRotatorConfig.Visible = true;
                         
@@ -464,9 +464,9 @@ namespace CALNONO
                     else
                     {
                         // set the Hedrick Focuser default
-                        focuserHardwareID = 1;
-                        // Rotator ID 0 with the rotator button hidden means no rotator.
-                        rotatorHardwareID = 0;
+                        focuserHardwareID = (int)enumDeviceHardware.FocuserHedrick;
+                        // No rotator, and its button is hidden.
+                        rotatorHardwareID = (int)enumDeviceHardware.NotAssigned;
 
                         buttonRotatorConfig.Visible = false;
                         
