@@ -52,7 +52,7 @@ namespace CALNONO
                 }
 
                 // set such that only one start/stop button active at a time
-                if (Status.Scripts.HomingState[0] == 0)
+                if (Status.Scripts.HomingState[0] == (int)enumEfaMotorHomingState.NotActive)
                 {
                     buttonHomeStart.Enabled = true;
                     buttonHomeStop.Enabled = false;
@@ -70,7 +70,7 @@ namespace CALNONO
                 }
 
                 // set such that only one start/stop button active at a time
-                if ((Status.Scripts.AutoFocus.State == 1)
+                if ((Status.Scripts.AutoFocus.State == (int)enumAutoFocusState.Active)
                     || ((DateTime.Now - dtAutoFocusButtonPressed).TotalSeconds < 2.0))
                 {
                     buttonAutoFocusStart.Enabled = false;
@@ -88,9 +88,9 @@ namespace CALNONO
 
                 labelAutoFocusSettings.Text = Status.Scripts.AutoFocus.LatestResultString;
 
-                // Highlight the settings line whenever autofocus is in any state other than 0, not
-                // only while it is running.
-                if (Status.Scripts.AutoFocus.State != 0)
+                // Highlight the settings line whenever autofocus is in any state other than
+                // NotActive, not only while it is running.
+                if (Status.Scripts.AutoFocus.State != (int)enumAutoFocusState.NotActive)
                     labelAutoFocusSettings.BackColor = Color.Yellow;
                 else
                     labelAutoFocusSettings.BackColor = Color.Transparent;
