@@ -210,12 +210,11 @@ namespace CALNONO // Simple display formatting routines
         }
 
         /// <summary>
-        /// The string is padded on the left to a total width, despite the parameter name; longer
-        /// strings are never cut.
+        /// The string is padded on the left to a total width; longer strings are never cut.
         /// </summary>
-        internal static string FixedWidth(string inputString, int decimalPlaces)
+        internal static string FixedWidth(string inputString, int totalWidth)
         {
-            while (inputString.Length < decimalPlaces)
+            while (inputString.Length < totalWidth)
             {
                 inputString = " " + inputString;
             }

@@ -115,10 +115,10 @@ namespace CALNONO.UserControls {
 				g.TranslateTransform(-x, -y);
 
 				if (Math.Abs(InterrupterLengthDegs) > 0.2) {
-					using (Pen boost = new Pen(Color.Black, 2)) {
+					using (Pen arcPen = new Pen(Color.Black, 2)) {
 						// GDI+ measures arc angles clockwise from three o'clock, so subtracting 90
 						// puts zero at the top, where the sensor marks sit.
-						g.DrawArc(boost, left, top, diameter, diameter, (float)InterrupterStartAngleDegs - 90, (float)InterrupterLengthDegs);
+						g.DrawArc(arcPen, left, top, diameter, diameter, (float)InterrupterStartAngleDegs - 90, (float)InterrupterLengthDegs);
 					}
 				}
 
