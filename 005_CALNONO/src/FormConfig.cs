@@ -279,15 +279,15 @@ namespace CALNONO
 
 
         /// <summary>
-        /// Maps the combo position to a driver ID: 1 gives 150, 2 gives 140, and index 0 or -1 (no
-        /// selection) gives 0.
+        /// Maps the combo position to a driver ID: 1 gives the EFA, 2 the Delta T heater driver, and
+        /// index 0 or -1 (no selection) gives 0.
         /// </summary>
         int getDriverIDFromComboBox(ComboBox cb)
         {
             switch (cb.SelectedIndex)
             {
-                case 1: return 150;
-                case 2: return 140;
+                case 1: return (int)enumAddress.EFA;
+                case 2: return (int)enumAddress.DeltaTHeaterDriver;
                 default: return 0;
             }
         }
@@ -428,17 +428,17 @@ namespace CALNONO
                 DialogResult dr = MessageBox.Show("You are about to set the Config to the " + s + " Default.  Do you want to continue.", "Set to Default", MessageBoxButtons.YesNo);
                 if (dr == DialogResult.No) return;
 
-                // Hardware ID 1 is the Hedrick focuser and 2 is the IRF90. Reselecting the preset
-                // that is already active changes nothing, so any custom tuning is kept.
-                if ((comboBoxFocuserSelect.SelectedIndex == 0 && focuserHardwareID != 1) || (comboBoxFocuserSelect.SelectedIndex == 1 && focuserHardwareID != 2))
+                // Reselecting the preset that is already active changes nothing, so any custom
+                // tuning is kept.
+                if ((comboBoxFocuserSelect.SelectedIndex == 0 && focuserHardwareID != (int)enumDeviceHardware.FocuserHedrick) || (comboBoxFocuserSelect.SelectedIndex == 1 && focuserHardwareID != (int)enumDeviceHardware.FocuserIRF90))
                 {
                     if (comboBoxFocuserSelect.SelectedIndex == 1)
                     {
                         // set the rotating FOcuser default
-                        focuserHardwareID = 2;
-                        // The IRF90 carries a rotator, given ID 3, so both EFA axes and the
-                        // rotator settings are reset.
-                        rotatorHardwareID = 3;
+                        focuserHardwareID = (int)enumDeviceHardware.FocuserIRF90;
+                        // The IRF90 carries a rotator, so both EFA axes and the rotator settings
+                        // are reset.
+                        rotatorHardwareID = (int)enumDeviceHardware.RotatorIRF90;
 
                         buttonRotatorConfig.Visible = true;
                         
@@ -464,9 +464,9 @@ namespace CALNONO
                     else
                     {
                         // set the Hedrick Focuser default
-                        focuserHardwareID = 1;
-                        // Rotator ID 0 with the rotator button hidden means no rotator.
-                        rotatorHardwareID = 0;
+                        focuserHardwareID = (int)enumDeviceHardware.FocuserHedrick;
+                        // No rotator, and its button is hidden.
+                        rotatorHardwareID = (int)enumDeviceHardware.NotAssigned;
 
                         buttonRotatorConfig.Visible = false;
                         
@@ -513,7 +513,7 @@ namespace CALNONO
                 efaRangeMinEncoder[0] = dlg.rangeMin;
                 Config.EFA.MinPositionEncoder[0] = efaRangeMinEncoder[0];
 
-                efaBacklashEncoder[0] = dlg.BacklashEncoder;
+                efaBacklashEncoder[0] = dlg.backlashEnc;
                 Config.EFA.BacklashEncoder[0] = efaBacklashEncoder[0];
 
                 focuserOffset = dlg.offset;
@@ -556,7 +556,7 @@ namespace CALNONO
                 efaRangeMinEncoder[1] = dlg.rangeMin;
                 Config.EFA.MinPositionEncoder[1] = efaRangeMinEncoder[1];
 
-                efaBacklashEncoder[1] = dlg.BacklashEncoder;
+                efaBacklashEncoder[1] = dlg.backlashEnc;
                 Config.EFA.BacklashEncoder[1] = efaBacklashEncoder[1];
 
                 rotatorOffset = dlg.offset;

@@ -12,7 +12,7 @@ namespace CALNONO
 
         FormAutoFocusScheduler _formAutoFocusScheduler = new FormAutoFocusScheduler();
 
-        public int DeviceID = 10;
+        public int DeviceID = (int)enumAddress.Focuser;
 
         /// <summary>
         /// Start this 10000 s in the past so the 2 s autofocus hold-off below is not in effect when
@@ -27,7 +27,7 @@ namespace CALNONO
 
         private void ucFocuser_Load(object sender, EventArgs e)
         {
-            ucConnect1.DeviceID = 10;
+            ucConnect1.DeviceID = (int)enumAddress.Focuser;
             // Selecting index 0 raises SelectedIndexChanged, which keeps the increment box hidden.
             comboBoxButtonSpeed.SelectedIndex = 0; // fast
         }
@@ -52,7 +52,7 @@ namespace CALNONO
                 }
 
                 // set such that only one start/stop button active at a time
-                if (Status.Scripts.HomingState[0] == 0)
+                if (Status.Scripts.HomingState[0] == (int)enumEfaMotorHomingState.NotActive)
                 {
                     buttonHomeStart.Enabled = true;
                     buttonHomeStop.Enabled = false;
@@ -70,7 +70,7 @@ namespace CALNONO
                 }
 
                 // set such that only one start/stop button active at a time
-                if ((Status.Scripts.AutoFocus.State == 1)
+                if ((Status.Scripts.AutoFocus.State == (int)enumAutoFocusState.Active)
                     || ((DateTime.Now - dtAutoFocusButtonPressed).TotalSeconds < 2.0))
                 {
                     buttonAutoFocusStart.Enabled = false;
@@ -88,9 +88,9 @@ namespace CALNONO
 
                 labelAutoFocusSettings.Text = Status.Scripts.AutoFocus.LatestResultString;
 
-                // Highlight the settings line whenever autofocus is in any state other than 0, not
-                // only while it is running.
-                if (Status.Scripts.AutoFocus.State != 0)
+                // Highlight the settings line whenever autofocus is in any state other than
+                // NotActive, not only while it is running.
+                if (Status.Scripts.AutoFocus.State != (int)enumAutoFocusState.NotActive)
                     labelAutoFocusSettings.BackColor = Color.Yellow;
                 else
                     labelAutoFocusSettings.BackColor = Color.Transparent;
@@ -282,7 +282,7 @@ namespace CALNONO
 
         private void buttonAutoFocusConfig_Click(object sender, EventArgs e)
         {
-            Config.ShowConfigDialog(203);
+            Config.ShowConfigDialog((int)enumAddress.ScriptsAutoFocus);
         }
 
         private void ButtonAutoFocusSchedule_Click(object sender, EventArgs e)
