@@ -16,7 +16,7 @@ namespace CALNONO
                 AppDomain.CurrentDomain.UnhandledException += new UnhandledExceptionEventHandler(UnhandledException);
                 // The mutex name is what makes the application single-instance; every instance
                 // must use the same string.
-                var app = new SingleInstanceApp("PWI3SingleInstanceMutex");
+                var app = new SingleInstanceApp(SingleInstanceAppIds.CALNONO);
 
                 // AppAlreadyRunning is called when an instance of the App registers itself and finds that another
                 // instance has already registered itself. A message is shown and the program then terminates.
