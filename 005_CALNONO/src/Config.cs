@@ -80,7 +80,7 @@ namespace CALNONO
                 using (StreamWriter ConfigFile = File.CreateText(Config.ConfigPathAndFilename))
                 {
                     ConfigFile.WriteLine("System,Application,CALNONO");
-                    ConfigFile.WriteLine("System,Version," + Status.PWI.VersionString);
+                    ConfigFile.WriteLine("System,Version," + Status.Calnono.VersionString);
 
                     // The last write date and time are updated just before they are written, so
                     // the file and these fields show the same moment.
@@ -1001,7 +1001,7 @@ namespace CALNONO
             /// Start-up default for the log folder. A FolderString line in the config file replaces
             /// it.
             /// </summary>
-            static private string _folderString = PathUtil.CombinePaths(FileUtilities.DocumentsPWI,"Log");
+            static private string _folderString = PathUtil.CombinePaths(FileUtilities.DocumentsCalnono,"Log");
             static internal Log_Ascom Ascom = new Log_Ascom();
         }
         internal static class Log_Default
@@ -1011,7 +1011,7 @@ namespace CALNONO
 
             static internal bool IsWritingToFile = true;
             static internal bool LogEfaCommunication = false;
-            static internal string FolderString = PathUtil.CombinePaths(FileUtilities.DocumentsPWI, "Log");
+            static internal string FolderString = PathUtil.CombinePaths(FileUtilities.DocumentsCalnono, "Log");
         }
         internal static class LogTemperature
         {
@@ -1037,7 +1037,7 @@ namespace CALNONO
             static internal bool IsWritingToFile = false;
             static internal double WriteTimeSeconds = 60;
             static internal bool LogFansAndHeaters = false;
-            static internal string FolderString = PathUtil.CombinePaths(FileUtilities.DocumentsPWI, "Log");
+            static internal string FolderString = PathUtil.CombinePaths(FileUtilities.DocumentsCalnono, "Log");
         }
 
         internal static class Server

@@ -23,39 +23,39 @@ namespace CALNONO
             get { return Path.Combine(MyDocuments, "ZenbeTro Instruments"); }
         }
 
-        internal static string DocumentsPWI
+        internal static string DocumentsCalnono
         {
             get { return Path.Combine(DocumentsZenbeTroInstruments, "CALNONO"); }
         }
 
         internal static string DocumentsMount
         {
-            get { return Path.Combine(DocumentsPWI, "Mount"); }
+            get { return Path.Combine(DocumentsCalnono, "Mount"); }
         }
 
         internal static string DocumentsPlateSolve
         {
-            get { return Path.Combine(DocumentsPWI, "PlateSolve"); }
+            get { return Path.Combine(DocumentsCalnono, "PlateSolve"); }
         }
 
         internal static string DocumentsConfig
         {
-            get { return Path.Combine(DocumentsPWI, "Config"); }
+            get { return Path.Combine(DocumentsCalnono, "Config"); }
         }
 
         internal static string DocumentsM3
         {
-            get { return Path.Combine(DocumentsPWI, "M3"); }
+            get { return Path.Combine(DocumentsCalnono, "M3"); }
         }
 
         internal static string DocumentsScripts
         {
-            get { return Path.Combine(DocumentsPWI, "Scripts"); }
+            get { return Path.Combine(DocumentsCalnono, "Scripts"); }
         }
 
-        internal static string DocumentsPwi3Logs
+        internal static string DocumentsCalnonoLogs
         {
-            get { return Path.Combine(DocumentsPWI, "Log"); }
+            get { return Path.Combine(DocumentsCalnono, "Log"); }
         }
 
         internal static string DocumentsScriptsAutoFocus
@@ -106,7 +106,7 @@ namespace CALNONO
             get { return Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles); }
         }
 
-        internal static string ProgramFilesPWI
+        internal static string ProgramFilesCalnono
         {
             get { return PathUtil.CombinePaths(ProgramFiles, "ZenbeTro Instruments", "CALNONO"); }
         }

@@ -20,7 +20,7 @@ namespace CALNONO
 
         internal FormMain()
         {
-            Status.PWI.VersionString = typeof(FormMain).Assembly.GetName().Version.ToString();
+            Status.Calnono.VersionString = typeof(FormMain).Assembly.GetName().Version.ToString();
             telescope = new TelescopeClass();
 
             var menu = new MenuStrip();

@@ -404,7 +404,7 @@ namespace CALNONO
             text = now + " (thread=" + threadId + "): " + text + System.Environment.NewLine;
             try
             {
-                var path = System.IO.Path.Combine(FileUtilities.DocumentsPwi3Logs, "CALNONO_MaximDL.txt");
+                var path = System.IO.Path.Combine(FileUtilities.DocumentsCalnonoLogs, "CALNONO_MaximDL.txt");
                 System.IO.File.AppendAllText(path, text);
             }
             catch { /* do nothing */ }

@@ -528,7 +528,7 @@ namespace CALNONO
                 responseBody	= responseBody + "<date>" + localTime.Year.ToString() + "-" + localTime.Month
                                 + "-" + localTime.Day + "</date>";
                 responseBody	+= "<application>CALNONO</application>";
-                responseBody	= responseBody + "<version>" + Status.PWI.VersionString + "</version>";
+                responseBody	= responseBody + "<version>" + Status.Calnono.VersionString + "</version>";
                 responseBody	= responseBody + "<date_config>" + Config.Date_LastReadOrWriteFile_String + "</date_config>";
                 responseBody	= responseBody + "<time_config>" + Config.Time_LastReadOrWriteFile_String + "</time_config>";
                 responseBody	+= "<config>";

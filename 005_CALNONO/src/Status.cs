@@ -13,7 +13,7 @@ namespace CALNONO
             internal static DateTime DateTimeLastServiced = DateTime.Now.AddSeconds(-10000);
         }
 
-        internal static class PWI
+        internal static class Calnono
         {
             internal static string VersionString = "";
         }
