@@ -159,8 +159,8 @@ namespace CALNONO
             formShutDown.Show();
 
             // Disconnect some drivers faster
-            Driver.DisconnectDriver(150);
-            Driver.DisconnectDriver(140);
+            Driver.DisconnectDriver((int)enumAddress.EFA);
+            Driver.DisconnectDriver((int)enumAddress.DeltaTHeaterDriver);
 
             DateTime TimeStart = DateTime.Now;
             // Any exception while waiting is swallowed, so shutdown always continues.
